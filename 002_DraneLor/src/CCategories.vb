@@ -1,0 +1,86 @@
+<System.Runtime.InteropServices.ProgIdAttribute("CCategories_NET.CCategories")> _
+Public Class CCategories
+    Private m_list As String
+    Private m_categories As System.Collections.ObjectModel.Collection(Of Object)
+
+    Private Sub Class_Initialize_Renamed()
+        m_categories = New System.Collections.ObjectModel.Collection(Of Object)()
+    End Sub
+    Public Sub New()
+        MyBase.New()
+        Class_Initialize_Renamed()
+    End Sub
+
+    Private Sub Class_Terminate_Renamed()
+        m_categories = Nothing
+    End Sub
+
+    Public Property List() As String
+        Get
+            List = m_list
+        End Get
+        Set(ByVal Value As String)
+            m_list = Value
+        End Set
+    End Property
+
+    Private Sub ProcessKeywords()
+        'NOTE: This assumes that all
+        'carriage returns and line
+        'feeds have been removed.
+        Dim index1 As Integer
+        Dim sCategory As String
+        Dim index As Integer
+
+        index = 1
+        index1 = InStr(index, m_list, ";")
+        Do Until index1 = 0
+            'Extract the next result.
+            sCategory = Trim(Mid(m_list, index, index1 - index))
+            If sCategory <> "" Then
+                If sCategory <> ";" Then
+                    'Add to collection.
+                    m_categories.Add(sCategory)
+                End If
+            End If
+            'Process the next keyword.
+            index = index1 + 1
+            index1 = InStr(index, m_list, ";")
+        Loop
+        'Extract the last keyword.
+        sCategory = Trim(Mid(m_list, index, Len(m_list) - index + 1))
+        If sCategory <> "" Then
+            If sCategory <> ";" Then
+                'Add to collection.
+                m_categories.Add(sCategory)
+            End If
+        End If
+
+
+    End Sub
+
+
+    Public Function Count() As Integer
+        Count = m_categories.Count
+    End Function
+
+    Public Function Item(ByRef index As Integer) As String
+        Dim sCategories As String
+
+        sCategories = ""
+        If Not (m_categories Is Nothing) Then
+            If m_categories.Count >= index Then
+                sCategories = m_categories.Item(index)
+            End If
+        End If
+
+        Item = sCategories
+
+    End Function
+
+    Public Sub Initialize(ByRef olVersion As String)
+        'No longer used.  Here for backward compatibility.
+        MsgBox("Warning: A retired function has been called.")
+    End Sub
+
+End Class
