@@ -34,7 +34,7 @@ Public Class frmMain
     Private WithEvents m_listener As IXDListener
     Private m_uniqueInstanceName As String
 
-    Private m_langStrings As Collection
+    Private m_langStrings As Dictionary(Of String, String)
 
     Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         On Error GoTo Error_Handler
@@ -526,5 +526,11 @@ Error_Handler:
 
         objTrialMode.Show()
 
+    End Sub
+
+    Private Sub WriteToLog(ByVal title As String, ByVal msg As String)
+        Dim logObject As New CLog()
+        logObject.SaveMessage("Tutis", title, msg)
+        logObject = Nothing
     End Sub
 End Class

@@ -77,7 +77,7 @@ HandleErrors:
 
         lineNumber = 6
         If Not m_insp Is Nothing Then
-            m_insp.Close(Outlook.OlInspectorClose.olDiscard)
+            CType(m_insp, Outlook._Inspector).Close(Outlook.OlInspectorClose.olDiscard)
             m_insp = Nothing
         End If
 
@@ -129,7 +129,7 @@ HandleErrors:
                 title = "GetEditorFormat"
                 thismethod = "Closing inspector"
                 WriteToLog(title, thismethod)
-                m_insp.Close(Outlook.OlInspectorClose.olDiscard)
+                CType(m_insp, Outlook._Inspector).Close(Outlook.OlInspectorClose.olDiscard)
                 System.Windows.Forms.Application.DoEvents()
             End If
         Else

@@ -17,6 +17,9 @@ Imports Redemption
     Const olFullItem As Integer = 1
     Const olMarkedForDownload As Short = 2
 
+    Private m_currentUserValid As Boolean
+    Private m_currentUserName As String
+
 
     ''' <summary>
     ''' Picks the Redemption safe wrapper class that matches the Outlook item type. Any type not

@@ -41,7 +41,7 @@ Partial Public Class frmChooseOutlookFolders4
     Dim m_keepGoing As Boolean
     Dim m_recordset As ADODB.Recordset
     Dim m_initializing As Boolean
-    Dim m_langStrings As Collection
+    Dim m_langStrings As Dictionary(Of String, String)
     Dim m_ensureVisibleCalled As Boolean
     Public WithEvents TreeView1 As System.Windows.Forms.TreeView
     Friend WithEvents C1DockingTabPage2 As C1.Win.C1Command.C1DockingTabPage

@@ -126,7 +126,7 @@ Public Class frmChooseOutlookFolders5
     ''' </summary>
     Private m_initializing As Boolean
 
-    Private m_langStrings As Collection
+    Private m_langStrings As Dictionary(Of String, String)
 
     Private m_ensureVisibleCalled As Boolean
 

@@ -1,5 +1,0 @@
-Namespace DraneLor
-Partial Class frmChooseOutlookFolders4
-
-End Class
-End Namespace
