@@ -10,7 +10,8 @@ Public Class TutisTests
     Private Shared Sub StartTutis()
         If m_form IsNot Nothing Then Exit Sub
         Dim client As New XDMessagingClient
-        Dim listener As IXDListener = client.Listeners.GetListenerForMode(XDTransportMode.Compatibility)
+        ' Made off the test's thread, whose context would not keep the replies in order.
+        Dim listener As IXDListener = Threading.Tasks.Task.Run(Function() client.Listeners.GetListenerForMode(XDTransportMode.Compatibility)).Result
         listener.RegisterChannel("OutlookCommand")
         AddHandler listener.MessageReceived, Sub(sender, e) m_replies.Add(e.DataGram.Message)
         m_engine = client.Broadcasters.GetBroadcasterForMode(XDTransportMode.Compatibility, False)
