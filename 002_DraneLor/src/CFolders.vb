@@ -70,9 +70,8 @@ ErrHandler:
     End Function
 
     ''' <summary>
-    ''' Always reads exactly slots 1 to 15. A slot with no elements still adds a CFolder whose
-    ''' fields are Nothing, so a successful parse adds 15 entries however many were saved. Slots
-    ''' above 15 are never read.
+    ''' Reads slots 1 to 15. Only a slot with a FolderName element adds a CFolder, so a parse adds
+    ''' as many entries as were saved, up to 15. Slots above 15 are never read.
     ''' </summary>
     Private Function ReadSettingsFromXML(ByVal theXMLString As String) As Boolean
         On Error GoTo ErrHandler
@@ -96,6 +95,7 @@ ErrHandler:
                     ' Only the first element with each tag is used. The name is decoded and the
                     ' ids are taken as stored.
                     anElement.Name = XMLDecode(anElementList.Item(0).InnerText)
+                    m_mruList.Add(anElement)
                     Call WriteToLog("ReadSettingsFromXML", "FolderName" & recentFolder & ": " & anElement.Name)
                 End If
             End If
@@ -121,7 +121,6 @@ ErrHandler:
             End If
             anElementList = Nothing
 
-            m_mruList.Add(anElement)
             anElement = Nothing
         Next recentFolder
         configDoc = Nothing
@@ -140,11 +139,11 @@ ErrHandler:
     End Function
 
     ''' <summary>
-    ''' Index is zero-based. An index above Count returns Nothing.
+    ''' Index is zero-based. An index at or above Count returns Nothing.
     ''' </summary>
     Public Function Item(ByVal index As Int32) As CFolder
         Item = Nothing
-        If m_mruList.Count < index Then
+        If m_mruList.Count <= index Then
         Else
             Item = m_mruList.Item(index)
         End If
@@ -185,8 +184,8 @@ ErrHandler:
 
     ''' <summary>
     ''' Numbering starts at 1 to match ReadSettingsFromXML. A Nothing entry is skipped but still
-    ''' uses its number, and Load turns that gap into an empty entry. Entries past the fifteenth are
-    ''' written but not read back.
+    ''' uses its number, and Load skips that gap. Entries past the fifteenth are written but not
+    ''' read back.
     ''' </summary>
     Public Function Save(Optional ByVal saveToPath As String = "") As Boolean
 

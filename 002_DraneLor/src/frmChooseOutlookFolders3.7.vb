@@ -59,8 +59,8 @@ ErrHandler:
     End Sub
 
     ''' <summary>
-    ''' Picks recent slot 1. The slot number is used as the index into the freshly loaded folder
-    ''' collection, so that collection's order has to match the order of the recent-folder boxes.
+    ''' Picks recent slot 1. Slot N reads Item(N - 1) of the freshly loaded folder collection, so
+    ''' that collection's order has to match the order of the recent-folder boxes.
     ''' </summary>
     Private Sub txtMRUFolder1_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtMRUFolder1.DoubleClick
 
@@ -71,7 +71,7 @@ ErrHandler:
         Dim Folders As New CFolders
 
         Folders.Load("")
-        tmpFolder = Folders.Item(1)
+        tmpFolder = Folders.Item(0)
 
         WriteToLog("Selecting folder " & tmpFolder.Name, MsgBoxStyle.OkOnly, m_section & ".frmChoosefolders3.Doubleclick")
         m_folderList.Add(tmpFolder.EntryId & ":" & tmpFolder.StoreId, tmpFolder)
@@ -106,7 +106,7 @@ ErrHandler:
         Dim Folders As New CFolders
 
         Folders.Load("")
-        tmpFolder = Folders.Item(2)
+        tmpFolder = Folders.Item(1)
         WriteToLog("Selecting folder " & tmpFolder.Name, MsgBoxStyle.OkOnly, m_section & ".frmChoosefolders3.Doubleclick")
         m_folderList.Add(tmpFolder.EntryId & ":" & tmpFolder.StoreId, tmpFolder)
         Folders = Nothing
@@ -130,7 +130,7 @@ ErrHandler:
         Dim Folders As New CFolders
 
         Folders.Load("")
-        tmpFolder = Folders.Item(3)
+        tmpFolder = Folders.Item(2)
         WriteToLog("Selecting folder " & tmpFolder.Name, MsgBoxStyle.OkOnly, m_section & ".frmChoosefolders3.Doubleclick")
         m_folderList.Add(tmpFolder.EntryId & ":" & tmpFolder.StoreId, tmpFolder)
         Folders = Nothing
@@ -154,7 +154,7 @@ ErrHandler:
         Dim Folders As New CFolders
 
         Folders.Load("")
-        tmpFolder = Folders.Item(4)
+        tmpFolder = Folders.Item(3)
         WriteToLog("Selecting folder " & tmpFolder.Name, MsgBoxStyle.OkOnly, m_section & ".frmChoosefolders3.Doubleclick")
         m_folderList.Add(tmpFolder.EntryId & ":" & tmpFolder.StoreId, tmpFolder)
         Folders = Nothing
@@ -178,7 +178,7 @@ ErrHandler:
         Dim Folders As New CFolders
 
         Folders.Load("")
-        tmpFolder = Folders.Item(5)
+        tmpFolder = Folders.Item(4)
         WriteToLog("Selecting folder " & tmpFolder.Name, MsgBoxStyle.OkOnly, m_section & ".frmChoosefolders3.Doubleclick")
         m_folderList.Add(tmpFolder.EntryId & ":" & tmpFolder.StoreId, tmpFolder)
         Folders = Nothing
@@ -202,7 +202,7 @@ ErrHandler:
         Dim Folders As New CFolders
 
         Folders.Load("")
-        tmpFolder = Folders.Item(6)
+        tmpFolder = Folders.Item(5)
         WriteToLog("Selecting folder " & tmpFolder.Name, MsgBoxStyle.OkOnly, m_section & ".frmChoosefolders3.Doubleclick")
         m_folderList.Add(tmpFolder.EntryId & ":" & tmpFolder.StoreId, tmpFolder)
         Folders = Nothing
@@ -226,7 +226,7 @@ ErrHandler:
         Dim Folders As New CFolders
 
         Folders.Load("")
-        tmpFolder = Folders.Item(7)
+        tmpFolder = Folders.Item(6)
         WriteToLog("Selecting folder " & tmpFolder.Name, MsgBoxStyle.OkOnly, m_section & ".frmChoosefolders3.Doubleclick")
         m_folderList.Add(tmpFolder.EntryId & ":" & tmpFolder.StoreId, tmpFolder)
         Folders = Nothing
@@ -250,7 +250,7 @@ ErrHandler:
         Dim Folders As New CFolders
 
         Folders.Load("")
-        tmpFolder = Folders.Item(8)
+        tmpFolder = Folders.Item(7)
         WriteToLog("Selecting folder " & tmpFolder.Name, MsgBoxStyle.OkOnly, m_section & ".frmChoosefolders3.Doubleclick")
         m_folderList.Add(tmpFolder.EntryId & ":" & tmpFolder.StoreId, tmpFolder)
         Folders = Nothing
@@ -274,7 +274,7 @@ ErrHandler:
         Dim Folders As New CFolders
 
         Folders.Load("")
-        tmpFolder = Folders.Item(9)
+        tmpFolder = Folders.Item(8)
         WriteToLog("Selecting folder " & tmpFolder.Name, MsgBoxStyle.OkOnly, m_section & ".frmChoosefolders3.Doubleclick")
         m_folderList.Add(tmpFolder.EntryId & ":" & tmpFolder.StoreId, tmpFolder)
         Folders = Nothing
@@ -298,7 +298,7 @@ ErrHandler:
         Dim Folders As New CFolders
 
         Folders.Load("")
-        tmpFolder = Folders.Item(10)
+        tmpFolder = Folders.Item(9)
         WriteToLog("Selecting folder " & tmpFolder.Name, MsgBoxStyle.OkOnly, m_section & ".frmChoosefolders3.Doubleclick")
         m_folderList.Add(tmpFolder.EntryId & ":" & tmpFolder.StoreId, tmpFolder)
         Folders = Nothing
@@ -322,7 +322,7 @@ ErrHandler:
         Dim Folders As New CFolders
 
         Folders.Load("")
-        tmpFolder = Folders.Item(11)
+        tmpFolder = Folders.Item(10)
         WriteToLog("Selecting folder " & tmpFolder.Name, MsgBoxStyle.OkOnly, m_section & ".frmChoosefolders3.Doubleclick")
         m_folderList.Add(tmpFolder.EntryId & ":" & tmpFolder.StoreId, tmpFolder)
         Folders = Nothing
@@ -346,7 +346,7 @@ ErrHandler:
         Dim Folders As New CFolders
 
         Folders.Load("")
-        tmpFolder = Folders.Item(12)
+        tmpFolder = Folders.Item(11)
         WriteToLog("Selecting folder " & tmpFolder.Name, MsgBoxStyle.OkOnly, m_section & ".frmChoosefolders3.Doubleclick")
         m_folderList.Add(tmpFolder.EntryId & ":" & tmpFolder.StoreId, tmpFolder)
         Folders = Nothing
@@ -370,7 +370,7 @@ ErrHandler:
         Dim Folders As New CFolders
 
         Folders.Load("")
-        tmpFolder = Folders.Item(13)
+        tmpFolder = Folders.Item(12)
         WriteToLog("Selecting folder " & tmpFolder.Name, MsgBoxStyle.OkOnly, m_section & ".frmChoosefolders3.Doubleclick")
         m_folderList.Add(tmpFolder.EntryId & ":" & tmpFolder.StoreId, tmpFolder)
         Folders = Nothing
@@ -394,7 +394,7 @@ ErrHandler:
         Dim Folders As New CFolders
 
         Folders.Load("")
-        tmpFolder = Folders.Item(14)
+        tmpFolder = Folders.Item(13)
         WriteToLog("Selecting folder " & tmpFolder.Name, MsgBoxStyle.OkOnly, m_section & ".frmChoosefolders3.Doubleclick")
         m_folderList.Add(tmpFolder.EntryId & ":" & tmpFolder.StoreId, tmpFolder)
         Folders = Nothing
@@ -418,7 +418,7 @@ ErrHandler:
         Dim Folders As New CFolders
 
         Folders.Load("")
-        tmpFolder = Folders.Item(15)
+        tmpFolder = Folders.Item(14)
         WriteToLog("Selecting folder " & tmpFolder.Name, MsgBoxStyle.OkOnly, m_section & ".frmChoosefolders3.Doubleclick")
         m_folderList.Add(tmpFolder.EntryId & ":" & tmpFolder.StoreId, tmpFolder)
         Folders = Nothing

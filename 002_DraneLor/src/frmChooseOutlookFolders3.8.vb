@@ -191,78 +191,78 @@ Partial Public Class frmChooseOutlookFolders3
         foldersMRU = New CFolders		'load the MRU with Folders
         ' If the load fails, every slot stays blank and no tooltips are set.
         If (foldersMRU.Load("")) Then
-            ' Items run from 1 to 15. A missing item gives Nothing and leaves its box blank.
-            folderMRU = foldersMRU.Item(1)
+            ' Box N shows Item(N - 1), the N-th newest. A missing item gives Nothing and leaves its box blank.
+            folderMRU = foldersMRU.Item(0)
             If (folderMRU IsNot Nothing) Then
                 Me.txtMRUFolder1.Text = folderMRU.Name
             End If
 
-            folderMRU = foldersMRU.Item(2)
+            folderMRU = foldersMRU.Item(1)
             If (folderMRU IsNot Nothing) Then
                 Me.txtMRUFolder2.Text = folderMRU.Name
             End If
 
-            folderMRU = foldersMRU.Item(3)
+            folderMRU = foldersMRU.Item(2)
             If (folderMRU IsNot Nothing) Then
                 Me.txtMRUFolder3.Text = folderMRU.Name
             End If
 
-            folderMRU = foldersMRU.Item(4)
+            folderMRU = foldersMRU.Item(3)
             If (folderMRU IsNot Nothing) Then
                 Me.txtMRUFolder4.Text = folderMRU.Name
             End If
 
-            folderMRU = foldersMRU.Item(5)
+            folderMRU = foldersMRU.Item(4)
             If (folderMRU IsNot Nothing) Then
                 Me.txtMRUFolder5.Text = folderMRU.Name
             End If
 
-            folderMRU = foldersMRU.Item(6)
+            folderMRU = foldersMRU.Item(5)
             If (folderMRU IsNot Nothing) Then
                 Me.txtMRUFolder6.Text = folderMRU.Name
             End If
 
-            folderMRU = foldersMRU.Item(7)
+            folderMRU = foldersMRU.Item(6)
             If (folderMRU IsNot Nothing) Then
                 Me.txtMRUFolder7.Text = folderMRU.Name
             End If
 
-            folderMRU = foldersMRU.Item(8)
+            folderMRU = foldersMRU.Item(7)
             If (folderMRU IsNot Nothing) Then
                 Me.txtMRUFolder8.Text = folderMRU.Name
             End If
 
-            folderMRU = foldersMRU.Item(9)
+            folderMRU = foldersMRU.Item(8)
             If (folderMRU IsNot Nothing) Then
                 Me.txtMRUFolder9.Text = folderMRU.Name
             End If
 
-            folderMRU = foldersMRU.Item(10)
+            folderMRU = foldersMRU.Item(9)
             If (folderMRU IsNot Nothing) Then
                 Me.txtMRUFolder10.Text = folderMRU.Name
             End If
 
-            folderMRU = foldersMRU.Item(11)
+            folderMRU = foldersMRU.Item(10)
             If (folderMRU IsNot Nothing) Then
                 Me.txtMRUFolder11.Text = folderMRU.Name
             End If
 
-            folderMRU = foldersMRU.Item(12)
+            folderMRU = foldersMRU.Item(11)
             If (folderMRU IsNot Nothing) Then
                 Me.txtMRUFolder12.Text = folderMRU.Name
             End If
 
-            folderMRU = foldersMRU.Item(13)
+            folderMRU = foldersMRU.Item(12)
             If (folderMRU IsNot Nothing) Then
                 Me.txtMRUFolder13.Text = folderMRU.Name
             End If
 
-            folderMRU = foldersMRU.Item(14)
+            folderMRU = foldersMRU.Item(13)
             If (folderMRU IsNot Nothing) Then
                 Me.txtMRUFolder14.Text = folderMRU.Name
             End If
 
-            folderMRU = foldersMRU.Item(15)
+            folderMRU = foldersMRU.Item(14)
             If (folderMRU IsNot Nothing) Then
                 Me.txtMRUFolder15.Text = folderMRU.Name
             End If
