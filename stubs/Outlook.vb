@@ -461,6 +461,10 @@ Namespace Microsoft.Office.Interop.Outlook
 
     Public Class AppointmentItem
         Inherits OutlookItem
+        Public Property Start As Date
+        Public Property [End] As Date
+        Public Property Location As String = ""
+        Public Property AllDayEvent As Boolean
         Public Overrides ReadOnly Property [Class] As OlObjectClass
             Get
                 Return OlObjectClass.olAppointment

@@ -139,8 +139,8 @@ Option Explicit On
 	End Function
 	
 	''' <summary>
-	''' Returns the position of the CR or LF that ends the current line, or Len(txt) when the text
-	''' ends first.
+	''' Returns the position of the CR or LF that ends the current line, or the position past the
+	''' text when the text ends first.
 	''' </summary>
 	Function AdvanceToEndOfLine(ByRef txt As String, ByRef posDate As Integer) As Integer
 		
@@ -162,6 +162,7 @@ Option Explicit On
 			CurChar = Mid(txt, I, 1)
 			If I >= Len(txt) Then more = False
 		Loop 
+		If (CurChar <> vbCr) And (CurChar <> vbLf) Then I = I + 1
 		
 		AdvanceToEndOfLine = I
 		
@@ -365,7 +366,7 @@ haveError:
 		' lines.
 		messageLen = InStr(message, vbCrLf)
 		If messageLen = 0 Then
-			messageLen = Len(message)
+			messageLen = Len(message) + 1
 		End If
 		message = Mid(message, 1, messageLen - 1)
 		' startingPosDate is passed ByRef, so this also resets the caller's variable to 1.
