@@ -76,7 +76,7 @@ ErrHandler:
         Dim idx As Int32
 
         logFileName = "ElnetoSoftwareLog.txt"
-        pathname = GetSetting(GetAppTitle(), m_section, "LogFilePathName", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\" & logFileName)
+        pathname = GetSetting(GetAppTitle(), m_section, "LogFilePathName", GetAppDataFolder() & logFileName)
 
         Dim fName As String = pathname
         Dim fInfo As New System.IO.FileInfo(fName)
@@ -95,11 +95,12 @@ ErrHandler:
             ' Keeps about the last 512000 characters. For a 3000000-character log, the search for
             ' a line break starts at 2488000.
             idx = CInt(listLength - smallerLength)
-            idx = allprices.IndexOf(vbCrLf, idx)
+            ' A line ends in LF or CRLF, so the next LF ends the line either way.
+            idx = allprices.IndexOf(vbLf, idx)
             ' The cut moves forward to the start of the next line, so no partial line remains. If
             ' no line break follows, the file is left unchanged.
             If idx > 0 Then
-                idx = idx + Len(vbCrLf)
+                idx = idx + Len(vbLf)
                 allprices = allprices.Substring(idx, CInt(listLength - idx))
                 Dim outfile As New System.IO.StreamWriter(pathname)
                 outfile.Write(allprices)
