@@ -21,6 +21,7 @@ Public Class CCategories
         End Get
         Set(ByVal Value As String)
             m_list = Value
+            ProcessKeywords()
         End Set
     End Property
 

@@ -85,7 +85,7 @@ Imports System.Runtime.InteropServices
             startAt = 2
         End If
         endAt = txtLen
-        subText = Mid(text, txtLen, 2)
+        subText = Right(text, 2)
         If subText = vbCrLf Then
             endAt = endAt - 2
         End If

@@ -220,7 +220,8 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
 
     Private Shared Function NormalizeNearlyNormalPath(ByRef newDir As String, Optional ByRef replacementChar As String = "-") As String
         On Error Resume Next
-        Dim strInvalidChars As String = "/*?<>|"""
+        ' The machine's own path separator is kept.
+        Dim strInvalidChars As String = Replace("/*?<>|""", Path.DirectorySeparatorChar, "")
         Dim i As Integer
         Dim sNew As String = newDir
 
@@ -452,7 +453,7 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
         If (file_bytes(0) = &HEF And file_bytes(1) = &HBB And file_bytes(2) = &HBF) Then
             unicode = System.Text.Encoding.UTF8
         ElseIf (file_bytes(0) = &HFE And file_bytes(1) = &HFF) Then
-            unicode = System.Text.Encoding.Unicode
+            unicode = System.Text.Encoding.BigEndianUnicode
         ElseIf (file_bytes(0) = 0 And file_bytes(1) = 0 And file_bytes(2) = &HFE And file_bytes(3) = &HFF) Then
             unicode = System.Text.Encoding.UTF32
         ElseIf (file_bytes(0) = &H2B And file_bytes(1) = &H2F And file_bytes(2) = &H76) Then
