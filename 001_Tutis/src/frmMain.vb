@@ -56,7 +56,8 @@ Public Class frmMain
 
         Me.m_broadcast.SendToChannel("OutlookCommand", (m_commandReady.ToString & Me.Handle.ToString))
 
-        Me.Visible = False
+        ' Hidden once Show has finished: a form hidden inside its own Load event is shown all the same.
+        Me.BeginInvoke(New MethodInvoker(AddressOf Me.Hide))
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
         Exit Sub
 Error_Handler:
@@ -300,10 +301,10 @@ Error_Handler:
         line = 20
         WriteToLog("CheckDuplicateEliminators", "Looking for " & My.Application.Info.DirectoryPath & "\*.lic")
         WriteToLog("CheckDuplicateEliminators", "Found " & CStr(fileList.FileCount()) & " candidates")
-        For i As Integer = 1 To fileList.FileCount()
+        For i As Integer = 0 To fileList.FileCount() - 1
             WriteToLog("CheckDuplicateEliminators", "Checking " & fileList.FileName(i))
             line = 22
-            variantFileName = fileList.FileName(i).Substring(Len(fileList.FileName(i)) - 4)
+            variantFileName = fileList.FileName(i).Substring(0, Len(fileList.FileName(i)) - 4)
             line = 24
             contents = ReadContents(My.Application.Info.DirectoryPath & "\" & fileList.FileName(i))
             line = 26
