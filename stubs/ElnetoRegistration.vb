@@ -29,6 +29,8 @@ Namespace ElnetoRegistration
                 SaveSetting("ElnetoSoftware", m_section, "TrialStartDate", started)
             End If
             Dim used As Integer = CInt((Today - DateTime.ParseExact(started, "yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)).TotalDays)
+            ' A start date after today counts as run out.
+            If used < 0 Then Return 0
             Return Math.Max(0, TrialDays - used)
         End Function
     End Class

@@ -209,27 +209,13 @@ Public Class TutisTests
 
     <Fact>
     Public Sub ExitCommandEndsTheProgram()
-        Listen()
-        Dim start As New ProcessStartInfo("mono", """" & IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Tutis.exe") & """") With {.UseShellExecute = False}
-        start.EnvironmentVariables("MONO_IOMAP") = "all"
-        ' This process's own frmMain must not hear the exit: its mailboxes are put aside meanwhile.
-        Dim channel As String = IO.Path.Combine(IO.Path.GetTempPath(), "XDMessaging", "TutisCommand")
-        Dim aside As String = IO.Path.Combine(IO.Path.GetTempPath(), "aside")
-        IO.Directory.CreateDirectory(aside)
-        Dim tutis As Process = Process.Start(start)
-        Try
-            Assert.Equal("7", NextReply())
-            Assert.StartsWith("0", NextReply())
-            For Each mailbox As String In IO.Directory.GetDirectories(channel, Process.GetCurrentProcess().Id & "-*")
-                IO.Directory.Move(mailbox, IO.Path.Combine(aside, IO.Path.GetFileName(mailbox)))
-            Next
-            m_engine.SendToChannel("TutisCommand", "5")
-            Assert.True(tutis.WaitForExit(20000))
-        Finally
-            If Not tutis.HasExited Then tutis.Kill()
-            For Each mailbox As String In IO.Directory.GetDirectories(aside)
-                IO.Directory.Move(mailbox, IO.Path.Combine(channel, IO.Path.GetFileName(mailbox)))
-            Next
-        End Try
+        ' Tutis and the Engine run on their own channels folder, away from this process's frmMain.
+        Dim here As String = AppDomain.CurrentDomain.BaseDirectory
+        Dim start As New ProcessStartInfo("mono", """" & IO.Path.Combine(here, "Engine.exe") & """ --start """ & IO.Path.Combine(here, "Tutis.exe") & """ 5") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        start.EnvironmentVariables("TMPDIR") = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "exit")).FullName
+        Dim engine As Process = Process.Start(start)
+        Dim output As String = engine.StandardOutput.ReadToEnd()
+        Assert.True(engine.WaitForExit(30000))
+        Assert.Contains("Tutis ended, exit code 0", output)
     End Sub
 End Class
