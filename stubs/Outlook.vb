@@ -85,9 +85,12 @@ Namespace Microsoft.Office.Interop.Outlook
     Public Class Application
         Private m_nameSpace As [NameSpace]
         Friend m_activeInspector As Inspector
+        ' The Outlook last started: the session Redemption's Safe objects log on to.
+        Friend Shared m_running As Application
 
         Public Sub New()
             m_nameSpace = New [NameSpace](Me)
+            m_running = Me
         End Sub
 
         Public ReadOnly Property Version As String
@@ -112,6 +115,12 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Property Offline As Boolean
         Public Property ExchangeConnectionMode As OlExchangeConnectionMode = OlExchangeConnectionMode.olNoExchange
         Public Property CurrentUser As New Recipient("Outlook User", "user@example.com")
+        ' The session's own MAPI properties, read by MAPIUtils.HrGetOneProp through MAPIOBJECT.
+        Friend m_properties As New Dictionary(Of Integer, Object)
+
+        Public Sub SetProperty(ByVal propTag As Integer, ByVal value As Object)
+            m_properties(propTag) = value
+        End Sub
 
         ' The MAPI session behind the namespace: the stand-in's own data, which Redemption shares.
         Public ReadOnly Property MAPIOBJECT As Object
@@ -389,11 +398,12 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Property Subject As String = ""
         Public Property Body As String = ""
         Public Property BodyFormat As OlBodyFormat = OlBodyFormat.olFormatUnspecified
-        Public Property Sender As Object
+        Public Property Sender As AddressEntry
         Public Property SenderEmailAddress As String = ""
+        ' olFullItem (1), or olHeaderOnly (0) for a header that came without its item.
         Public Property DownloadState As Integer = 1
-        Public Property MarkForDownload As Integer
         Public Property Saved As Boolean
+        Private m_markForDownload As Integer
         Public ReadOnly Property Attachments As New Attachments
 
         Public MustOverride ReadOnly Property [Class] As OlObjectClass
@@ -427,8 +437,33 @@ Namespace Microsoft.Office.Interop.Outlook
             Return m_inspector
         End Function
 
+        ' Marking a header for download (olMarkedForDownload, 2) fetches the item unless Outlook is offline.
+        Public Property MarkForDownload As Integer
+            Get
+                Return m_markForDownload
+            End Get
+            Set(ByVal value As Integer)
+                m_markForDownload = value
+                If value = 2 AndAlso Not m_application.GetNamespace("MAPI").Offline Then DownloadState = 1
+            End Set
+        End Property
+
+        ' A MAPI property: the subject's prefix ("RE: ") and the rest (PR_SUBJECT_PREFIX,
+        ' PR_NORMALIZED_SUBJECT) come from Subject, the others from what was set or saved.
+        Friend Function TryGetProperty(ByVal propTag As Integer, ByRef value As Object) As Boolean
+            Dim parts As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(Subject, "^([^\s:]{1,3}: )?(.*)$", System.Text.RegularExpressions.RegexOptions.Singleline)
+            Select Case propTag
+                Case &H3D001E : value = parts.Groups(1).Value
+                Case &HE1D001E : value = parts.Groups(2).Value
+                Case Else : Return m_properties.TryGetValue(propTag, value)
+            End Select
+            Return True
+        End Function
+
+        ' Saving records the session's current user as the last modifier (PR_LAST_MODIFIER_NAME).
         Public Sub Save()
             Saved = True
+            m_properties(&H3FFA001E) = m_application.GetNamespace("MAPI").CurrentUser.Name
         End Sub
     End Class
 
@@ -517,15 +552,21 @@ Namespace Microsoft.Office.Interop.Outlook
         Friend m_item As OutlookItem
         Friend m_document As Microsoft.Office.Interop.Word.Document
 
-        ' The editor follows the item's body format; an unspecified format opens in Word.
+        ' The editor follows the item's body format; an unspecified format takes the one chosen in
+        ' Outlook's mail options (EditorPreference, bits 16-17), else HTML.
         Public ReadOnly Property EditorType As OlEditorType
             Get
-                Select Case m_item.BodyFormat
+                Dim format As OlBodyFormat = m_item.BodyFormat
+                If format = OlBodyFormat.olFormatUnspecified Then
+                    Dim key As String = "HKEY_CURRENT_USER\Software\Microsoft\Office\" & Left(m_item.m_application.Version, 2) & ".0\Outlook\Options\Mail"
+                    format = CType((CInt(Microsoft.Win32.Registry.GetValue(key, "EditorPreference", 0)) >> 16) And 3, OlBodyFormat)
+                End If
+                Select Case format
                     Case OlBodyFormat.olFormatPlain : Return OlEditorType.olEditorText
                     Case OlBodyFormat.olFormatHTML : Return OlEditorType.olEditorHTML
                     Case OlBodyFormat.olFormatRichText : Return OlEditorType.olEditorRTF
                 End Select
-                Return OlEditorType.olEditorWord
+                Return OlEditorType.olEditorHTML
             End Get
         End Property
 
@@ -610,13 +651,43 @@ Namespace Microsoft.Office.Interop.Outlook
     End Class
 
     Public Class Recipient
-        Public Property Name As String
-        Public Property Address As String
+        Public ReadOnly Property AddressEntry As AddressEntry
         Public Property Type As Integer = 1
 
-        Public Sub New(ByVal name As String, ByVal address As String)
+        Public Sub New(ByVal name As String, ByVal address As String, Optional ByVal addressType As String = "SMTP")
+            AddressEntry = New AddressEntry(name, address, addressType)
+        End Sub
+
+        Public ReadOnly Property Name As String
+            Get
+                Return AddressEntry.Name
+            End Get
+        End Property
+
+        Public ReadOnly Property Address As String
+            Get
+                Return AddressEntry.Address
+            End Get
+        End Property
+    End Class
+
+    ' An address book entry: type SMTP for an Internet address, EX for an Exchange user, whose
+    ' SMTP address is its MAPI property PR_SMTP_ADDRESS (0x39FE001E).
+    Public Class AddressEntry
+        Friend m_properties As New Dictionary(Of Integer, Object)
+
+        Public Property Name As String
+        Public Property Address As String
+        Public Property Type As String
+
+        Public Sub New(ByVal name As String, ByVal address As String, Optional ByVal addressType As String = "SMTP")
             Me.Name = name
             Me.Address = address
+            Type = addressType
+        End Sub
+
+        Public Sub SetProperty(ByVal propTag As Integer, ByVal value As Object)
+            m_properties(propTag) = value
         End Sub
     End Class
 

@@ -102,7 +102,8 @@ Namespace Redemption
 
         Public Function GetRDOObjectFromOutlookObject(ByVal outlookObject As Object) As Object
             If TypeOf outlookObject Is Outlook.MAPIFolder Then Return Wrap(CType(outlookObject, Outlook.Folder))
-            Return New RDOMail(CType(outlookObject, Outlook.OutlookItem))
+            ' An item (or a Safe item over one) is reached through its MAPIOBJECT.
+            Return New RDOMail(CType(outlookObject.MAPIOBJECT, Outlook.OutlookItem))
         End Function
 
         Friend ReadOnly Property [NameSpace] As Outlook._NameSpace
@@ -499,7 +500,7 @@ Namespace Redemption
             m_attachment = attachment
         End Sub
 
-        ' An OLE object's file name is its display name with the object's extension.
+        ' The name of the file attached; for an OLE object, of the file it was made from.
         Public ReadOnly Property FileName As String
             Get
                 Return m_attachment.FileName
@@ -519,29 +520,146 @@ Namespace Redemption
         End Property
     End Class
 
-    Public Class AddressEntry
-        Private m_properties As New Dictionary(Of Integer, Object)
+    ' One MAPI property of an item (its MAPIOBJECT) or of the session (NameSpace.MAPIOBJECT).
+    <System.Runtime.InteropServices.ProgId("SSOutlook.SSMAPIUtils")>
+    Public Class MAPIUtils
+        ' MAPI_E_NOT_FOUND when the object has no such property.
+        Public Function HrGetOneProp(ByVal MAPIProp As Object, ByVal PropTag As Integer) As Object
+            Dim value As Object = Nothing
+            Dim item As Outlook.OutlookItem = TryCast(MAPIProp, Outlook.OutlookItem)
+            If item IsNot Nothing Then
+                If item.TryGetProperty(PropTag, value) Then Return value
+            ElseIf CType(MAPIProp, Outlook._NameSpace).m_properties.TryGetValue(PropTag, value) Then
+                Return value
+            End If
+            Throw NotFound(PropTag)
+        End Function
 
-        Public Sub SetProperty(ByVal propTag As Integer, ByVal value As Object)
-            m_properties(propTag) = value
+        Friend Shared Function NotFound(ByVal propTag As Integer) As Exception
+            Return New System.Runtime.InteropServices.COMException("MAPI_E_NOT_FOUND: no property 0x" & Hex(propTag), &H8004010F)
+        End Function
+    End Class
+
+    ' A view of an Outlook address entry; an Exchange (EX) entry's SMTP address is its PR_SMTP_ADDRESS.
+    Public Class AddressEntry
+        Private m_entry As Outlook.AddressEntry
+
+        Friend Sub New(ByVal entry As Outlook.AddressEntry)
+            m_entry = entry
         End Sub
 
+        Public ReadOnly Property Name As String
+            Get
+                Return m_entry.Name
+            End Get
+        End Property
+
+        Public ReadOnly Property Type As String
+            Get
+                Return m_entry.Type
+            End Get
+        End Property
+
+        Public ReadOnly Property Address As String
+            Get
+                Return m_entry.Address
+            End Get
+        End Property
+
+        Public ReadOnly Property SMTPAddress As String
+            Get
+                If m_entry.Type <> "EX" Then Return m_entry.Address
+                If Not m_entry.m_properties.ContainsKey(&H39FE001E) Then Return ""
+                Return CStr(Item(&H39FE001E))
+            End Get
+        End Property
+
+        ' A MAPI property of the entry; MAPI_E_NOT_FOUND when it has none.
         Default Public ReadOnly Property Item(ByVal propTag As Integer) As Object
             Get
-                Return m_properties(propTag)
+                If Not m_entry.m_properties.ContainsKey(propTag) Then Throw MAPIUtils.NotFound(propTag)
+                Return m_entry.m_properties(propTag)
             End Get
         End Property
     End Class
 
+    ' The current user of the running Outlook's session; empty when no Outlook runs.
     <System.Runtime.InteropServices.ProgId("SSOutlook.SSSafeCurrentUser")>
     Public Class SafeCurrentUser
         Inherits AddressEntry
 
-        Public Property Name As String = ""
-        Public Property Type As String = ""
-        Public Property Address As String = ""
+        Public Sub New()
+            MyBase.New(If(Outlook.Application.m_running Is Nothing, New Outlook.AddressEntry("", "", ""), Outlook.Application.m_running.GetNamespace("MAPI").CurrentUser.AddressEntry))
+        End Sub
 
+        ' Nothing to release: the entry is a view of Outlook's own data.
         Public Sub Cleanup()
         End Sub
     End Class
+
+    ' What the Safe item kinds share: made empty (SafeCreateObject), they read the Outlook item
+    ' the caller gives them in Item, its sender as an address entry with its SMTP address.
+    Public MustInherit Class SafeItem
+        Private m_item As Outlook.OutlookItem
+
+        Public Property Item As Object
+            Get
+                Return m_item
+            End Get
+            Set(ByVal value As Object)
+                m_item = CType(value, Outlook.OutlookItem)
+            End Set
+        End Property
+
+        Public ReadOnly Property Sender As AddressEntry
+            Get
+                If m_item.Sender Is Nothing Then Return Nothing
+                Return New AddressEntry(m_item.Sender)
+            End Get
+        End Property
+
+        ' What the Outlook item answers itself.
+        Public ReadOnly Property SenderEmailAddress As String
+            Get
+                Return m_item.SenderEmailAddress
+            End Get
+        End Property
+
+        Public ReadOnly Property [Class] As Outlook.OlObjectClass
+            Get
+                Return m_item.Class
+            End Get
+        End Property
+
+        Public ReadOnly Property BodyFormat As Outlook.OlBodyFormat
+            Get
+                Return m_item.BodyFormat
+            End Get
+        End Property
+
+        Public ReadOnly Property Application As Outlook.Application
+            Get
+                Return m_item.Application
+            End Get
+        End Property
+
+        Public ReadOnly Property MAPIOBJECT As Object
+            Get
+                Return m_item.MAPIOBJECT
+            End Get
+        End Property
+
+        Public Function GetInspector() As Outlook.Inspector
+            Return m_item.GetInspector()
+        End Function
+    End Class
+
+    <System.Runtime.InteropServices.ProgId("SSOutlook.SSSafeMailItem")> Public Class SafeMailItem : Inherits SafeItem : End Class
+    <System.Runtime.InteropServices.ProgId("SSOutlook.SSSafePostItem")> Public Class SafePostItem : Inherits SafeItem : End Class
+    <System.Runtime.InteropServices.ProgId("SSOutlook.SSSafeMeetingItem")> Public Class SafeMeetingItem : Inherits SafeItem : End Class
+    <System.Runtime.InteropServices.ProgId("SSOutlook.SSSafeAppointmentItem")> Public Class SafeAppointmentItem : Inherits SafeItem : End Class
+    <System.Runtime.InteropServices.ProgId("SSOutlook.SSSafeContactItem")> Public Class SafeContactItem : Inherits SafeItem : End Class
+    <System.Runtime.InteropServices.ProgId("SSOutlook.SSSafeDistList")> Public Class SafeDistList : Inherits SafeItem : End Class
+    <System.Runtime.InteropServices.ProgId("SSOutlook.SSSafeJournalItem")> Public Class SafeJournalItem : Inherits SafeItem : End Class
+    <System.Runtime.InteropServices.ProgId("SSOutlook.SSSafeTaskItem")> Public Class SafeTaskItem : Inherits SafeItem : End Class
 End Namespace

@@ -12,12 +12,13 @@ Namespace Microsoft.Office.Interop.Word
             m_application = New Application(Me)
         End Sub
 
+        ' Word ends a paragraph in a carriage return where the item's body ends a line in CR LF.
         Friend Property Text As String
             Get
-                Return m_item.Body
+                Return m_item.Body.Replace(vbCrLf, vbCr)
             End Get
             Set(ByVal value As String)
-                m_item.Body = value
+                m_item.Body = value.Replace(vbCrLf, vbCr).Replace(vbCr, vbCrLf)
             End Set
         End Property
 

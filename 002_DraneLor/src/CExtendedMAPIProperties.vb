@@ -174,7 +174,8 @@ ErrHandler:
 
         pUtils = CreateObject("SSOutlook.SSMAPIUtils")
 
-        propertyTag = 273023006
+        'PR_TRANSPORT_MESSAGE_HEADERS (PT_TSTRING)
+        propertyTag = 8192030
         pItem = olItem.MAPIObject
         GetTransportMessageHeaders = pUtils.HrGetOneProp(pItem, propertyTag)
 
@@ -259,7 +260,8 @@ ErrHandler:
         Dim pUtils As Object
 
         pUtils = CreateObject("SSOutlook.SSMAPIUtils")
-        propertyTag = 236781598
+        'PR_PROVIDER_DISPLAY (PT_TSTRING)
+        propertyTag = 805699614
         pItem = olNamespace.MAPIOBJECT
         GetProviderDisplay = pUtils.HrGetOneProp(pItem, propertyTag)
 
@@ -419,8 +421,8 @@ ErrHandler:
         openSts = CInt(ySReg.OpenKey(rootLocation, Microsoft.Win32.RegistryHive.CurrentUser, Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree))
         lastLineNumber = 12
 
-        ' OpenKey status 0 is treated as success. Any other status leaves the "NONE" result.
-        If openSts = 0 Then
+        ' OpenKey answers True (-1) when the key opens. Otherwise the result stays "NONE".
+        If openSts <> 0 Then
             lastLineNumber = 14
             mailFormat = ySReg.GetLong("EditorPreference", 0)
             lastLineNumber = 16

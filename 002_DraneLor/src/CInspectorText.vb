@@ -170,7 +170,7 @@ ErrHandler:
             aParagraph = wdDoc.Paragraphs(paraIdx).Range
             msgText = aParagraph.Text
             If msgText.StartsWith("From:") Or msgText.StartsWith("-----Original Message") Then
-                If paraIdx >= 2 Then
+                If paraIdx > 2 Then
                     'Insert the text two paragraphs before the header
                     aParaIdx = paraIdx - 2
                     aParagraph = wdDoc.Paragraphs(aParaIdx).Range()
