@@ -200,6 +200,7 @@ Public Class TutisTests
             Assert.Empty(Send("X"))
         Finally
             SaveSetting(App, App, "LogFileWanted", "0")
+            DeleteSetting(App, App, "LogFilePathName")
         End Try
         Assert.Empty(Ui.Boxes)
         Assert.Contains(vbTab & "Tutis" & vbTab & "MessageReceived" & vbTab & "Unknown command", IO.File.ReadAllText(log))
