@@ -578,7 +578,7 @@ ErrHandler:
         chooseFolders.Application = olApp
         chooseFolders.SingleFolderOnly = (Not allowMultiFolder)
         chooseFolders.folderList = ioFoldersCollection
-        chooseFolders.MainLabel = theLastFolderChosen
+        chooseFolders.MainLabel = inTitle
 
         If theLastFolderChosen <> "" Then
             chooseFolders.LastFolderChosen = theLastFolderChosen

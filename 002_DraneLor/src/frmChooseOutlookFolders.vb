@@ -146,19 +146,15 @@ Public Class frmChooseOutlookFolders
             m_folderList = Nothing
             m_folderList = New Dictionary(Of String, CFolder)
 
-            ' From here m_folderList is the caller's own dictionary, not a copy. Check and uncheck
-            ' changes in the tree go into it until PrepareFolderlist or cmdClear put a new
-            ' dictionary in its place.
-            m_folderList = Value
-
+            ' m_folderList is a copy, so check and uncheck changes in the tree leave the caller's
+            ' dictionary alone.
             'Replace the EntryId property of each item in the list with the long term entry id from Outlook
-            For Each kvp As KeyValuePair(Of String, CFolder) In m_folderList
+            For Each kvp As KeyValuePair(Of String, CFolder) In Value
                 myKey = kvp.Key
                 myFolder = kvp.Value
                 AddToFolderList(myFolder.Name, myFolder.EntryId, myFolder.StoreId)
             Next
-            ' Clearing the parameter affects only this setter; m_folderList still holds the
-            ' dictionary.
+            ' Clearing the parameter affects only this setter.
             Value = Nothing
         End Set
     End Property
@@ -755,8 +751,8 @@ ErrorHandler:
         m_deleted = False
         m_pickedMRU = False
         m_errorOccurred = False
-        ' The tree path keeps True even after Cancel or an error; only the native picker can
-        ' return False. Results travel through FoldersChosen.
+        ' The tree path returns False when the dialog is cancelled; an error keeps True. Results
+        ' also travel through FoldersChosen.
         ShowIt = True
 
         i = 4
@@ -985,9 +981,9 @@ ErrorHandler:
         Timer1.Interval = 100
         Timer1.Start()
 
-        ' Returns when OK or Cancel hides the form. Results travel through FoldersChosen, not this
-        ' return value.
+        ' Returns when OK or Cancel hides the form; only OK counts as a choice.
         dr = ShowDialog()
+        ShowIt = (dr = System.Windows.Forms.DialogResult.OK)
 
         Exit Function
 ' Any error here saves UseNativeOutlookPickFolders as 1, so later calls use the native picker.
@@ -2126,8 +2122,7 @@ ErrorHandler:
         ' GetFolderNames.
         imageDir = "OL2003"
 
-        ImageLoc = My.Application.Info.DirectoryPath & _
-            "\images\Toolbars\" & imageDir
+        ImageLoc = IO.Path.Combine(My.Application.Info.DirectoryPath, "images", "Toolbars", imageDir)
 
         ' Initialize imagelist
         ImageList1.Images.Add("MailItems", System.Drawing.Image.FromFile(ImageLoc & "-Inbox.png"))

@@ -893,7 +893,7 @@ L0:
         ImageList1.ImageSize = New System.Drawing.Size(19, 20)
         Dim toolbarsFolder As String
         Dim olVersionString As String = "OL2003"
-        toolbarsFolder = My.Application.Info.DirectoryPath & "\images\Toolbars\" & olVersionString
+        toolbarsFolder = IO.Path.Combine(My.Application.Info.DirectoryPath, "images", "Toolbars", olVersionString)
 
         'just so we have them in the list
         ImageList1.Images.Add("MailItems", Image.FromFile(toolbarsFolder & "-Inbox.bmp"))

@@ -585,7 +585,7 @@ ErrHandler:
         ImageList1.ImageSize = New Size(18, ImageList1.ImageSize.Height)
         ImageList1.ImageSize = New Size(ImageList1.ImageSize.Width, 18)
         olVersion = "OL2003"
-        imageBasePath = My.Application.Info.DirectoryPath & "\images\Toolbars\" & olVersion
+        imageBasePath = IO.Path.Combine(My.Application.Info.DirectoryPath, "images", "Toolbars", olVersion)
         ' The keys added here are the names returned by GetFolderImage and
         ' GetContainerFolderImage. Image.FromFile throws if a file is missing, and this method has
         ' no error handler.

@@ -637,7 +637,7 @@ ErrorHandler:
         ' "PersonalFolders" and "TopLevelFolders". "MailItems" and "Inbox" use the same bitmap. A
         ' missing file makes Image.FromFile throw, and with no handler here the exception goes to
         ' the caller.
-        Dim myPath As String = My.Application.Info.DirectoryPath & "\images\Toolbars\" & sVersion
+        Dim myPath As String = IO.Path.Combine(My.Application.Info.DirectoryPath, "images", "Toolbars", sVersion)
         ImageList1.Images.Add("MailItems", System.Drawing.Image.FromFile(myPath & "-Inbox.bmp"))
         ImageList1.Images.Add("PostItems", System.Drawing.Image.FromFile(myPath & "-Subfolders.bmp"))
         ImageList1.Images.Add("CalendarItems", System.Drawing.Image.FromFile(myPath & "-Calendar.bmp"))

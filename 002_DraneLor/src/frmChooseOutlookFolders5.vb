@@ -2445,7 +2445,7 @@ PROC_ERR:
         ImageList1.ImageSize = New Drawing.Size(ImageList1.ImageSize.Width, 18)
 
         Dim olRelease = "OL2003"
-        Dim bitmapDir As String = My.Application.Info.DirectoryPath & "\images\Toolbars\" & olRelease
+        Dim bitmapDir As String = IO.Path.Combine(My.Application.Info.DirectoryPath, "images", "Toolbars", olRelease)
 
         ImageList1.Images.Add("MailItems", Image.FromFile(bitmapDir & "-Inbox.bmp"))
         ImageList1.Images.Add("PostItems", Image.FromFile(bitmapDir & "-Subfolders.bmp"))

@@ -1912,7 +1912,7 @@ ErrHandler:
     Private Sub LoadImageList()
         ImageList1.ImageSize = New System.Drawing.Size(18, ImageList1.ImageSize.Height)
         ImageList1.ImageSize = New System.Drawing.Size(ImageList1.ImageSize.Width, 18)
-        Dim pth As String = My.Application.Info.DirectoryPath & "\images\Toolbars\" & "OL2003"
+        Dim pth As String = IO.Path.Combine(My.Application.Info.DirectoryPath, "images", "Toolbars", "OL2003")
         ImageList1.Images.Add("MailItems", System.Drawing.Image.FromFile(pth & "-Inbox.png"))
         ImageList1.Images.Add("PostItems", System.Drawing.Image.FromFile(pth & "-Subfolders.png"))
         ImageList1.Images.Add("CalendarItems", System.Drawing.Image.FromFile(pth & "-Calendar.png"))

@@ -21,6 +21,6 @@ Public Class frmNewOutlookFolder
     End Property
 
     Private Sub frmNewOutlookFolder_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        lblMain.Text = FolderTypeName & " in " & FolderParentName & ":"
+        lblMain.Text = "Name of the new " & FolderTypeName & " in """ & FolderParentName & """:"
     End Sub
 End Class

@@ -1,0 +1,220 @@
+Imports System.Reflection
+Imports Outlook = Microsoft.Office.Interop.Outlook
+Imports DraneLor
+
+' The folder dialogs opened over stand-in stores and driven while they are shown. The default store
+' "Personal Folders" has Projects with Alpha (and Alpha\Old) and Beta; a second store "Archive" has 2019.
+Public Class FolderDialogTests
+    Private m_app As New Outlook.Application
+    Private m_ns As Outlook.NameSpace = m_app.GetNamespace("MAPI")
+    Private m_projects As Outlook.MAPIFolder
+
+    Public Sub New()
+        m_ns.AddStore("C:\data\Archive.pst")
+        m_projects = m_ns.Folders.Item(1).Folders.Add("Projects")
+        m_projects.Folders.Add("Alpha").Folders.Add("Old")
+        m_projects.Folders.Add("Beta")
+        m_ns.Folders.Item(2).Folders.Add("2019")
+        SaveSetting(GetAppTitle(), m_section, "UseNativeOutlookPickFolders", "0")
+    End Sub
+
+    ' The Outlook folder at a path below the stores, e.g. "Personal Folders\Projects\Beta".
+    Private Function Folder(ByVal path As String) As Outlook.MAPIFolder
+        Dim parts() As String = path.Split("\"c)
+        Dim f As Outlook.MAPIFolder = m_ns.Folders.Item(If(parts(0) = "Archive", 2, 1))
+        For i As Integer = 1 To parts.Length - 1
+            f = f.Folders.Item(parts(i))
+        Next
+        Return f
+    End Function
+
+    Private Function Key(ByVal path As String) As String
+        Return Folder(path).EntryID & ":" & Folder(path).StoreID
+    End Function
+
+    Private Function Entry(ByVal path As String) As CFolder
+        Return New CFolder With {.Name = Folder(path).Name, .EntryId = Folder(path).EntryID, .StoreId = Folder(path).StoreID}
+    End Function
+
+    ' The loaded tree node at a full path, or Nothing.
+    Private Shared Function Node(ByVal tree As TreeView, ByVal path As String, Optional ByVal nodes As TreeNodeCollection = Nothing) As TreeNode
+        For Each n As TreeNode In If(nodes, tree.Nodes)
+            If n.FullPath = path Then Return n
+            Dim found As TreeNode = Node(tree, path, n.Nodes)
+            If found IsNot Nothing Then Return found
+        Next
+        Return Nothing
+    End Function
+
+    ' The shown dialog, once its start-up timer has run: checks and selections count from then on.
+    Private Shared Function Ready(ByRef f As frmChooseOutlookFolders) As Boolean
+        f = Ui.Open(Of frmChooseOutlookFolders)()
+        Return f IsNot Nothing AndAlso Not f.Timer1.Enabled
+    End Function
+
+    Private Shared Function Ready(ByRef f As frmChooseOutlookFolders5) As Boolean
+        f = Ui.Open(Of frmChooseOutlookFolders5)()
+        Return f IsNot Nothing AndAlso Not f.Timer1.Enabled
+    End Function
+
+    ' Runs action after the current step, so a message box or dialog it opens does not run the step again.
+    Private Shared Function Post(ByVal action As Action) As Boolean
+        Application.OpenForms(0).BeginInvoke(action)
+        Return True
+    End Function
+
+    ' Holds (or releases) the Ctrl key as Control.ModifierKeys sees it under Mono's X11 driver.
+    Private Shared Sub HoldCtrl(ByVal down As Boolean)
+        Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Static Or BindingFlags.Instance
+        Dim x11 As Type = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11")
+        Dim keyboard As Object = x11.GetField("Keyboard", flags).GetValue(x11.GetField("Instance", flags).GetValue(Nothing))
+        Dim table() As Byte = keyboard.GetType().GetField("key_state_table", flags).GetValue(keyboard)
+        table(Keys.ControlKey) = If(down, &H80, 0)
+    End Sub
+
+    Private Shared Function Ticked(ByVal n As TreeNode) As Integer
+        Return If(n.Checked, 1, 0) + n.Nodes.Cast(Of TreeNode).Sum(Function(c) Ticked(c))
+    End Function
+
+    Private Shared Function Names(ByVal folders As IEnumerable) As String
+        Return String.Join(",", folders.Cast(Of CFolder)().Select(Function(c) c.Name).OrderBy(Function(n) n))
+    End Function
+
+    <Fact>
+    Public Sub PickOneFolderAfterExpandingRecordsItAsRecent()
+        Dim list As New Dictionary(Of String, CFolder)
+        Dim picked As Boolean
+        Dim f As frmChooseOutlookFolders = Nothing
+        Dim shown As String = ""
+        Ui.Run(Sub()
+                   Ui.Steps(Function()
+                                If Not Ready(f) Then Return False
+                                shown = f.Text & "|" & f.lblMain.Text & "|" & Node(f.TreeView1, "Archive").FirstNode.Text & "|" & Node(f.TreeView1, "Personal Folders").Nodes.Count
+                                Node(f.TreeView1, "Archive").Expand()
+                                Node(f.TreeView1, "Personal Folders\Projects").Expand()
+                                Return True
+                            End Function,
+                            Function()
+                                shown &= "|" & Node(f.TreeView1, "Archive").Nodes.Count & "|" & (Node(f.TreeView1, "Archive\2019") IsNot Nothing)
+                                f.TreeView1.SelectedNode = Node(f.TreeView1, "Personal Folders\Projects\Beta")
+                                f.cmdOK.PerformClick()
+                                Return True
+                            End Function)
+                   picked = New CExtendedMAPIProperties().PickOutlookFolders(m_app, False, list, "Choose a folder")
+               End Sub)
+        Assert.Empty(Ui.Boxes)
+        Assert.Equal("Choose Outlook Folders|Choose a folder|Expanding subfolders...|14|14|True", shown)
+        Assert.True(picked)
+        Assert.Equal(Key("Personal Folders\Projects\Beta"), list.Keys.Single())
+        Assert.Equal("Beta", list.Values.Single().Name)
+        Assert.Equal("\\Personal Folders\Projects\Beta", GetSetting(GetAppTitle(), m_section, "MRUFolder1"))
+    End Sub
+
+    <Fact>
+    Public Sub TickTwoAndACtrlTickedParentReturnsThemWithItsSubfoldersButNotTheOutbox()
+        Dim list As New Dictionary(Of String, CFolder)
+        Dim picked As Boolean
+        Dim f As frmChooseOutlookFolders = Nothing
+        Ui.Run(Sub()
+                   Ui.Steps(Function()
+                                If Not Ready(f) Then Return False
+                                Node(f.TreeView1, "Personal Folders\Inbox").Checked = True
+                                Node(f.TreeView1, "Personal Folders\Calendar").Checked = True
+                                HoldCtrl(True)
+                                Node(f.TreeView1, "Personal Folders\Projects").Checked = True
+                                HoldCtrl(False)
+                                Return Post(Sub() Node(f.TreeView1, "Personal Folders\Outbox").Checked = True)
+                            End Function,
+                            Function() Post(Sub() f.cmdOK.PerformClick()))
+                   picked = New CExtendedMAPIProperties().PickOutlookFolders(m_app, True, list, "Choose folders")
+               End Sub)
+        Assert.Equal({"This folder cannot be selected.  Please choose another folder."}, Ui.Boxes)
+        Assert.True(picked)
+        Assert.Equal("Alpha,Beta,Calendar,Inbox,Old,Projects", Names(list.Values))
+        Assert.Contains(Key("Personal Folders\Projects\Alpha\Old"), list.Keys)
+    End Sub
+
+    <Fact>
+    Public Sub StoreRootAndOutboxAreRefusedAndDraftsIsTakenAfterAWarning()
+        Dim list As New Dictionary(Of String, CFolder)
+        Dim f As frmChooseOutlookFolders = Nothing
+        Ui.Run(Sub()
+                   Ui.Steps(Function() Ready(f) AndAlso Post(Sub() f.TreeView1.SelectedNode = Node(f.TreeView1, "Archive")),
+                            Function() Post(Sub() f.TreeView1.SelectedNode = Node(f.TreeView1, "Personal Folders\Outbox")),
+                            Function() Post(Sub() f.TreeView1.SelectedNode = Node(f.TreeView1, "Personal Folders\Drafts")),
+                            Function() f.TreeView1.SelectedNode.Text = "Drafts" AndAlso Post(Sub() f.cmdOK.PerformClick()))
+                   Call New CExtendedMAPIProperties().PickOutlookFolders(m_app, False, list, "Choose a folder")
+               End Sub)
+        Assert.Equal({"This folder cannot be selected.  Please choose another folder.",
+                      "This folder cannot be selected.  Please choose another folder.",
+                      "Warning: This folder can be selected, but it is not recommended.  Are you sure you want to select this folder?"}, Ui.Boxes)
+        Assert.Equal(Key("Personal Folders\Drafts"), list.Keys.Single())
+    End Sub
+
+    <Fact>
+    Public Sub NewFolderIsCreatedInTheStoreAndSelected()
+        Dim list As New Dictionary(Of String, CFolder)
+        Dim f As frmChooseOutlookFolders = Nothing
+        Dim label As String = ""
+        Ui.Run(Sub()
+                   Ui.Steps(Function() Ready(f) AndAlso Post(Sub() f.TreeView1.SelectedNode = Node(f.TreeView1, "Personal Folders\Projects")),
+                            Function() f.TreeView1.SelectedNode.Text = "Projects" AndAlso Post(Sub() f.cmdNewFolder.PerformClick()),
+                            Function()
+                                Dim d As frmNewOutlookFolder = Ui.Open(Of frmNewOutlookFolder)()
+                                If d Is Nothing Then Return False
+                                label = d.lblMain.Text
+                                d.txtFolderName.Text = "Reports"
+                                d.cmdOK.PerformClick()
+                                Return True
+                            End Function,
+                            Function() f.TreeView1.SelectedNode.FullPath = "Personal Folders\Projects\Reports" AndAlso Post(Sub() f.cmdOK.PerformClick()))
+                   Call New CExtendedMAPIProperties().PickOutlookFolders(m_app, False, list, "Choose a folder")
+               End Sub)
+        Assert.Empty(Ui.Boxes)
+        Assert.Equal("Name of the new mail folder in ""Projects"":", label)
+        Assert.Equal(Key("Personal Folders\Projects\Reports"), list.Keys.Single())
+    End Sub
+
+    <Fact>
+    Public Sub PreselectedFolderIsShownTickedAndCancelLeavesTheCallersList()
+        Dim list As New Dictionary(Of String, CFolder) From {{Key("Personal Folders\Projects\Beta"), Entry("Personal Folders\Projects\Beta")}}
+        Dim given As Dictionary(Of String, CFolder) = list
+        Dim picked As Boolean
+        Dim f As frmChooseOutlookFolders = Nothing
+        Dim ticked As Boolean
+        Ui.Run(Sub()
+                   Ui.Steps(Function()
+                                If Not Ready(f) Then Return False
+                                ticked = Node(f.TreeView1, "Personal Folders\Projects\Beta").Checked
+                                Node(f.TreeView1, "Personal Folders\Inbox").Checked = True
+                                Return Post(Sub() f.cmdCancel.PerformClick())
+                            End Function)
+                   picked = New CExtendedMAPIProperties().PickOutlookFolders(m_app, True, list, "Choose folders")
+               End Sub)
+        Assert.Empty(Ui.Boxes)
+        Assert.True(ticked)
+        Assert.False(picked)
+        Assert.Same(given, list)
+        Assert.Equal(Key("Personal Folders\Projects\Beta"), list.Keys.Single())
+    End Sub
+
+    <Fact>
+    Public Sub ClearAllUnticksEverything()
+        Dim list As New Dictionary(Of String, CFolder) From {{Key("Archive\2019"), Entry("Archive\2019")}}
+        Dim f As frmChooseOutlookFolders = Nothing
+        Dim count As Integer
+        Ui.Run(Sub()
+                   Ui.Steps(Function()
+                                If Not Ready(f) Then Return False
+                                Node(f.TreeView1, "Personal Folders\Inbox").Checked = True
+                                f.cmdClear.PerformClick()
+                                count = f.TreeView1.Nodes.Cast(Of TreeNode).Sum(Function(n) Ticked(n))
+                                Return Post(Sub() f.cmdOK.PerformClick())
+                            End Function)
+                   Call New CExtendedMAPIProperties().PickOutlookFolders(m_app, True, list, "Choose folders")
+               End Sub)
+        Assert.Empty(Ui.Boxes)
+        Assert.Equal(0, count)
+        Assert.Empty(list)
+    End Sub
+End Class
