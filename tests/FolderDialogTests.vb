@@ -5,6 +5,8 @@ Imports DraneLor
 ' The folder dialogs opened over stand-in stores and driven while they are shown. The default store
 ' "Personal Folders" has Projects with Alpha (and Alpha\Old) and Beta; a second store "Archive" has 2019.
 Public Class FolderDialogTests
+    Implements IDisposable
+
     Private m_app As New Outlook.Application
     Private m_ns As Outlook.NameSpace = m_app.GetNamespace("MAPI")
     Private m_projects As Outlook.MAPIFolder
@@ -16,6 +18,12 @@ Public Class FolderDialogTests
         m_projects.Folders.Add("Beta")
         m_ns.Folders.Item(2).Folders.Add("2019")
         SaveSetting(GetAppTitle(), m_section, "UseNativeOutlookPickFolders", "0")
+    End Sub
+
+    ' Leaves the settings the dialogs read or write as other tests expect them.
+    Public Sub Dispose() Implements IDisposable.Dispose
+        SaveSetting(GetAppTitle(), m_section, "UseNativeOutlookPickFolders", "0")
+        If GetSetting(GetAppTitle(), m_section, "MRUFolder1") <> "" Then DeleteSetting(GetAppTitle(), m_section)
     End Sub
 
     ' The Outlook folder at a path below the stores, e.g. "Personal Folders\Projects\Beta".
@@ -71,6 +79,15 @@ Public Class FolderDialogTests
         Dim table() As Byte = keyboard.GetType().GetField("key_state_table", flags).GetValue(keyboard)
         table(Keys.ControlKey) = If(down, &H80, 0)
     End Sub
+
+    Private Function Chooser5(ByVal singleFolder As Boolean, ByVal folders As Collection) As frmChooseOutlookFolders5
+        Dim f As New frmChooseOutlookFolders5
+        f.Application = m_app
+        f.SingleFolderOnly = singleFolder
+        f.folderList = folders
+        f.MainLabel = "Choose"
+        Return f
+    End Function
 
     Private Shared Function Ticked(ByVal n As TreeNode) As Integer
         Return If(n.Checked, 1, 0) + n.Nodes.Cast(Of TreeNode).Sum(Function(c) Ticked(c))
@@ -216,5 +233,176 @@ Public Class FolderDialogTests
         Assert.Empty(Ui.Boxes)
         Assert.Equal(0, count)
         Assert.Empty(list)
+    End Sub
+
+    <Fact>
+    Public Sub NativePickerOpensPreselectedRefusesARootAndReturnsTheTickedFolders()
+        SaveSetting(GetAppTitle(), m_section, "UseNativeOutlookPickFolders", "1")
+        Dim list As New Dictionary(Of String, CFolder) From {{Key("Personal Folders\Calendar"), Entry("Personal Folders\Calendar")}}
+        Dim picked As Boolean
+        Dim p As Outlook.FolderPicker = Nothing
+        Dim shown As DateTime
+        Dim preselected As Boolean
+        Ui.Run(Sub()
+                   Ui.Steps(Function()
+                                p = Ui.Open(Of Outlook.FolderPicker)()
+                                shown = DateTime.Now
+                                Return p IsNot Nothing
+                            End Function,
+                            Function() DateTime.Now > shown.AddMilliseconds(300) AndAlso Post(Sub() p.TreeView1.SelectedNode = Node(p.TreeView1, "Archive")),
+                            Function()
+                                ' Refused: the box was shown and OK is off.
+                                If Ui.Boxes.Count = 0 OrElse p.cmdOK.Enabled Then Return False
+                                preselected = Node(p.TreeView1, "Personal Folders\Calendar").Checked
+                                Node(p.TreeView1, "Personal Folders\Projects\Alpha").Checked = True
+                                p.TreeView1.SelectedNode = Node(p.TreeView1, "Personal Folders\Projects\Alpha")
+                                Return Post(Sub() p.cmdOK.PerformClick())
+                            End Function)
+                   picked = New CExtendedMAPIProperties().PickOutlookFolders(m_app, True, list, "Choose folders")
+               End Sub)
+        Assert.Equal({"Root mailbox folders cannot be selected.  Please choose another folder."}, Ui.Boxes)
+        Assert.True(preselected)
+        Assert.True(picked)
+        Assert.Equal({Key("Personal Folders\Calendar"), Key("Personal Folders\Projects\Alpha")}, list.Keys.OrderBy(Function(k) k <> Key("Personal Folders\Calendar")))
+    End Sub
+
+    ' Both choosers with New Folder, left with no folder selected: a tree selects its top node when it
+    ' gets the focus, so it is kept from taking it; the caller's folder (a store root, shown as the
+    ' Inbox; Calendar) is ticked without being selected.
+    <Fact>
+    Public Sub NewFolderWithNoFolderSelectedAsksForOne()
+        Dim f As frmChooseOutlookFolders = Nothing
+        Ui.Run(Sub()
+                   f = New frmChooseOutlookFolders With {.Application = m_app, .MainLabel = "Choose"}
+                   f.folderList = New Dictionary(Of String, CFolder) From {{Key("Archive"), Entry("Archive")}}
+                   f.TreeView1.TabStop = False
+                   Ui.Steps(Function() Ready(f) AndAlso Post(Sub() f.cmdNewFolder.PerformClick()),
+                            Function() Ui.Boxes.Count = 1 AndAlso Post(Sub() f.cmdCancel.PerformClick()))
+                   f.ShowIt()
+               End Sub)
+        Assert.Equal({"Please select the folder that will hold the new folder."}, Ui.Boxes)
+        Dim f5 As frmChooseOutlookFolders5 = Nothing
+        Ui.Run(Sub()
+                   f5 = Chooser5(False, New Collection From {Entry("Personal Folders\Calendar")})
+                   f5.TreeView1.TabStop = False
+                   Ui.Steps(Function() Ready(f5) AndAlso Post(Sub() f5.cmdNewFolder.PerformClick()),
+                            Function() Ui.Boxes.Count = 1 AndAlso Post(Sub() f5.cmdCancel.PerformClick()))
+                   f5.ShowIt()
+               End Sub)
+        Assert.Equal({"Please select the folder that will hold the new folder."}, Ui.Boxes)
+    End Sub
+    <Fact>
+    Public Sub Chooser5PicksOneFolderAfterExpandingAndRefusingARoot()
+        Dim f As frmChooseOutlookFolders5 = Nothing
+        Dim chosen As Collection = Nothing
+        Dim loaded As String = ""
+        Ui.Run(Sub()
+                   f = Chooser5(True, New Collection)
+                   AddHandler f.FoldersChosen, Sub(ByRef c As Collection) chosen = c
+                   Ui.Steps(Function()
+                                If Not Ready(f) Then Return False
+                                loaded = f.TreeView1.SelectedNode.FullPath & "|" & Node(f.TreeView1, "Archive").FirstNode.Text
+                                Node(f.TreeView1, "Archive").Expand()
+                                Node(f.TreeView1, "Personal Folders\Projects").Expand()
+                                Return Post(Sub() f.TreeView1.SelectedNode = Node(f.TreeView1, "Archive"))
+                            End Function,
+                            Function() Ui.Boxes.Count = 1 AndAlso Post(Sub() f.TreeView1.SelectedNode = Node(f.TreeView1, "Personal Folders\Projects\Beta")),
+                            Function() f.TreeView1.SelectedNode.Text = "Beta" AndAlso Post(Sub() f.cmdOK.PerformClick()))
+                   f.ShowIt()
+               End Sub)
+        Assert.Equal({"This folder cannot be selected.  Please choose another folder."}, Ui.Boxes)
+        Assert.Equal("Personal Folders\Inbox|Expanding subfolders...", loaded)
+        Assert.Equal(Folder("Personal Folders\Projects\Beta").EntryID, chosen.Cast(Of CFolder).Single().EntryId)
+        Assert.Same(chosen, f.folderList)
+        Assert.Equal("\\Personal Folders\Projects\Beta", GetSetting(GetAppTitle(), m_section, "MRUFolder1"))
+    End Sub
+
+    <Fact>
+    Public Sub Chooser5ShowsThePreselectedFolderTickedAndReturnsTheTickedOnesWithTheSubfoldersWanted()
+        Dim f As frmChooseOutlookFolders5 = Nothing
+        Dim chosen As Collection = Nothing
+        Dim preselected As Boolean
+        Ui.Run(Sub()
+                   f = Chooser5(False, New Collection From {Entry("Personal Folders\Calendar")})
+                   AddHandler f.FoldersChosen, Sub(ByRef c As Collection) chosen = c
+                   Ui.Steps(Function()
+                                If Not Ready(f) Then Return False
+                                preselected = Node(f.TreeView1, "Personal Folders\Calendar").Checked
+                                Node(f.TreeView1, "Personal Folders\Inbox").Checked = True
+                                HoldCtrl(True)
+                                Node(f.TreeView1, "Personal Folders\Projects").Checked = True
+                                HoldCtrl(False)
+                                Return Post(Sub() Node(f.TreeView1, "Personal Folders\Outbox").Checked = True)
+                            End Function,
+                            Function() Post(Sub() f.cmdOK.PerformClick()))
+                   f.ShowIt()
+               End Sub)
+        Assert.Equal({"This folder cannot be selected.  Please choose another folder."}, Ui.Boxes)
+        Assert.True(preselected)
+        Assert.Equal("Alpha,Beta,Calendar,Inbox,Old,Projects", Names(chosen))
+    End Sub
+
+    <Fact>
+    Public Sub Chooser5CreatesANewFolderClearsAllAndCancelChoosesNothing()
+        Dim f As frmChooseOutlookFolders5 = Nothing
+        Dim chosen As Collection = Nothing
+        Dim count As Integer
+        Ui.Run(Sub()
+                   f = Chooser5(False, New Collection From {Entry("Archive\2019")})
+                   AddHandler f.FoldersChosen, Sub(ByRef c As Collection) chosen = c
+                   Ui.Steps(Function() Ready(f) AndAlso Post(Sub() f.TreeView1.SelectedNode = Node(f.TreeView1, "Personal Folders\Projects")),
+                            Function() f.TreeView1.SelectedNode.Text = "Projects" AndAlso Post(Sub() f.cmdNewFolder.PerformClick()),
+                            Function()
+                                Dim d As frmNewOutlookFolder = Ui.Open(Of frmNewOutlookFolder)()
+                                If d Is Nothing Then Return False
+                                d.txtFolderName.Text = "Reports"
+                                d.cmdOK.PerformClick()
+                                Return True
+                            End Function,
+                            Function()
+                                If f.TreeView1.SelectedNode.FullPath <> "Personal Folders\Projects\Reports" Then Return False
+                                f.TreeView1.SelectedNode.Checked = True
+                                f.cmdClear.PerformClick()
+                                count = f.TreeView1.Nodes.Cast(Of TreeNode).Sum(Function(n) Ticked(n))
+                                Return Post(Sub() f.cmdCancel.PerformClick())
+                            End Function)
+                   f.ShowIt()
+               End Sub)
+        Assert.Empty(Ui.Boxes)
+        Assert.Equal("Reports", Folder("Personal Folders\Projects\Reports").Name)
+        Assert.Equal(0, count)
+        Assert.Empty(chosen)
+    End Sub
+
+    <Fact>
+    Public Sub Chooser5NativePickerOpensPreselectedRefusesARootAndReturnsTheChosenFolder()
+        SaveSetting(GetAppTitle(), m_section, "UseNativeOutlookPickFolders", "1")
+        Dim f As frmChooseOutlookFolders5 = Nothing
+        Dim p As Outlook.FolderPicker = Nothing
+        Dim chosen As Collection = Nothing
+        Dim shown As DateTime
+        Dim preselected As String = ""
+        Dim picked As Boolean
+        Ui.Run(Sub()
+                   f = Chooser5(True, New Collection From {Entry("Personal Folders\Projects\Beta")})
+                   AddHandler f.FoldersChosen, Sub(ByRef c As Collection) chosen = c
+                   Ui.Steps(Function()
+                                p = Ui.Open(Of Outlook.FolderPicker)()
+                                shown = DateTime.Now
+                                Return p IsNot Nothing
+                            End Function,
+                            Function()
+                                If DateTime.Now < shown.AddMilliseconds(300) Then Return False
+                                preselected = p.TreeView1.SelectedNode.FullPath
+                                Return Post(Sub() p.TreeView1.SelectedNode = Node(p.TreeView1, "Archive"))
+                            End Function,
+                            Function() Ui.Boxes.Count = 1 AndAlso Not p.cmdOK.Enabled AndAlso Post(Sub() p.TreeView1.SelectedNode = Node(p.TreeView1, "Archive\2019")),
+                            Function() p.cmdOK.Enabled AndAlso Post(Sub() p.cmdOK.PerformClick()))
+                   picked = f.ShowIt()
+               End Sub)
+        Assert.Equal({"Root mailbox folders cannot be selected.  Please choose another folder."}, Ui.Boxes)
+        Assert.Equal("Personal Folders\Projects\Beta", preselected)
+        Assert.True(picked)
+        Assert.Equal(Folder("Archive\2019").EntryID, chosen.Cast(Of CFolder).Single().EntryId)
     End Sub
 End Class
