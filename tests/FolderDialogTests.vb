@@ -23,7 +23,11 @@ Public Class FolderDialogTests
     ' Leaves the settings the dialogs read or write as other tests expect them.
     Public Sub Dispose() Implements IDisposable.Dispose
         SaveSetting(GetAppTitle(), m_section, "UseNativeOutlookPickFolders", "0")
-        If GetSetting(GetAppTitle(), m_section, "MRUFolder1") <> "" Then DeleteSetting(GetAppTitle(), m_section)
+        For Each name As String In {"MRUFolder", "MRUEntryId", "MRUStoreId"}
+            For i As Integer = 1 To 15
+                If GetSetting(GetAppTitle(), m_section, name & i) <> "" Then DeleteSetting(GetAppTitle(), m_section, name & i)
+            Next
+        Next
     End Sub
 
     ' The Outlook folder at a path below the stores, e.g. "Personal Folders\Projects\Beta".
@@ -86,6 +90,14 @@ Public Class FolderDialogTests
         f.SingleFolderOnly = singleFolder
         f.folderList = folders
         f.MainLabel = "Choose"
+        Return f
+    End Function
+
+    Private Function Chooser2(ByVal singleFolder As Boolean, ByVal folders As Collection) As frmChooseOutlookFolders2
+        Dim f As New frmChooseOutlookFolders2
+        f.Application = m_app
+        f.SingleFolderOnly = singleFolder
+        f.folderList = folders
         Return f
     End Function
 
@@ -404,5 +416,93 @@ Public Class FolderDialogTests
         Assert.Equal("Personal Folders\Projects\Beta", preselected)
         Assert.True(picked)
         Assert.Equal(Folder("Archive\2019").EntryID, chosen.Cast(Of CFolder).Single().EntryId)
+    End Sub
+    <Fact>
+    Public Sub Chooser2PicksAFolderLoadedByExpanding()
+        Dim f As frmChooseOutlookFolders2 = Nothing
+        Dim folders As New Collection
+        Dim picked As Boolean
+        Ui.Run(Sub()
+                   f = Chooser2(True, folders)
+                   Ui.Steps(Function()
+                                If Ui.Open(Of frmChooseOutlookFolders2)() Is Nothing Then Return False
+                                Node(f.TreeView1, "Personal Folders").Expand()
+                                Node(f.TreeView1, "Personal Folders\Projects").Expand()
+                                f.TreeView1.SelectedNode = Node(f.TreeView1, "Personal Folders\Projects\Alpha\Old")
+                                Return Post(Sub() f.cmdOK.PerformClick())
+                            End Function)
+                   picked = f.ShowIt()
+               End Sub)
+        Assert.Empty(Ui.Boxes)
+        Assert.True(picked)
+        Assert.Equal(Folder("Personal Folders\Projects\Alpha\Old").EntryID, folders.Cast(Of CFolder).Single().EntryId)
+        Assert.Equal("\\Personal Folders\Projects\Alpha\Old", GetSetting(GetAppTitle(), m_section, "LastFolderChosen"))
+    End Sub
+
+    <Fact>
+    Public Sub Chooser2ShowsThePreselectedFolderTickedAndReturnsTheTickedOnesWithTheSubfoldersWanted()
+        Dim f As frmChooseOutlookFolders2 = Nothing
+        Dim folders As New Collection From {Entry("Personal Folders\Calendar")}
+        Dim preselected As Boolean
+        Ui.Run(Sub()
+                   f = Chooser2(False, folders)
+                   Ui.Steps(Function()
+                                If Ui.Open(Of frmChooseOutlookFolders2)() Is Nothing Then Return False
+                                preselected = Node(f.TreeView1, "Personal Folders\Calendar").Checked
+                                Node(f.TreeView1, "Personal Folders\Inbox").Checked = True
+                                HoldCtrl(True)
+                                Node(f.TreeView1, "Personal Folders\Projects").Checked = True
+                                HoldCtrl(False)
+                                Return Post(Sub() f.cmdOK.PerformClick())
+                            End Function)
+                   Assert.True(f.ShowIt())
+               End Sub)
+        Assert.Empty(Ui.Boxes)
+        Assert.True(preselected)
+        Assert.Equal("Alpha,Beta,Calendar,Inbox,Old,Projects", Names(folders))
+    End Sub
+
+    <Fact>
+    Public Sub Chooser2ClearAllUnticksAndCancelRestoresTheCallersList()
+        Dim f As frmChooseOutlookFolders2 = Nothing
+        Dim folders As New Collection From {Entry("Personal Folders\Calendar")}
+        Dim count As Integer
+        Dim picked As Boolean
+        Ui.Run(Sub()
+                   f = Chooser2(False, folders)
+                   Ui.Steps(Function()
+                                If Ui.Open(Of frmChooseOutlookFolders2)() Is Nothing Then Return False
+                                Node(f.TreeView1, "Personal Folders\Inbox").Checked = True
+                                f.cmdClear.PerformClick()
+                                count = f.TreeView1.Nodes.Cast(Of TreeNode).Sum(Function(n) Ticked(n)) + folders.Count
+                                Return Post(Sub() f.cmdCancel.PerformClick())
+                            End Function)
+                   picked = f.ShowIt()
+               End Sub)
+        Assert.Empty(Ui.Boxes)
+        Assert.Equal(0, count)
+        Assert.False(picked)
+        Assert.Equal("Calendar", Names(folders))
+    End Sub
+
+    <Fact>
+    Public Sub Chooser2UsesOutlooksPickerInSingleModeWhenTheSettingAsks()
+        SaveSetting(GetAppTitle(), m_section, "UseNativeOutlookPickFolders", "1")
+        Dim folders As New Collection
+        Dim picked As Boolean
+        Ui.Run(Sub()
+                   Dim f As frmChooseOutlookFolders2 = Chooser2(True, folders)
+                   Ui.Steps(Function()
+                                Dim p As Outlook.FolderPicker = Ui.Open(Of Outlook.FolderPicker)()
+                                If p Is Nothing Then Return False
+                                p.TreeView1.SelectedNode = Node(p.TreeView1, "Archive\2019")
+                                Return Post(Sub() p.cmdOK.PerformClick())
+                            End Function)
+                   picked = f.ShowIt()
+                   folders = f.folderList
+               End Sub)
+        Assert.Empty(Ui.Boxes)
+        Assert.True(picked)
+        Assert.Equal(Folder("Archive\2019").EntryID, folders.Cast(Of CFolder).Single().EntryId)
     End Sub
 End Class
