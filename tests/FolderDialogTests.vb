@@ -147,8 +147,9 @@ Public Class FolderDialogTests
         Ui.Run(Sub()
                    Ui.Steps(Function()
                                 If Not Ready(f) Then Return False
+                                Node(f.TreeView1, "Personal Folders\Projects").Expand()
                                 Node(f.TreeView1, "Personal Folders\Inbox").Checked = True
-                                Node(f.TreeView1, "Personal Folders\Calendar").Checked = True
+                                Node(f.TreeView1, "Personal Folders\Projects\Alpha").Checked = True
                                 HoldCtrl(True)
                                 Node(f.TreeView1, "Personal Folders\Projects").Checked = True
                                 HoldCtrl(False)
@@ -159,7 +160,7 @@ Public Class FolderDialogTests
                End Sub)
         Assert.Equal({"This folder cannot be selected.  Please choose another folder."}, Ui.Boxes)
         Assert.True(picked)
-        Assert.Equal("Alpha,Beta,Calendar,Inbox,Old,Projects", Names(list.Values))
+        Assert.Equal("Alpha,Beta,Inbox,Old,Projects", Names(list.Values))
         Assert.Contains(Key("Personal Folders\Projects\Alpha\Old"), list.Keys)
     End Sub
 

@@ -1953,9 +1953,8 @@ ErrorHandler:
     End Function
 
     ''' <summary>
-    ''' Adds the folder, unless already present, and every descendant, walking RDO folders rather
-    ''' than tree nodes. Children are added with Add, which raises on a key already present. Any
-    ''' error ends the walk at that level through the handler at the end.
+    ''' Adds the folder and every descendant, each unless already present, walking RDO folders
+    ''' rather than tree nodes. Any error ends the walk at that level through the handler at the end.
     ''' </summary>
     Private Sub EnumerateAllChildrenIntoList(ByRef rootFolder As Redemption.RDOFolder)
 
@@ -1983,7 +1982,9 @@ ErrorHandler:
             myDesFolder.Name = myRdoFolder.Name
             myDesFolder.EntryId = myRdoFolder.EntryID
             myDesFolder.StoreId = myRdoFolder.StoreID
-            m_folderList.Add(myDesFolder.EntryId & ":" & myDesFolder.StoreId, myDesFolder)
+            If Not m_folderList.ContainsKey(myDesFolder.EntryId & ":" & myDesFolder.StoreId) Then
+                m_folderList.Add(myDesFolder.EntryId & ":" & myDesFolder.StoreId, myDesFolder)
+            End If
             If myRdoFolder.Folders IsNot Nothing Then
                 If myRdoFolder.Folders.Count > 0 Then
                     EnumerateAllChildrenIntoList(myRdoFolder)
