@@ -2,13 +2,14 @@ Imports System.Reflection
 Imports Outlook = Microsoft.Office.Interop.Outlook
 Imports DraneLor
 
-' The folder dialogs opened over stand-in stores and driven while they are shown. The default store
+' The folder dialogs opened over stand-in stores and driven while they are shown; the other dialogs'
+' tests build the same stores through an instance of this class and use its Friend helpers. The default store
 ' "Personal Folders" has Projects with Alpha (and Alpha\Old) and Beta; a second store "Archive" has 2019.
 Public Class FolderDialogTests
     Implements IDisposable
 
-    Private m_app As New Outlook.Application
-    Private m_ns As Outlook.NameSpace = m_app.GetNamespace("MAPI")
+    Friend m_app As New Outlook.Application
+    Friend m_ns As Outlook.NameSpace = m_app.GetNamespace("MAPI")
     Private m_projects As Outlook.MAPIFolder
 
     Public Sub New()
@@ -31,7 +32,7 @@ Public Class FolderDialogTests
     End Sub
 
     ' The Outlook folder at a path below the stores, e.g. "Personal Folders\Projects\Beta".
-    Private Function Folder(ByVal path As String) As Outlook.MAPIFolder
+    Friend Function Folder(ByVal path As String) As Outlook.MAPIFolder
         Dim parts() As String = path.Split("\"c)
         Dim f As Outlook.MAPIFolder = m_ns.Folders.Item(If(parts(0) = "Archive", 2, 1))
         For i As Integer = 1 To parts.Length - 1
@@ -40,16 +41,16 @@ Public Class FolderDialogTests
         Return f
     End Function
 
-    Private Function Key(ByVal path As String) As String
+    Friend Function Key(ByVal path As String) As String
         Return Folder(path).EntryID & ":" & Folder(path).StoreID
     End Function
 
-    Private Function Entry(ByVal path As String) As CFolder
+    Friend Function Entry(ByVal path As String) As CFolder
         Return New CFolder With {.Name = Folder(path).Name, .EntryId = Folder(path).EntryID, .StoreId = Folder(path).StoreID}
     End Function
 
     ' The loaded tree node at a full path, or Nothing.
-    Private Shared Function Node(ByVal tree As TreeView, ByVal path As String, Optional ByVal nodes As TreeNodeCollection = Nothing) As TreeNode
+    Friend Shared Function Node(ByVal tree As TreeView, ByVal path As String, Optional ByVal nodes As TreeNodeCollection = Nothing) As TreeNode
         For Each n As TreeNode In If(nodes, tree.Nodes)
             If n.FullPath = path Then Return n
             Dim found As TreeNode = Node(tree, path, n.Nodes)
@@ -70,13 +71,13 @@ Public Class FolderDialogTests
     End Function
 
     ' Runs action after the current step, so a message box or dialog it opens does not run the step again.
-    Private Shared Function Post(ByVal action As Action) As Boolean
+    Friend Shared Function Post(ByVal action As Action) As Boolean
         Application.OpenForms(0).BeginInvoke(action)
         Return True
     End Function
 
     ' Holds (or releases) the Ctrl key as Control.ModifierKeys sees it under Mono's X11 driver.
-    Private Shared Sub HoldCtrl(ByVal down As Boolean)
+    Friend Shared Sub HoldCtrl(ByVal down As Boolean)
         Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Static Or BindingFlags.Instance
         Dim x11 As Type = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11")
         Dim keyboard As Object = x11.GetField("Keyboard", flags).GetValue(x11.GetField("Instance", flags).GetValue(Nothing))
@@ -101,11 +102,11 @@ Public Class FolderDialogTests
         Return f
     End Function
 
-    Private Shared Function Ticked(ByVal n As TreeNode) As Integer
+    Friend Shared Function Ticked(ByVal n As TreeNode) As Integer
         Return If(n.Checked, 1, 0) + n.Nodes.Cast(Of TreeNode).Sum(Function(c) Ticked(c))
     End Function
 
-    Private Shared Function Names(ByVal folders As IEnumerable) As String
+    Friend Shared Function Names(ByVal folders As IEnumerable) As String
         Return String.Join(",", folders.Cast(Of CFolder)().Select(Function(c) c.Name).OrderBy(Function(n) n))
     End Function
 
