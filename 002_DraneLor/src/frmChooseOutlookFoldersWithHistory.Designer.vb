@@ -228,6 +228,7 @@ Partial Class frmChooseOutlookFoldersWithHistory
         Me.Controls.Add(Me.cmdOK)
         Me.Controls.Add(Me.cmdNewFolder)
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        Me.KeyPreview = True
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.Name = "frmChooseOutlookFoldersWithHistory"

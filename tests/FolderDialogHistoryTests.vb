@@ -1,0 +1,189 @@
+Imports DraneLor
+
+' frmChooseOutlookFoldersWithHistory opened with ShowIt (as an add-in would) over the stores of FolderDialogTests,
+' driven while it is shown; its history list (CLBRecentlyUsed) is kept in the settings FolderHistory0..19.
+Public Class FolderDialogHistoryTests
+    Implements IDisposable
+
+    Private m_stores As New FolderDialogTests
+    Private m_chosen As Dictionary(Of String, CFolder)
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For i As Integer = 0 To 19
+            If GetSetting(GetAppTitle(), m_section, "FolderHistory" & i) <> "" Then DeleteSetting(GetAppTitle(), m_section, "FolderHistory" & i)
+        Next
+        m_stores.Dispose()
+    End Sub
+
+    ' The dialog with the caller's list of the folders at these paths; FoldersChosen is kept in m_chosen.
+    Private Function Chooser(ByVal singleFolder As Boolean, ByVal ParamArray paths() As String) As frmChooseOutlookFoldersWithHistory
+        Dim list As New Dictionary(Of String, CFolder)
+        For Each p As String In paths
+            list.Add(m_stores.Key(p), m_stores.Entry(p))
+        Next
+        Dim f As New frmChooseOutlookFoldersWithHistory With {.Application = m_stores.m_app, .SingleFolderOnly = singleFolder, .folderList = list, .MainLabel = "Choose"}
+        AddHandler f.FoldersChosen, Sub(ByRef c As Dictionary(Of String, CFolder)) m_chosen = c
+        Return f
+    End Function
+
+    ' The shown dialog, once its start-up timer has run.
+    Private Shared Function Ready(ByVal f As frmChooseOutlookFoldersWithHistory) As Boolean
+        Return Ui.Open(Of frmChooseOutlookFoldersWithHistory)() Is f AndAlso Not f.Timer1.Enabled
+    End Function
+
+    ' A history line as the dialog writes it, e.g. Beta "\\Personal Folders\Projects\Beta".
+    Private Shared Function Line(ByVal path As String) As String
+        Return path.Split("\"c).Last() & " ""\\" & path & """"
+    End Function
+
+    Private Shared Function Lines(ByVal f As frmChooseOutlookFoldersWithHistory) As String
+        Return String.Join("|", f.CLBRecentlyUsed.Items.Cast(Of String).Select(Function(s, i) If(f.CLBRecentlyUsed.GetItemChecked(i), "+", "-") & s))
+    End Function
+
+    Private Shared Function Node(ByVal f As frmChooseOutlookFoldersWithHistory, ByVal path As String) As TreeNode
+        Return FolderDialogTests.Node(f.TreeView1, path)
+    End Function
+
+    <Fact>
+    Public Sub OneFolderPickedAfterExpandingIsChosenAndShiftsTheRecentFolders()
+        SaveSetting(GetAppTitle(), m_section, "MRUFolder1", "\\Personal Folders\Calendar")
+        Dim f As frmChooseOutlookFoldersWithHistory = Nothing
+        Dim loaded As String = ""
+        Ui.Run(Sub()
+                   f = Chooser(True)
+                   Ui.Steps(Function()
+                                If Not Ready(f) Then Return False
+                                loaded = f.Text & "|" & f.TreeView1.SelectedNode.FullPath & "|" & Lines(f) & "|" & Node(f, "Archive").FirstNode.Text
+                                Node(f, "Archive").Expand()
+                                Return Post(Sub() f.TreeView1.SelectedNode = Node(f, "Archive\2019"))
+                            End Function,
+                            Function() f.TreeView1.SelectedNode.Text = "2019" AndAlso Post(Sub() f.cmdOK.PerformClick()))
+                   f.ShowIt()
+               End Sub)
+        Assert.Empty(Ui.Boxes)
+        Assert.Equal("Choose Outlook Folder(s)|Personal Folders\Inbox|+" & Line("Personal Folders\Inbox") & "|Expanding subfolders...", loaded)
+        Assert.Equal(m_stores.Folder("Archive\2019").EntryID, m_chosen.Values.Single().EntryId)
+        Assert.False(f.Visible)
+        Assert.Equal("\\Archive\2019", GetSetting(GetAppTitle(), m_section, "MRUFolder1"))
+        Assert.Equal("\\Personal Folders\Calendar", GetSetting(GetAppTitle(), m_section, "MRUFolder2"))
+    End Sub
+
+    <Fact>
+    Public Sub TickedFoldersAreChosenAndWrittenToTheTopOfTheHistory()
+        SaveSetting(GetAppTitle(), m_section, "FolderHistory0", Line("Archive\2019"))
+        Dim f As frmChooseOutlookFoldersWithHistory = Nothing
+        Ui.Run(Sub()
+                   f = Chooser(False, "Personal Folders\Calendar")
+                   Ui.Steps(Function()
+                                If Not Ready(f) Then Return False
+                                Node(f, "Personal Folders\Projects").Expand()
+                                Node(f, "Personal Folders\Inbox").Checked = True
+                                Node(f, "Personal Folders\Projects\Alpha").Checked = True
+                                Return Post(Sub() f.cmdOK.PerformClick())
+                            End Function)
+                   f.ShowIt()
+               End Sub)
+        Assert.Empty(Ui.Boxes)
+        Assert.Equal("Alpha,Calendar,Inbox", FolderDialogTests.Names(m_chosen.Values))
+        Assert.Equal({Line("Personal Folders\Projects\Alpha"), Line("Personal Folders\Inbox"), Line("Personal Folders\Calendar"), Line("Archive\2019"), ""},
+                     Enumerable.Range(0, 5).Select(Function(i) GetSetting(GetAppTitle(), m_section, "FolderHistory" & i)))
+    End Sub
+
+    ' The preselected and last chosen folders are listed ticked, the history below them; a line and its
+    ' tree node follow each other.
+    <Fact>
+    Public Sub TheHistoryIsListedAndATickedLineReturnsItsFolder()
+        SaveSetting(GetAppTitle(), m_section, "FolderHistory0", Line("Personal Folders\Projects\Alpha"))
+        SaveSetting(GetAppTitle(), m_section, "FolderHistory1", Line("Archive\2019"))
+        Dim f As frmChooseOutlookFoldersWithHistory = Nothing
+        Dim listed As String = ""
+        Dim followed As String = ""
+        Ui.Run(Sub()
+                   f = Chooser(False, "Personal Folders\Projects\Beta")
+                   f.LastFolderChosen = "\\Personal Folders\Inbox"
+                   Ui.Steps(Function()
+                                If Not Ready(f) Then Return False
+                                listed = Lines(f)
+                                f.CLBRecentlyUsed.SetItemChecked(2, True)
+                                followed = Node(f, "Personal Folders\Projects\Alpha").Checked & "|" & f.TreeView1.SelectedNode.FullPath
+                                Node(f, "Personal Folders\Projects\Beta").Checked = False
+                                followed &= "|" & f.CLBRecentlyUsed.GetItemChecked(0)
+                                Return Post(Sub() f.cmdOK.PerformClick())
+                            End Function)
+                   f.ShowIt()
+               End Sub)
+        Assert.Empty(Ui.Boxes)
+        Assert.Equal(String.Join("|", "+" & Line("Personal Folders\Projects\Beta"), "+" & Line("Personal Folders\Inbox"),
+                                 "-" & Line("Personal Folders\Projects\Alpha"), "-" & Line("Archive\2019")), listed)
+        Assert.Equal("True|Personal Folders\Projects\Alpha|False", followed)
+        Assert.Contains(m_stores.Key("Personal Folders\Projects\Alpha"), m_chosen.Keys)
+        Assert.DoesNotContain(m_stores.Key("Personal Folders\Projects\Beta"), m_chosen.Keys)
+    End Sub
+
+    <Fact>
+    Public Sub NewFolderAndClearAllThenCancelHidesWithoutTheEvent()
+        Dim f As frmChooseOutlookFoldersWithHistory = Nothing
+        Dim count As Integer
+        Ui.Run(Sub()
+                   f = Chooser(False, "Personal Folders\Projects\Beta")
+                   Ui.Steps(Function() Ready(f) AndAlso Post(Sub() f.TreeView1.SelectedNode = Node(f, "Personal Folders\Projects\Alpha")),
+                            Function() f.TreeView1.SelectedNode.Text = "Alpha" AndAlso Post(Sub() f.cmdNewFolder.PerformClick()),
+                            Function() NameTheNewFolder("Reports"),
+                            Function()
+                                Dim made As TreeNode = f.TreeView1.SelectedNode
+                                If made.FullPath <> "Personal Folders\Projects\Alpha\Reports" Then Return False
+                                made.Checked = True
+                                f.cmdClear.PerformClick()
+                                count = f.TreeView1.Nodes.Cast(Of TreeNode).Sum(Function(n) FolderDialogTests.Ticked(n)) + f.CLBRecentlyUsed.CheckedItems.Count
+                                Return Post(Sub() f.cmdCancel.PerformClick())
+                            End Function)
+                   f.ShowIt()
+               End Sub)
+        Assert.Empty(Ui.Boxes)
+        Assert.Equal("Reports", m_stores.Folder("Personal Folders\Projects\Alpha\Reports").Name)
+        Assert.Equal(0, count)
+        Assert.Null(m_chosen)
+        Assert.False(f.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub EscapeRaisesTheEventWithTheCurrentList()
+        Dim f As frmChooseOutlookFoldersWithHistory = Nothing
+        Ui.Run(Sub()
+                   f = Chooser(False, "Personal Folders\Projects\Beta")
+                   Ui.Steps(Function()
+                                If Not Ready(f) Then Return False
+                                Node(f, "Personal Folders\Inbox").Checked = True
+                                ' Escape pressed in the tree: the key-down message the tree gets from the display.
+                                Dim key As Message = Message.Create(f.TreeView1.Handle, &H100, New IntPtr(Keys.Escape), IntPtr.Zero)
+                                GetType(TreeView).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.TreeView1, {key})
+                                Return Not f.Visible
+                            End Function)
+                   f.ShowIt()
+               End Sub)
+        Assert.Empty(Ui.Boxes)
+        Assert.Equal("Beta,Inbox", FolderDialogTests.Names(m_chosen.Values))
+    End Sub
+
+    ' The caller's Calendar is ticked while the tree loads, so no node is selected or expanded.
+    <Fact>
+    Public Sub NewFolderWithNoFolderSelectedAsksForOne()
+        Ui.Run(Sub()
+                   Dim f As frmChooseOutlookFoldersWithHistory = Chooser(False, "Personal Folders\Calendar")
+                   Ui.Steps(Function() Ready(f) AndAlso f.TreeView1.SelectedNode Is Nothing AndAlso Post(Sub() f.cmdNewFolder.PerformClick()),
+                            Function() Ui.Boxes.Count = 1 AndAlso Post(Sub() f.cmdCancel.PerformClick()))
+                   f.ShowIt()
+               End Sub)
+        Assert.Equal({"Please select the folder that will hold the new folder."}, Ui.Boxes)
+    End Sub
+
+    Private Shared Function NameTheNewFolder(ByVal name As String) As Boolean
+        Dim d As frmNewOutlookFolder = Ui.Open(Of frmNewOutlookFolder)()
+        If d IsNot Nothing Then d.txtFolderName.Text = name : d.cmdOK.PerformClick()
+        Return d IsNot Nothing
+    End Function
+
+    Private Shared Function Post(ByVal action As Action) As Boolean
+        Return FolderDialogTests.Post(action)
+    End Function
+End Class
