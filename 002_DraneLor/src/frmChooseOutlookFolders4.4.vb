@@ -219,6 +219,8 @@ ErrorHandler:
         ' The list is rebuilt from scratch each time. If any folder can't be opened, the error
         ' handler returns False and the list keeps only the paths added before the failure.
         m_folderListFullPaths = New Collection
+        ' With no folder list given (ShowIt then shows the Inbox in bold), no folder is ticked.
+        If m_folderList Is Nothing Then Return True
         Dim X As Integer
         Dim m_folderRDO2 As Redemption.RDOFolder2
         Dim m_folderRDO As Redemption.RDOFolder

@@ -329,6 +329,9 @@ ErrHandler:
         ' between them.
         RaiseEvent FoldersChosen(m_folderList)
 
+        ' The recent-folder boxes call this handler directly, not through the button: the result is
+        ' set here as well, since hiding a modal form alone makes ShowDialog return Cancel under Mono.
+        Me.DialogResult = System.Windows.Forms.DialogResult.OK
         HideIt()
 
     End Sub
@@ -381,9 +384,11 @@ ErrHandler:
     End Sub
     Private Sub cmdClear_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdClear.Click
         On Error GoTo ErrHandler
-        ' Clear All empties the chosen folder list as well as the checkboxes.
+        ' Clear All empties the chosen folder list, and the list of folders wanted with their
+        ' subfolders (Ctrl-ticked), as well as the checkboxes.
         m_folderList = Nothing
         m_folderList = New Collection
+        m_subfoldersWantedList = New Collection
         System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
         ' BeginUpdate must be paired with EndUpdate. The error handler calls EndUpdate and
         ' restores the cursor too, so the tree is not left without redraws.
