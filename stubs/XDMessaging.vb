@@ -74,11 +74,19 @@ Namespace XDMessaging
 
         Private m_mailboxes As New Dictionary(Of String, String)
         Private m_context As System.Threading.SynchronizationContext = System.Threading.SynchronizationContext.Current
-        Private m_timer As System.Threading.Timer
+        Private m_polling As Boolean = True
         Private m_lock As New Object
 
+        ' A thread of its own polls every 100 ms.
         Public Sub New()
-            m_timer = New System.Threading.Timer(AddressOf Poll, Nothing, 100, System.Threading.Timeout.Infinite)
+            Dim poller As New System.Threading.Thread(Sub()
+                                                          Do While m_polling
+                                                              System.Threading.Thread.Sleep(100)
+                                                              Poll()
+                                                          Loop
+                                                      End Sub)
+            poller.IsBackground = True
+            poller.Start()
         End Sub
 
         Public Sub RegisterChannel(ByVal channelName As String) Implements IXDListener.RegisterChannel
@@ -90,7 +98,7 @@ Namespace XDMessaging
             End SyncLock
         End Sub
 
-        Private Sub Poll(ByVal state As Object)
+        Private Sub Poll()
             Dim received As New List(Of XDMessaging.Entities.Listeners.XDMessageEventArgs)
             SyncLock m_lock
                 For Each channel As KeyValuePair(Of String, String) In m_mailboxes
@@ -114,15 +122,11 @@ Namespace XDMessaging
                     m_context.Post(Sub(args As Object) RaiseEvent MessageReceived(Me, CType(args, XDMessaging.Entities.Listeners.XDMessageEventArgs)), e)
                 End If
             Next
-            SyncLock m_lock
-                If m_timer IsNot Nothing Then m_timer.Change(100, System.Threading.Timeout.Infinite)
-            End SyncLock
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
             SyncLock m_lock
-                m_timer.Dispose()
-                m_timer = Nothing
+                m_polling = False
                 For Each mailbox As String In m_mailboxes.Values
                     Try
                         System.IO.Directory.Delete(mailbox, True)
