@@ -23,11 +23,6 @@ Public Module Ui
         thread.SetApartmentState(Threading.ApartmentState.STA)
         thread.Start()
         ready.WaitOne()
-        ' The loop ends before the test domain unloads, so no thread is left to abort in the X11 driver.
-        AddHandler AppDomain.CurrentDomain.DomainUnload, Sub()
-                                                              m_invoker.BeginInvoke(New MethodInvoker(AddressOf Application.ExitThread))
-                                                              thread.Join(5000)
-                                                          End Sub
     End Sub
 
     ' Runs action on the UI thread and waits for it; a step left undone after 30 s fails the run.
