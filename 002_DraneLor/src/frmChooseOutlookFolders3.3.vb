@@ -85,12 +85,10 @@ Partial Public Class frmChooseOutlookFolders3
             m_folderList = Nothing
             m_folderList = New Dictionary(Of String, CFolder)
 
-            ' The caller's own dictionary is kept, not a copy, so later changes on either side are
-            ' shared. Passing Nothing fails at the loop below.
-            m_folderList = value
-
+            ' m_folderList is a copy, so ticks and unticks in the tree leave the caller's dictionary
+            ' alone until OK hands the list back. Passing Nothing fails at the loop below.
             Dim entry As KeyValuePair(Of String, CFolder)
-            For Each entry In m_folderList
+            For Each entry In value
                 ' Each folder already in the list is passed to AddToFolderList by name, entry ID
                 ' and store ID.
                 AddToFolderList(entry.Value.Name, entry.Value.EntryId, entry.Value.StoreId)

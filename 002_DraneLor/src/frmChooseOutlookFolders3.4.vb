@@ -196,7 +196,7 @@ errHandler:
     ''' Writes the same four keys read in NativePickFolder, so the picker reopens where it was
     ''' closed.
     ''' </summary>
-    Private Sub m_pickFoldersDialog_OnBeforeClose(ByRef Cancel As Boolean)
+    Private Sub m_pickFoldersDialog_OnBeforeClose(ByRef Cancel As Boolean) Handles m_pickFoldersDialog.OnBeforeClose
         'Save size and location of folder picker between sessions
         SaveSetting(GetAppTitle, m_engineSection, "ChooseOutlookFoldersTop", m_pickFoldersDialog.Top)
         SaveSetting(GetAppTitle, m_engineSection, "ChooseOutlookFoldersLeft", m_pickFoldersDialog.Left)
@@ -207,7 +207,7 @@ errHandler:
         WriteToLog("Set location and size (height): " & m_pickFoldersDialog.Height, MsgBoxStyle.OkOnly, "frmChooseOutlookFolders3.OnBeforeClose")
         WriteToLog("Set location and size (width): " & m_pickFoldersDialog.Width, MsgBoxStyle.OkOnly, "frmChooseOutlookFolders3.OnBeforeClose")
     End Sub
-    Private Sub m_pickFoldersDialog_OnSelectFolder(ByVal Folder As Redemption.RDOFolder, ByRef EnableOkButton As Boolean)
+    Private Sub m_pickFoldersDialog_OnSelectFolder(ByVal Folder As Redemption.RDOFolder, ByRef EnableOkButton As Boolean) Handles m_pickFoldersDialog.OnSelectFolder
         On Error GoTo errHandler
         Dim msg As String
         Dim folderPath As String
@@ -279,7 +279,7 @@ errHandler:
         Dim rdoFolder As Redemption.RDOFolder2
         Dim eligibleFolder As CFolder
         If m_pickedMRU = True Then
-            eligibleFolder = m_folderList.Item(1)
+            eligibleFolder = m_folderList.Values.First()
             rdoSession = CreateObject("SSOutlook.SSRDOSession")
             rdoSession.MAPIOBJECT = m_nameSpace.MAPIOBJECT
             rdoFolder = GetRDOFolder(eligibleFolder.EntryId, eligibleFolder.StoreId, "")

@@ -290,8 +290,7 @@ vbErrorHandler:
 
                 iLine = 40
                 'look for the root folders we just chose to process user preferences into placing into memory/cache
-                For i = 1 To m_folderList.Count
-                    myFolder = m_folderList.Item(CStr(i))
+                For Each myFolder In m_folderList.Values
 
                     ''027-177 Comparing both EntryId and store EntryId works following the migration to the cloud (Entry Id only unique by store)
                     myRDOFolder = GetRDOFolder(myFolder.EntryId, myFolder.StoreId, "")
@@ -301,13 +300,12 @@ vbErrorHandler:
 
                     myRDOFolder = Nothing
                     myFolder = Nothing
-                Next i
+                Next
 
                 iLine = 42
 
                 'look for the subfolders to process 
-                For i = 1 To m_subfoldersWantedList.Count
-                    myFolder = m_subfoldersWantedList.Item(CStr(i))
+                For Each myFolder In m_subfoldersWantedList.Values
 
                     myRDOFolder = GetRDOFolder(myFolder.EntryId, myFolder.StoreId, "")
 
@@ -320,7 +318,7 @@ vbErrorHandler:
 
                     myRDOFolder = Nothing
                     myFolder = Nothing
-                Next i
+                Next
 
                 'Loading the Treeview content with folders is now done when the user selects Each Tab individually
 
@@ -592,11 +590,11 @@ vbErrorHandler:
         ' before comparing. On error the result stays False.
         lookForPath = "\\" & nodeFullPath
 
-        For i = 1 To m_folderListFullPaths.Count
-            If m_folderListFullPaths.Item(CStr(i)) = lookForPath Then
+        For Each fullPath As String In m_folderListFullPaths.Values
+            If fullPath = lookForPath Then
                 Return True
             End If
-        Next i
+        Next
 
 
         Exit Function
@@ -627,8 +625,7 @@ vbErrorHandler:
         Dim myFolder As CFolder
         Dim msg As String
 
-        For i = 1 To m_folderList.Count
-            myFolder = m_folderList.Item(CStr(i))
+        For Each myFolder In m_folderList.Values
             ' "Uninitialized" entries are resolved by name, and only for Inbox and Contacts. Any
             ' other name reports an error and falls through to the Nothing branch below.
             If myFolder.EntryId = "Uninitialized" Then
@@ -682,7 +679,7 @@ vbErrorHandler:
             ' Clearing the folder here keeps an unresolved entry in a later pass from reusing the
             ' previous folder.
             myRDOFolder = Nothing
-        Next i
+        Next
 
 
         Return True

@@ -463,9 +463,11 @@ ErrHandler:
             cFolder.Name = subfolder.Name
             cFolder.EntryId = subfolder.EntryID
             cFolder.StoreId = subfolder.StoreID
-            ' Subfolders are added without a presence test. A key already present raises an error,
-            ' which, like any error here, ends the walk silently with the list as filled so far.
-            m_folderList.Add(cFolder.EntryId & ":" & cFolder.StoreId, cFolder)
+            ' Like the root, each subfolder is added only if absent. Any error here ends the walk
+            ' silently with the list as filled so far.
+            If Not m_folderList.ContainsKey(cFolder.EntryId & ":" & cFolder.StoreId) Then
+                m_folderList.Add(cFolder.EntryId & ":" & cFolder.StoreId, cFolder)
+            End If
 
             If subfolder.Folders IsNot Nothing Then
                 If subfolder.Folders.Count > 0 Then

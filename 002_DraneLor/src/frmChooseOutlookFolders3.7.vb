@@ -97,7 +97,7 @@ ErrHandler:
     ''' <summary>
     ''' Slots 2 to 15 repeat the steps of slot 1 with their own index. Change them together.
     ''' </summary>
-    Private Sub txtMRUFolder2_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub txtMRUFolder2_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtMRUFolder2.DoubleClick
 
         m_folderList = Nothing
         m_folderList = New Generic.Dictionary(Of String, CFolder)
@@ -121,7 +121,7 @@ ErrHandler:
         cmdOk_Click(Me.cmdOK, New System.EventArgs())
     End Sub
 
-    Private Sub txtMRUFolder3_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub txtMRUFolder3_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtMRUFolder3.DoubleClick
 
         m_folderList = Nothing
         m_folderList = New Generic.Dictionary(Of String, CFolder)
@@ -145,7 +145,7 @@ ErrHandler:
         cmdOk_Click(Me.cmdOK, New System.EventArgs())
     End Sub
 
-    Private Sub txtMRUFolder4_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub txtMRUFolder4_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtMRUFolder4.DoubleClick
 
         m_folderList = Nothing
         m_folderList = New Generic.Dictionary(Of String, CFolder)
@@ -169,7 +169,7 @@ ErrHandler:
         cmdOk_Click(Me.cmdOK, New System.EventArgs())
     End Sub
 
-    Private Sub txtMRUFolder5_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub txtMRUFolder5_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtMRUFolder5.DoubleClick
 
         m_folderList = Nothing
         m_folderList = New Generic.Dictionary(Of String, CFolder)
@@ -193,7 +193,7 @@ ErrHandler:
         cmdOk_Click(Me.cmdOK, New System.EventArgs())
     End Sub
 
-    Private Sub txtMRUFolder6_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub txtMRUFolder6_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtMRUFolder6.DoubleClick
 
         m_folderList = Nothing
         m_folderList = New Generic.Dictionary(Of String, CFolder)
@@ -217,7 +217,7 @@ ErrHandler:
         cmdOk_Click(Me.cmdOK, New System.EventArgs())
     End Sub
 
-    Private Sub txtMRUFolder7_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub txtMRUFolder7_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtMRUFolder7.DoubleClick
 
         m_folderList = Nothing
         m_folderList = New Generic.Dictionary(Of String, CFolder)
@@ -241,7 +241,7 @@ ErrHandler:
         cmdOk_Click(Me.cmdOK, New System.EventArgs())
     End Sub
 
-    Private Sub txtMRUFolder8_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub txtMRUFolder8_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtMRUFolder8.DoubleClick
 
         m_folderList = Nothing
         m_folderList = New Generic.Dictionary(Of String, CFolder)
@@ -265,7 +265,7 @@ ErrHandler:
         cmdOk_Click(Me.cmdOK, New System.EventArgs())
     End Sub
 
-    Private Sub txtMRUFolder9_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub txtMRUFolder9_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtMRUFolder9.DoubleClick
 
         m_folderList = Nothing
         m_folderList = New Generic.Dictionary(Of String, CFolder)
@@ -289,7 +289,7 @@ ErrHandler:
         cmdOk_Click(Me.cmdOK, New System.EventArgs())
     End Sub
 
-    Private Sub txtMRUFolder10_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub txtMRUFolder10_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtMRUFolder10.DoubleClick
 
         m_folderList = Nothing
         m_folderList = New Generic.Dictionary(Of String, CFolder)
@@ -313,7 +313,7 @@ ErrHandler:
         cmdOk_Click(Me.cmdOK, New System.EventArgs())
     End Sub
 
-    Private Sub txtMRUFolder11_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub txtMRUFolder11_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtMRUFolder11.DoubleClick
 
         m_folderList = Nothing
         m_folderList = New Generic.Dictionary(Of String, CFolder)
@@ -337,7 +337,7 @@ ErrHandler:
         cmdOk_Click(Me.cmdOK, New System.EventArgs())
     End Sub
 
-    Private Sub txtMRUFolder12_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub txtMRUFolder12_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtMRUFolder12.DoubleClick
 
         m_folderList = Nothing
         m_folderList = New Generic.Dictionary(Of String, CFolder)
@@ -361,7 +361,7 @@ ErrHandler:
         cmdOk_Click(Me.cmdOK, New System.EventArgs())
     End Sub
 
-    Private Sub txtMRUFolder13_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub txtMRUFolder13_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtMRUFolder13.DoubleClick
 
         m_folderList = Nothing
         m_folderList = New Generic.Dictionary(Of String, CFolder)
@@ -385,7 +385,7 @@ ErrHandler:
         cmdOk_Click(Me.cmdOK, New System.EventArgs())
     End Sub
 
-    Private Sub txtMRUFolder14_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub txtMRUFolder14_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtMRUFolder14.DoubleClick
 
         m_folderList = Nothing
         m_folderList = New Generic.Dictionary(Of String, CFolder)
@@ -409,7 +409,7 @@ ErrHandler:
         cmdOk_Click(Me.cmdOK, New System.EventArgs())
     End Sub
 
-    Private Sub txtMRUFolder15_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub txtMRUFolder15_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtMRUFolder15.DoubleClick
 
         m_folderList = Nothing
         m_folderList = New Generic.Dictionary(Of String, CFolder)

@@ -140,8 +140,6 @@ Partial Public Class frmChooseOutlookFolders3
         Me.vsIndexTab1.SelectedIndex = 0
         Me.vsIndexTab1.SelectedTabBold = True
 
-        VerifyMRUList()
-
         line = 8
         ' Single mode has no check boxes and no Clear button. Multi mode starts each load with an
         ' empty m_subfoldersWantedList.
@@ -336,6 +334,9 @@ Partial Public Class frmChooseOutlookFolders3
         m_rdoSession = CreateObject("SSOutlook.SSRDOSession")
         m_rdoSession.MAPIOBJECT = m_nameSpace.MAPIOBJECT
 
+        ' Drops the recent-folder settings whose folder is gone; it needs the session above.
+        VerifyMRUList()
+
         line = 12
         If (Not m_imageListLoaded) Then
             LoadImageList()
@@ -424,9 +425,8 @@ Partial Public Class frmChooseOutlookFolders3
 			If (m_folderList IsNot Nothing) Then
                 If (m_folderList.Count > 0) Then
                     line = 36
-                    ' The integer converts to the String key "1". This looks up that key, not the
-                    ' first entry by position.
-                    folder = m_folderList.Item(1)
+                    ' The first entry of the list, in the order it was filled.
+                    folder = m_folderList.Values.First()
 
                     entryId = folder.EntryId
                     storeId = folder.StoreId
@@ -512,6 +512,8 @@ Partial Public Class frmChooseOutlookFolders3
         Me.TreeView1.Sorted = True
         ' Reached only on success. The error path leaves m_keepGoing and m_folderIndex unchanged.
         m_keepGoing = True
+        ' Its first tick clears m_initializing once the dialog is up.
+        Timer1.Start()
         Exit Sub
 
 ErrorHandler:
