@@ -69,18 +69,6 @@ Namespace ADODB
             End Get
         End Property
 
-        Public ReadOnly Property EOF As Boolean
-            Get
-                Return m_position >= m_rows.Count
-            End Get
-        End Property
-
-        Public ReadOnly Property BOF As Boolean
-            Get
-                Return m_position < 0 Or m_rows.Count = 0
-            End Get
-        End Property
-
         Public Sub MoveFirst()
             m_position = 0
         End Sub
@@ -116,8 +104,8 @@ Namespace ADODB
 
         Public ReadOnly Property Fields As Fields
             Get
-                If EOF Then Throw New System.Runtime.InteropServices.COMException("Either BOF or EOF is True, or the current record has been deleted.")
-                Return New Fields(m_names, m_rows(m_position))
+                If m_position >= m_rows.Count Then Throw New System.Runtime.InteropServices.COMException("Either BOF or EOF is True, or the current record has been deleted.")
+                Return New Fields(Me, m_rows(m_position))
             End Get
         End Property
 
@@ -129,39 +117,27 @@ Namespace ADODB
         End Function
     End Class
 
-    ' The current row's fields, by name or by position from 0.
+    ' The current row's fields, by name.
     Public Class Fields
-        Private m_names As String()
+        Private m_recordset As Recordset
         Private m_row As Object()
 
-        Friend Sub New(ByVal names As String(), ByVal row As Object())
-            m_names = names
+        Friend Sub New(ByVal recordset As Recordset, ByVal row As Object())
+            m_recordset = recordset
             m_row = row
         End Sub
 
-        Public ReadOnly Property Count As Integer
+        Default Public ReadOnly Property Item(ByVal name As String) As Field
             Get
-                Return m_names.Length
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal index As Object) As Field
-            Get
-                If Not TypeOf index Is String Then Return New Field(m_names(CInt(index)), m_row(CInt(index)))
-                For i As Integer = 0 To m_names.Length - 1
-                    If String.Compare(m_names(i), CStr(index), True) = 0 Then Return New Field(m_names(i), m_row(i))
-                Next
-                Throw New System.Runtime.InteropServices.COMException("Item cannot be found in the collection corresponding to the requested name or ordinal: " & CStr(index))
+                Return New Field(m_row(m_recordset.ColumnIndex(name)))
             End Get
         End Property
     End Class
 
     Public Class Field
-        Public ReadOnly Property Name As String
         Public ReadOnly Property Value As Object
 
-        Friend Sub New(ByVal name As String, ByVal value As Object)
-            Me.Name = name
+        Friend Sub New(ByVal value As Object)
             Me.Value = value
         End Sub
     End Class

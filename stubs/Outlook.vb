@@ -210,13 +210,6 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        Public ReadOnly Property Parent As Object
-            Get
-                If m_parent Is Nothing Then Return m_nameSpace
-                Return m_parent
-            End Get
-        End Property
-
         Public ReadOnly Property Folders As Folders
             Get
                 Return New Folders(m_children, CType(Me, Folder))
@@ -287,8 +280,6 @@ Namespace Microsoft.Office.Interop.Outlook
     End Class
 
     Public Class Folders
-        Implements IEnumerable
-
         Private m_list As List(Of Folder)
         Private m_owner As Folder
 
@@ -337,32 +328,14 @@ Namespace Microsoft.Office.Interop.Outlook
             End Select
             Return OlItemType.olMailItem
         End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return m_list.GetEnumerator()
-        End Function
     End Class
 
     Public Class Items
-        Implements IEnumerable
-
         Private m_folder As Folder
 
         Friend Sub New(ByVal folder As Folder)
             m_folder = folder
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return m_folder.m_items.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal index As Integer) As Object
-            Get
-                Return m_folder.m_items(index - 1)
-            End Get
-        End Property
 
         Public Function Add(Optional ByVal type As Object = OlItemType.olMailItem) As Object
             Dim newItem As OutlookItem
@@ -381,10 +354,6 @@ Namespace Microsoft.Office.Interop.Outlook
             m_folder.m_items.Add(newItem)
             Return newItem
         End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return m_folder.m_items.GetEnumerator()
-        End Function
     End Class
 
     ' What every item kind has: its text, format, attachments, MAPI properties and inspector.
@@ -402,7 +371,6 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Property SenderEmailAddress As String = ""
         ' olFullItem (1), or olHeaderOnly (0) for a header that came without its item.
         Public Property DownloadState As Integer = 1
-        Public Property Saved As Boolean
         Private m_markForDownload As Integer
         Public ReadOnly Property Attachments As New Attachments
 
@@ -411,12 +379,6 @@ Namespace Microsoft.Office.Interop.Outlook
         Public ReadOnly Property Application As Application
             Get
                 Return m_application
-            End Get
-        End Property
-
-        Public ReadOnly Property Parent As Object
-            Get
-                Return m_folder
             End Get
         End Property
 
@@ -462,7 +424,6 @@ Namespace Microsoft.Office.Interop.Outlook
 
         ' Saving records the session's current user as the last modifier (PR_LAST_MODIFIER_NAME).
         Public Sub Save()
-            Saved = True
             m_properties(&H3FFA001E) = m_application.GetNamespace("MAPI").CurrentUser.Name
         End Sub
     End Class
@@ -582,12 +543,6 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        Public ReadOnly Property CurrentItem As Object
-            Get
-                Return m_item
-            End Get
-        End Property
-
         Public Sub Activate()
             m_item.m_application.m_activeInspector = CType(Me, Inspector)
         End Sub
@@ -615,8 +570,6 @@ Namespace Microsoft.Office.Interop.Outlook
     End Class
 
     Public Class Attachments
-        Implements IEnumerable
-
         Private m_list As New List(Of Attachment)
 
         Public ReadOnly Property Count As Integer
@@ -639,10 +592,6 @@ Namespace Microsoft.Office.Interop.Outlook
             newAttachment.DisplayName = If(displayName Is Nothing, newAttachment.FileName, CStr(displayName))
             m_list.Add(newAttachment)
             Return newAttachment
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return m_list.GetEnumerator()
         End Function
     End Class
 

@@ -119,7 +119,6 @@ Namespace Redemption
     End Class
 
     Public Class RDOStores
-        Implements IEnumerable
 
         Private m_session As RDOSession
 
@@ -138,14 +137,6 @@ Namespace Redemption
                 Return New RDOStore(m_session, m_session.NameSpace.m_stores(CInt(index) - 1))
             End Get
         End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Dim list As New List(Of RDOStore)
-            For i As Integer = 1 To Count
-                list.Add(Item(i))
-            Next
-            Return list.GetEnumerator()
-        End Function
     End Class
 
     Public Class RDOStore
@@ -179,12 +170,6 @@ Namespace Redemption
         End Property
 
         Public ReadOnly Property IPMRootFolder As RDOFolder
-            Get
-                Return m_session.Wrap(m_root)
-            End Get
-        End Property
-
-        Public ReadOnly Property RootFolder As RDOFolder
             Get
                 Return m_session.Wrap(m_root)
             End Get
@@ -266,7 +251,6 @@ Namespace Redemption
     End Class
 
     Public Class RDOFolders
-        Implements IEnumerable
 
         Private m_parent As RDOFolder
 
@@ -299,14 +283,6 @@ Namespace Redemption
                 Return New MAPITable(m_parent)
             End Get
         End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Dim list As New List(Of RDOFolder)
-            For i As Integer = 1 To Count
-                list.Add(Item(i))
-            Next
-            Return list.GetEnumerator()
-        End Function
     End Class
 
     ' The subfolders of one folder as rows, queried with the SQL SELECT the folder dialogs send.

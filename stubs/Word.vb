@@ -104,18 +104,6 @@ Namespace Microsoft.Office.Interop.Word
             m_end = [end]
         End Sub
 
-        Public ReadOnly Property Start As Integer
-            Get
-                Return m_start
-            End Get
-        End Property
-
-        Public ReadOnly Property [End] As Integer
-            Get
-                Return m_end
-            End Get
-        End Property
-
         ' Setting the text replaces what the range covers; the range then covers the new text.
         Public Property Text As String
             Get

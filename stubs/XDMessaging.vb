@@ -109,7 +109,7 @@ Namespace XDMessaging
                         Try
                             Dim message As String = System.IO.File.ReadAllText(messageFile, System.Text.Encoding.UTF8)
                             System.IO.File.Delete(messageFile)
-                            received.Add(New XDMessaging.Entities.Listeners.XDMessageEventArgs(New XDMessaging.Entities.Listeners.DataGram(channel.Key, message)))
+                            received.Add(New XDMessaging.Entities.Listeners.XDMessageEventArgs(New XDMessaging.Entities.Listeners.DataGram(message)))
                         Catch ex As System.IO.IOException
                         End Try
                     Next
@@ -141,11 +141,9 @@ End Namespace
 
 Namespace XDMessaging.Entities.Listeners
     Public Class DataGram
-        Public ReadOnly Property Channel As String
         Public ReadOnly Property Message As String
 
-        Public Sub New(ByVal channel As String, ByVal message As String)
-            Me.Channel = channel
+        Public Sub New(ByVal message As String)
             Me.Message = message
         End Sub
     End Class
