@@ -1,3 +1,4 @@
+Imports Outlook = Microsoft.Office.Interop.Outlook
 Imports DraneLor
 
 ' frmChooseOutlookFoldersWithHistory opened with ShowIt (as an add-in would) over the stores of FolderDialogTests,
@@ -7,6 +8,7 @@ Public Class FolderDialogHistoryTests
 
     Private m_stores As New FolderDialogTests
     Private m_chosen As Dictionary(Of String, CFolder)
+    Private m_given As Dictionary(Of String, CFolder)
 
     Public Sub Dispose() Implements IDisposable.Dispose
         For i As Integer = 0 To 19
@@ -21,6 +23,7 @@ Public Class FolderDialogHistoryTests
         For Each p As String In paths
             list.Add(m_stores.Key(p), m_stores.Entry(p))
         Next
+        m_given = list
         Dim f As New frmChooseOutlookFoldersWithHistory With {.Application = m_stores.m_app, .SingleFolderOnly = singleFolder, .folderList = list, .MainLabel = "Choose"}
         AddHandler f.FoldersChosen, Sub(ByRef c As Dictionary(Of String, CFolder)) m_chosen = c
         Return f
@@ -121,7 +124,7 @@ Public Class FolderDialogHistoryTests
     End Sub
 
     <Fact>
-    Public Sub NewFolderAndClearAllThenCancelHidesWithoutTheEvent()
+    Public Sub NewFolderAndClearAllThenCancelHidesWithoutTheEventAndLeavesTheCallersList()
         Dim f As frmChooseOutlookFoldersWithHistory = Nothing
         Dim count As Integer
         Ui.Run(Sub()
@@ -144,6 +147,117 @@ Public Class FolderDialogHistoryTests
         Assert.Equal(0, count)
         Assert.Null(m_chosen)
         Assert.False(f.Visible)
+        Assert.Equal(m_stores.Key("Personal Folders\Projects\Beta"), m_given.Keys.Single())
+    End Sub
+
+    ' With the setting, the native picker opens on the caller's folder: single mode returns the folder
+    ' picked, multiple mode the ones ticked; the caller's list stays as it was.
+    <Fact>
+    Public Sub NativePickerOpensOnTheCallersFolderAndReturnsTheChosenOnes()
+        SaveSetting(GetAppTitle(), m_section, "UseNativeOutlookPickFolders", "1")
+        Dim p As Outlook.FolderPicker = Nothing
+        Dim shown As DateTime
+        Dim preselected As String = ""
+        Dim picked As New List(Of Boolean)
+        Ui.Run(Sub()
+                   Dim f As frmChooseOutlookFoldersWithHistory = Chooser(True, "Personal Folders\Projects\Beta")
+                   Ui.Steps(Function()
+                                p = Ui.Open(Of Outlook.FolderPicker)()
+                                shown = DateTime.Now
+                                Return p IsNot Nothing
+                            End Function,
+                            Function()
+                                If DateTime.Now < shown.AddMilliseconds(300) Then Return False
+                                preselected = p.TreeView1.SelectedNode.FullPath
+                                Return Post(Sub() p.TreeView1.SelectedNode = FolderDialogTests.Node(p.TreeView1, "Personal Folders\Projects\Alpha"))
+                            End Function,
+                            Function() p.cmdOK.Enabled AndAlso p.TreeView1.SelectedNode.Text = "Alpha" AndAlso Post(Sub() p.cmdOK.PerformClick()))
+                   picked.Add(f.ShowIt())
+               End Sub)
+        Assert.Equal("Personal Folders\Projects\Beta", preselected)
+        Assert.Equal(m_stores.Key("Personal Folders\Projects\Alpha"), m_chosen.Keys.Single())
+        Assert.Equal(m_stores.Key("Personal Folders\Projects\Beta"), m_given.Keys.Single())
+        Ui.Run(Sub()
+                   Dim f As frmChooseOutlookFoldersWithHistory = Chooser(False, "Personal Folders\Projects\Beta")
+                   Ui.Steps(Function()
+                                p = Ui.Open(Of Outlook.FolderPicker)()
+                                If p Is Nothing Then Return False
+                                preselected = FolderDialogTests.Node(p.TreeView1, "Personal Folders\Projects\Beta").Checked
+                                FolderDialogTests.Node(p.TreeView1, "Personal Folders\Projects\Beta").Checked = False
+                                FolderDialogTests.Node(p.TreeView1, "Personal Folders\Inbox").Checked = True
+                                FolderDialogTests.Node(p.TreeView1, "Personal Folders\Projects\Alpha").Checked = True
+                                Return Post(Sub() p.cmdOK.PerformClick())
+                            End Function)
+                   picked.Add(f.ShowIt())
+               End Sub)
+        Assert.Equal("True", preselected)
+        Assert.Equal({True, True}, picked)
+        Assert.Equal("Alpha,Inbox", FolderDialogTests.Names(m_chosen.Values))
+    End Sub
+
+    ' Every chooser in multiple mode, the caller's list holding Beta: Inbox ticked, Projects Ctrl-ticked,
+    ' then Clear all leaves nothing ticked, and OK returns Calendar alone, ticked after it.
+    <Fact>
+    Public Sub ClearAllForgetsTheCtrlTickedFoldersInEveryChooser()
+        Const beta As String = "Personal Folders\Projects\Beta"
+        Dim notes As New List(Of String)
+        Dim list As Dictionary(Of String, CFolder) = Nothing
+        Dim choosers As New List(Of Func(Of IEnumerable)) From {
+            Function()
+                ClearAll(Of frmChooseOutlookFolders)(Function(f) Not f.Timer1.Enabled, notes)
+                list = New Dictionary(Of String, CFolder) From {{m_stores.Key(beta), m_stores.Entry(beta)}}
+                Call New CExtendedMAPIProperties().PickOutlookFolders(m_stores.m_app, True, list, "Choose")
+                Return list.Values
+            End Function,
+            Function()
+                ClearAll(Of frmChooseOutlookFolders3)(Function(f) f.TreeView1.Sorted AndAlso Not f.Timer1.Enabled, notes)
+                list = New Dictionary(Of String, CFolder) From {{m_stores.Key(beta), m_stores.Entry(beta)}}
+                Call New CExtendedMAPIProperties().PickOutlookFolders1(m_stores.m_app, True, list, "Choose")
+                Return list.Values
+            End Function,
+            Function()
+                ClearAll(Of frmChooseOutlookFolders5)(Function(f) Not f.Timer1.Enabled, notes)
+                Dim f5 As New frmChooseOutlookFolders5 With {.Application = m_stores.m_app, .SingleFolderOnly = False, .folderList = New Collection From {m_stores.Entry(beta)}, .MainLabel = "Choose"}
+                f5.ShowIt()
+                Return f5.folderList
+            End Function,
+            Function()
+                ClearAll(Of frmChooseOutlookFoldersWithHistory)(Function(f) Not f.Timer1.Enabled, notes)
+                Chooser(False, beta).ShowIt()
+                Return m_chosen.Values
+            End Function,
+            Function()
+                ClearAll(Of frmChooseOutlookFolders2)(Function(f) True, notes)
+                Dim f2 As New frmChooseOutlookFolders2 With {.Application = m_stores.m_app, .SingleFolderOnly = False, .folderList = New Collection From {m_stores.Entry(beta)}}
+                f2.ShowIt()
+                Return f2.folderList
+            End Function}
+        For Each chooser As Func(Of IEnumerable) In choosers
+            Ui.Run(Sub() notes.Add(FolderDialogTests.Names(chooser()) & "|" & String.Join("|", Ui.Boxes)))
+        Next
+        Assert.Equal(Enumerable.Repeat({"0", "Calendar|"}, 5).SelectMany(Function(n) n), notes)
+    End Sub
+
+    ' Once the open chooser T is ready: ticks Inbox, Ctrl-ticks Projects and presses Clear all; then
+    ' notes the ticks left, ticks Calendar and presses OK.
+    Private Shared Sub ClearAll(Of T As Form)(ByVal ready As Func(Of T, Boolean), ByVal notes As List(Of String))
+        Dim f As T = Nothing
+        Dim tree As Func(Of TreeView) = Function() CType(f.Controls.Find("TreeView1", True)(0), TreeView)
+        Dim press As Func(Of String, Boolean) = Function(name) Post(Sub() CType(f.Controls.Find(name, True)(0), Button).PerformClick())
+        Ui.Steps(Function()
+                     f = Ui.Open(Of T)()
+                     If f Is Nothing OrElse Not ready(f) Then Return False
+                     FolderDialogTests.Node(tree(), "Personal Folders\Inbox").Checked = True
+                     FolderDialogTests.HoldCtrl(True)
+                     FolderDialogTests.Node(tree(), "Personal Folders\Projects").Checked = True
+                     FolderDialogTests.HoldCtrl(False)
+                     Return press("cmdClear")
+                 End Function,
+                 Function()
+                     notes.Add(CStr(tree().Nodes.Cast(Of TreeNode).Sum(Function(n) FolderDialogTests.Ticked(n))))
+                     FolderDialogTests.Node(tree(), "Personal Folders\Calendar").Checked = True
+                     Return press("cmdOK")
+                 End Function)
     End Sub
 
     <Fact>

@@ -559,11 +559,11 @@ ErrorHandler:
         Dim myNode As System.Windows.Forms.TreeNode
         Dim collapseFound As Boolean
 
-        ' The list is emptied directly because AfterCheck is suppressed while unchecking. The
-        ' subfolders-wanted list is not touched here.
+        ' The lists are emptied directly because AfterCheck is suppressed while unchecking.
         m_initializing = True
         m_folderList = Nothing
         m_folderList = New Dictionary(Of String, CFolder)
+        m_subfoldersWantedList = New Dictionary(Of String, CFolder)
 
         Cursor.Current = Cursors.WaitCursor
 

@@ -994,9 +994,23 @@ L0:
             End If
             theFolder = Nothing
         Next index
+        ' Ctrl-ticked folders are forgotten too, and their branches unticked.
+        For Each theFolder In m_subfoldersWantedList
+            myOutlookFolder = GetOutlookFolder(theFolder.EntryId, theFolder.StoreId)
+            If Not myOutlookFolder Is Nothing Then myTreeNode = WalkTheNodes(myOutlookFolder.FolderPath)
+            If Not myTreeNode Is Nothing Then UncheckNodeAndChildren(myTreeNode)
+            myTreeNode = Nothing
+        Next
+        m_subfoldersWantedList = New Collection
         Exit Sub
 L0:
         Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxStyle.OkOnly,
                        m_section & ".ClearAll")
+    End Sub
+    Private Sub UncheckNodeAndChildren(ByVal theNode As TreeNode)
+        theNode.Checked = False
+        For Each childNode As TreeNode In theNode.Nodes
+            UncheckNodeAndChildren(childNode)
+        Next
     End Sub
 End Class

@@ -473,6 +473,7 @@ errHandler:
         m_initializing = True
         Me.m_folderList = Nothing
         Me.m_folderList = New Dictionary(Of String, CFolder)
+        Me.m_subfoldersWantedList = New Dictionary(Of String, CFolder)
         Cursor.Current = Cursors.WaitCursor
         ' Redraw is held off during the expand and uncheck pass. EndUpdate and the reset of
         ' m_initializing run on both the normal and the error exit.

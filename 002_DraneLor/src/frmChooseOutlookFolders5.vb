@@ -642,12 +642,13 @@ PROC_ERR:
         Dim I As Integer
         Dim fExpanded As Boolean
 
-        ' This mutes AfterCheck, so unchecking each node does not edit the lists; m_folderList is
+        ' This mutes AfterCheck, so unchecking each node does not edit the lists; they are
         ' reset directly instead. The flag is cleared at the end here, not by Timer1.
         m_initializing = True
 
         m_folderList = Nothing
         m_folderList = New Collection
+        m_subfoldersWantedList = New Collection
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
 
         TreeView1.BeginUpdate()

@@ -131,9 +131,9 @@ Public Class frmChooseOutlookFoldersWithHistory
     End Property
 
     ''' <summary>
-    ''' The list becomes the caller's own dictionary, not a copy. Each entry is then passed to
-    ''' AddToFolderList, which adds an "EntryId:StoreId" key unless that key already exists, and
-    ''' ticks the recently-used line.
+    ''' The list is a copy of the caller's dictionary, so Cancel leaves that alone. Each entry is
+    ''' then passed to AddToFolderList, which adds an "EntryId:StoreId" key unless that key already
+    ''' exists, and ticks the recently-used line.
     ''' </summary>
     Public Property folderList() As System.Collections.Generic.Dictionary(Of String, CFolder)
         Get
@@ -142,7 +142,7 @@ Public Class frmChooseOutlookFoldersWithHistory
         Set(ByVal Value As System.Collections.Generic.Dictionary(Of String, CFolder))
             m_folderList = Nothing
             m_folderList = New System.Collections.Generic.Dictionary(Of String, CFolder)
-            m_folderList = Value
+            m_folderList = New System.Collections.Generic.Dictionary(Of String, CFolder)(Value)
             Dim item As System.Collections.Generic.KeyValuePair(Of String, CFolder)
             With m_folderList
                 For Each item In m_folderList
@@ -213,7 +213,7 @@ Public Class frmChooseOutlookFoldersWithHistory
             m_pickFoldersDialog.AllowMultipleSelection = False
             If m_folderList Is Nothing = False Then
                 If m_folderList.Count > 0 Then
-                    myFolder = m_folderList.Item(CStr(1))
+                    myFolder = m_folderList.Values.First()
                     entryId = myFolder.EntryId
                     storeId = myFolder.StoreId
                     ' "Uninitialized" entries can be resolved only for the names "Inbox" and
@@ -253,8 +253,7 @@ Public Class frmChooseOutlookFoldersWithHistory
             m_pickFoldersDialog.AllowMultipleSelection = True
             If m_folderList Is Nothing = False Then
                 If m_folderList.Count > 0 Then
-                    For index = 0 To m_folderList.Count - 1
-                        myFolder = m_folderList.Item(CStr(index))
+                    For Each myFolder In m_folderList.Values
                         entryId = myFolder.EntryId
                         If entryId = "Uninitialized" Then
                             If myFolder.Name = "Inbox" Then
@@ -426,7 +425,7 @@ ErrHandler:
         Dim myFullFolderPath As String
         Dim YSAppTitle As String
         If m_pickedMRU = True Then
-            myFolder = m_folderList.Item(CStr(1))
+            myFolder = m_folderList.Values.First()
             myRDOSession = CreateObject("SSOutlook.SSRDOSession")
             myRDOSession.MAPIOBJECT = m_nameSpace.MAPIOBJECT
             myRDOFolder = GetRDOFolder(myFolder.EntryId, myFolder.StoreId)
@@ -500,7 +499,7 @@ ErrHandler:
                             SaveSetting(YSAppTitle, Globals_Renamed.m_section, "MRUEntryId" & CStr(index + 1), myString2)
                             SaveSetting(YSAppTitle, Globals_Renamed.m_section, "MRUStoreId" & CStr(index + 1), myString3)
                         Next
-                        myFolder = m_folderList.Item(CStr(1))
+                        myFolder = m_folderList.Values.First()
                         SaveSetting(YSAppTitle, Globals_Renamed.m_section, "MRUFolder1", myFullFolderPath)
                         SaveSetting(YSAppTitle, Globals_Renamed.m_section, "MRUEntryId1", myFolder.EntryId)
                         SaveSetting(YSAppTitle, Globals_Renamed.m_section, "MRUStoreId1", myFolder.StoreId)
@@ -585,7 +584,7 @@ ErrHandler:
 
     ''' <summary>
     ''' m_initializing keeps AfterCheck from editing lists while everything is unchecked, and the
-    ''' list is reset directly instead. Unticking the recently-used lines also unchecks their nodes
+    ''' lists are reset directly instead. Unticking the recently-used lines also unchecks their nodes
     ''' through ItemCheck.
     ''' </summary>
     Private Sub cmdClear_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdClear.Click
@@ -593,6 +592,7 @@ ErrHandler:
         m_initializing = True
         m_folderList = Nothing
         m_folderList = New System.Collections.Generic.Dictionary(Of String, CFolder)
+        m_subfoldersWantedList = New System.Collections.Generic.Dictionary(Of String, CFolder)
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
         TreeView1.BeginUpdate()
         Dim index As Integer
@@ -753,6 +753,13 @@ ErrHandler:
         InitializeComponent()
         lblMain.Text = m_mainLabel
         CYSUtil.YSUtil_LoadLanguageStrings(m_langStrings, m_engineSection)
+        ' A non-zero setting hands the whole job to the native picker, as the error handler below
+        ' arranges after a failure.
+        If GetSetting(CYSUtil.YSUtil_GetAppTitle(), m_engineSection, "UseNativeOutlookPickFolders", 0) <> 0 Then
+            ShowIt = NativePickFolder()
+            RaiseEvent FoldersChosen(m_folderList)
+            Exit Function
+        End If
         m_expandingSubfoldersText = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 247)
         Me.Text = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 218)
         Dim myTabPage As C1.Win.C1Command.C1DockingTabPage = vsIndexTab1.TabPages.Item(0)
