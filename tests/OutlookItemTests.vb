@@ -187,6 +187,24 @@ Public Class OutlookItemTests
         Assert.Equal(If(offline, 1, 0), Ui.Boxes.Count)
     End Sub
 
+    ' The text goes in at the position given and the item is saved; no email gives the message.
+    <Fact>
+    Public Sub InsertIntoRTFEmail()
+        Ui.Run(Sub()
+                   Dim mail As Outlook.MailItem = NewMail(New Outlook.Application)
+                   mail.BodyFormat = Outlook.OlBodyFormat.olFormatRichText
+                   mail.Body = "Hello world"
+                   Dim ext As New DraneLor.CExtendedMAPIProperties
+                   Assert.True(ext.InsertIntoRTFEmail(mail, "INSERTED ", "Test.Insert", 6))
+                   Assert.Equal("Hello INSERTED world", mail.Body)
+                   Assert.Equal("Outlook User", ext.GetLastModifierName(mail))
+                   Assert.True(ext.InsertIntoRTFEmail(mail, "Re: ", "Test.Insert"))
+                   Assert.Equal("Re: Hello INSERTED world", mail.Body)
+                   Assert.False(ext.InsertIntoRTFEmail(Nothing, "x", "Test.Insert"))
+               End Sub)
+        Assert.Contains("Test.Insert", Assert.Single(Ui.Boxes))
+    End Sub
+
     <Theory>
     <InlineData(&H20001, "HTML")>
     <InlineData(&H10000, "TEXT")>

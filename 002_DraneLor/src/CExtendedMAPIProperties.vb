@@ -825,7 +825,33 @@ ErrHandler:
         Err.Clear()
 
     End Function
+
+    ''' <summary>
+    ''' Inserts the text at character position pos of the email's body (0 = the start) through
+    ''' its inspector's Word editor, then saves the item. On an error a message box is shown and
+    ''' the function returns False.
+    ''' </summary>
     Public Function InsertIntoRTFEmail(ByRef email As Object, ByRef textToInsert As String, ByRef sectionAndFunctionName As String, Optional ByRef pos As Integer = 0) As Boolean
+        On Error GoTo ErrHandler
+
+        Dim lastLineNumber As Integer
+        Dim wdDoc As Microsoft.Office.Interop.Word.Document
+
+        lastLineNumber = 2
+        wdDoc = CType(email.GetInspector.WordEditor, Microsoft.Office.Interop.Word.Document)
+        lastLineNumber = 4
+        ' Setting Text on the empty range at pos inserts there without replacing anything.
+        wdDoc.Range(pos, pos).Text = textToInsert
+        lastLineNumber = 6
+        email.Save()
+
+        InsertIntoRTFEmail = True
+        wdDoc = Nothing
+
+        Exit Function
+ErrHandler:
+        Call YSUtil_MsgBox("Error occurred at line number " & CStr(lastLineNumber) & " inserting text for " _
+            & sectionAndFunctionName & "; Reason: " & Err.Description, MsgBoxResult.Ok, m_section & ".InsertIntoRTFEmail")
 
     End Function
 End Class
