@@ -455,7 +455,7 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
         ElseIf (file_bytes(0) = &HFE And file_bytes(1) = &HFF) Then
             unicode = System.Text.Encoding.BigEndianUnicode
         ElseIf (file_bytes(0) = 0 And file_bytes(1) = 0 And file_bytes(2) = &HFE And file_bytes(3) = &HFF) Then
-            unicode = System.Text.Encoding.UTF32
+            unicode = New System.Text.UTF32Encoding(True, True)
         ElseIf (file_bytes(0) = &H2B And file_bytes(1) = &H2F And file_bytes(2) = &H76) Then
             unicode = System.Text.Encoding.UTF7
         End If
