@@ -193,6 +193,19 @@ Public Class ClassTests
         Assert.Equal("", categories.Item(9))
     End Sub
 
+    ' D3, D14, D15: the lists are zero-based, so the index at the count is past the end and gives "".
+    <Fact>
+    Public Sub IndexAtCountGivesEmpty()
+        Dim folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName
+        File.WriteAllText(Path.Combine(folder, "a.txt"), "x")
+        Dim files As New CFileList With {.FolderName = folder}
+        Dim keywords As New CKeywords With {.KeywordList = "red"}
+        Dim categories As New CCategories With {.List = "Red; Blue"}
+        Assert.Equal("", files.FileName(files.FileCount()))
+        Assert.Equal("", keywords.PhraseItem(keywords.PhraseCount()))
+        Assert.Equal("", categories.Item(categories.Count()))
+    End Sub
+
     ' D16: OK gives the folder shown; a missing start folder is passed over for the app data folder (which
     ' Mono's dialog, showing no hidden folders, may not select); Cancel gives "".
     <Theory>

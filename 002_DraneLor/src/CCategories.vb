@@ -70,7 +70,7 @@ Public Class CCategories
 
         sCategories = ""
         If Not (m_categories Is Nothing) Then
-            If m_categories.Count >= index Then
+            If m_categories.Count > index Then
                 sCategories = m_categories.Item(index)
             End If
         End If

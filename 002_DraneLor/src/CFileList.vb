@@ -108,12 +108,12 @@ ErrHandler:
     End Function
 
     ''' <summary>
-    ''' Index is zero-based, as in the underlying collection. An index above FileCount returns
-    ''' NULL_STRING.
+    ''' Index is zero-based, as in the underlying collection. An index at or above FileCount
+    ''' returns NULL_STRING.
     ''' </summary>
     Public Function FileName(ByRef index As Int32) As String
         FileName = NULL_STRING
-        If m_fileList.Count < index Then
+        If m_fileList.Count <= index Then
         Else
             FileName = m_fileList.Item(index)
         End If

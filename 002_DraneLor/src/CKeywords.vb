@@ -142,11 +142,11 @@ Imports System.Runtime.InteropServices
     End Function
 
     ''' <summary>
-    ''' Index is zero-based. An index above PhraseCount returns NULL_STRING.
+    ''' Index is zero-based. An index at or above PhraseCount returns NULL_STRING.
     ''' </summary>
     Public Function PhraseItem(ByRef index As Int32) As String
         PhraseItem = NULL_STRING
-        If m_phraseList.Count < index Then
+        If m_phraseList.Count <= index Then
         Else
             PhraseItem = m_phraseList.Item(index)
         End If
