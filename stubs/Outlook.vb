@@ -192,8 +192,9 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Property IsSharePointFolder As Boolean
 
         Friend Sub New()
+            ' A store keeps its folders' ids: folders made in the same order get the same ids each run.
             m_nextId += 1
-            EntryID = "00000000" & m_nextId.ToString("X8") & Guid.NewGuid().ToString("N").ToUpper()
+            EntryID = "00000000" & m_nextId.ToString("X8")
         End Sub
 
         Public ReadOnly Property StoreID As String
