@@ -28,8 +28,10 @@ Namespace ElnetoRegistration
                 started = Today.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)
                 SaveSetting("ElnetoSoftware", m_section, "TrialStartDate", started)
             End If
-            Dim used As Integer = CInt((Today - DateTime.ParseExact(started, "yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)).TotalDays)
-            ' A start date after today counts as run out.
+            Dim startDate As Date
+            ' A start date that cannot be read, or one after today, counts as run out.
+            If Not DateTime.TryParseExact(started, "yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, startDate) Then Return 0
+            Dim used As Integer = CInt((Today - startDate).TotalDays)
             If used < 0 Then Return 0
             Return Math.Max(0, TrialDays - used)
         End Function

@@ -145,6 +145,16 @@ Public Class TutisTests
         Assert.Contains("Trial module", Assert.Single(trial))
     End Sub
 
+    ' A trial start date that cannot be read counts as run out.
+    <Fact>
+    Public Sub CheckModulesDisablesOneWhoseTrialDateIsUnreadable()
+        SaveSetting(App, "Bad", "AddInId", "53")
+        SaveSetting(App, "Bad", "TrialStartDate", "notadate")
+        Assert.Equal({"6Bad"}, Send("3Bad; Bad module; 1.0"))
+        Assert.Empty(Ui.Boxes)
+        Assert.Contains("Bad module", Assert.Single(CloseAll(Of frmSecurity)()))
+    End Sub
+
     ' Writes the versions file for the engine: latest version, needs a licence.
     Private Shared Function Versions(ByVal latest As String, ByVal needsLicence As String) As String
         Dim download As String = IO.Path.Combine(IO.Path.GetTempPath(), "Engine-" & latest & ".zip")
