@@ -1,0 +1,5 @@
+Namespace DraneLor
+Partial Class frmChooseOutlookFolders4
+
+End Class
+End Namespace
