@@ -10,11 +10,9 @@ Namespace ElnetoRegistration
     Public Class CActivation
         Public Const TrialDays As Integer = 30
         Private m_section As String
-        Private m_addInId As Integer
 
         Public Sub New(ByVal section As String, ByVal addInId As Integer)
             m_section = section
-            m_addInId = addInId
         End Sub
 
         ' No licence is ever granted here, so every module stays in trial mode.

@@ -308,26 +308,13 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        Public Function Add(ByVal name As String, Optional ByVal type As Object = Nothing) As MAPIFolder
+        Public Function Add(ByVal name As String) As MAPIFolder
             Dim itemType As OlItemType = m_owner.DefaultItemType
             If m_owner.m_parent Is Nothing Then itemType = OlItemType.olMailItem
-            If type IsNot Nothing Then itemType = FolderItemType(CInt(type))
             For Each f As Folder In m_list
                 If String.Compare(f.Name, name, True) = 0 Then Throw New System.Runtime.InteropServices.COMException("A folder named " & name & " already exists.")
             Next
             Return m_owner.AddChild(name, itemType)
-        End Function
-
-        ' The item type of a new folder of the given olDefaultFolders kind.
-        Private Shared Function FolderItemType(ByVal kind As Integer) As OlItemType
-            Select Case kind
-                Case OlDefaultFolders.olFolderCalendar : Return OlItemType.olAppointmentItem
-                Case OlDefaultFolders.olFolderContacts : Return OlItemType.olContactItem
-                Case OlDefaultFolders.olFolderJournal : Return OlItemType.olJournalItem
-                Case OlDefaultFolders.olFolderNotes : Return OlItemType.olNoteItem
-                Case OlDefaultFolders.olFolderTasks : Return OlItemType.olTaskItem
-            End Select
-            Return OlItemType.olMailItem
         End Function
     End Class
 

@@ -189,7 +189,6 @@ vbErrorHandler:
 
         Dim myRDOFolder As Redemption.RDOFolder
         Dim myFolder As CFolder
-        Dim i As Integer
         Dim folderFullPath As String = ""
         Dim myNode As System.Windows.Forms.TreeNode = Nothing
         Dim msg As String
@@ -583,7 +582,6 @@ vbErrorHandler:
 
         IsNodeInFolderList = False
 
-        Dim i As Integer
         Dim lookForPath As String
 
         ' Tree paths lack the leading "\\" that Redemption FolderPath values carry, so it is added
@@ -620,7 +618,6 @@ vbErrorHandler:
 
         m_folderListFullPaths = New Dictionary(Of String, String)
 
-        Dim i As Integer
         Dim myRDOFolder2 As Redemption.RDOFolder2
         Dim myFolder As CFolder
         Dim msg As String
