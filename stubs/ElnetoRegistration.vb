@@ -10,11 +10,9 @@ Namespace ElnetoRegistration
     Public Class CActivation
         Public Const TrialDays As Integer = 30
         Private m_section As String
-        Private m_addInId As Integer
 
         Public Sub New(ByVal section As String, ByVal addInId As Integer)
             m_section = section
-            m_addInId = addInId
         End Sub
 
         ' No licence is ever granted here, so every module stays in trial mode.
@@ -28,8 +26,10 @@ Namespace ElnetoRegistration
                 started = Today.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)
                 SaveSetting("ElnetoSoftware", m_section, "TrialStartDate", started)
             End If
-            Dim used As Integer = CInt((Today - DateTime.ParseExact(started, "yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)).TotalDays)
-            ' A start date after today counts as run out.
+            Dim startDate As Date
+            ' A start date that cannot be read, or one after today, counts as run out.
+            If Not DateTime.TryParseExact(started, "yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, startDate) Then Return 0
+            Dim used As Integer = CInt((Today - startDate).TotalDays)
             If used < 0 Then Return 0
             Return Math.Max(0, TrialDays - used)
         End Function
