@@ -81,7 +81,7 @@ Namespace ADODB
             If m_position < m_rows.Count Then m_position += 1
         End Sub
 
-        ' "" shows every row; "column LIKE 'pattern'" (quotes optional, * and % match any text)
+        ' "" shows every row; "column LIKE 'pattern'" (the pattern in quotes, * and % match any text)
         ' shows the rows whose column matches, ignoring case.
         Public Property Filter As Object
             Get
@@ -94,7 +94,7 @@ Namespace ADODB
                     m_rows = m_allRows
                     Exit Property
                 End If
-                Dim m As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(m_filter, "^\s*(\w+)\s+LIKE\s+'?(.*?)'?\s*$", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                Dim m As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(m_filter, "^\s*(\w+)\s+LIKE\s+'(.*)'\s*$", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 If Not m.Success Then Throw New System.Runtime.InteropServices.COMException("Unsupported filter: " & m_filter)
                 Dim column As Integer = ColumnIndex(m.Groups(1).Value)
                 Dim pattern As String = m.Groups(2).Value.Replace("%", "*").ToLower()

@@ -233,6 +233,47 @@ Public Class FolderDialog4Tests
         Assert.Equal({"True:2019", "Choose Outlook Folders", "True:Alpha,Calendar"}, results)
     End Sub
 
+    ' The caller's first folder gone from the store, a folder renamed in Outlook while the dialog is open, then
+    ' typing in the search box, first with no MyFolderList.xml, then with it loaded.
+    <Fact>
+    Public Sub OpensOverAGoneFolderExpandsARenamedOneAndFiltersTheSearchList()
+        Dim file As String = CYSUtil.YSUtil_GetAppDataFolder(False) & "MyFolderList.xml"
+        Dim gone As New CFolder With {.Name = "Gone", .EntryId = "00000000000000FF", .StoreId = m_stores.Folder("Personal Folders").StoreID}
+        Dim f As frmChooseOutlookFolders4 = Nothing
+        Dim shown As String = ""
+        Ui.Run(Sub()
+                   Ui.Steps(Function()
+                                If Not Ready(f) Then Return False
+                                m_stores.Folder("Personal Folders\Projects").Name = "Work"
+                                Return FolderDialogTests.Post(Sub() Node(f, "Personal Folders\Projects").Expand())
+                            End Function,
+                            Function()
+                                shown = String.Join(",", Node(f, "Personal Folders\Projects").Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+                                Return FolderDialogTests.Post(Sub() f.txtSearchFor.Text = "beta")
+                            End Function,
+                            Function()
+                                shown &= "|" & f.lstSearchResults.Items.Count
+                                IO.File.WriteAllText(file, "<xml xmlns:rs='urn:schemas-microsoft-com:rowset' xmlns:z='#RowsetSchema'><rs:data>" &
+                                    "<z:row FullName='Beta' FolderPath='\\Personal Folders\Projects\Beta'/>" &
+                                    "<z:row FullName='BobChr$(39)s &amp;amp; Co' FolderPath='\\Archive\BobChr$(39)s &amp;amp; Co'/></rs:data></xml>")
+                                f.ReloadFolderList()
+                                Return FolderDialogTests.Post(Sub() f.txtSearchFor.Text = "ETA")
+                            End Function,
+                            Function()
+                                shown &= "|" & String.Join(",", f.lstSearchResults.Items.Cast(Of String))
+                                Return FolderDialogTests.Post(Sub() f.txtSearchFor.Text = "bob's &")
+                            End Function,
+                            Function()
+                                shown &= "|" & String.Join(",", f.lstSearchResults.Items.Cast(Of String))
+                                Return FolderDialogTests.Post(Sub() f.cmdCancel.PerformClick())
+                            End Function)
+                   Chooser(False, New Collection From {gone}).ShowIt()
+               End Sub)
+        IO.File.Delete(file)
+        Assert.Empty(Ui.Boxes)
+        Assert.Equal("Alpha,Beta|0|\\Personal Folders\Projects\Beta|\\Archive\Bob's & Co", shown)
+    End Sub
+
     ' The tree is kept from taking the focus (it would select its top node) and no folder is preselected.
     <Fact>
     Public Sub NewFolderWithNoFolderSelectedAsksForOne()

@@ -236,7 +236,7 @@ Partial Public Class frmChooseOutlookFolders4
                 Dim rdoFolder2 As Redemption.RDOFolder2
 
                 ' Expands the tree to the first folder of the current list, unless something
-                ' during the load already set m_ensureVisibleCalled.
+                ' during the load already set m_ensureVisibleCalled or that folder is gone.
                 If m_ensureVisibleCalled = False Then
                     If Not m_folderList Is Nothing Then
                         If m_folderList.Count > 0 Then
@@ -245,7 +245,7 @@ Partial Public Class frmChooseOutlookFolders4
                             myStoreId = myCFolder.StoreId
                             myFolder = GetRDOFolder(rdoSession, myEntryId, myStoreId, "")
                             rdoFolder2 = myFolder
-                            ExpandToFolder(rdoFolder2.FolderPath)
+                            If Not rdoFolder2 Is Nothing Then ExpandToFolder(rdoFolder2.FolderPath)
                             rdoFolder2 = Nothing
                             myFolder = Nothing
                             myCFolder = Nothing

@@ -216,8 +216,8 @@ ErrorHandler:
 
     Private Function CreateFolderListFullPaths(ByVal myRDOSession As Redemption.RDOSession) As Boolean
         On Error GoTo ErrorHandler
-        ' The list is rebuilt from scratch each time. If any folder can't be opened, the error
-        ' handler returns False and the list keeps only the paths added before the failure.
+        ' The list is rebuilt from scratch each time. A folder that can't be opened (gone from
+        ' its store) is skipped.
         m_folderListFullPaths = New Collection
         ' With no folder list given (ShowIt then shows the Inbox in bold), no folder is ticked.
         If m_folderList Is Nothing Then Return True
@@ -230,7 +230,7 @@ ErrorHandler:
             folder = m_folderList(X)
             m_folderRDO = GetRDOFolder(myRDOSession, folder.EntryId, folder.StoreId, "")
             m_folderRDO2 = CType(m_folderRDO, Redemption.RDOFolder2)
-            m_folderListFullPaths.Add(m_folderRDO2.FolderPath)
+            If Not m_folderRDO2 Is Nothing Then m_folderListFullPaths.Add(m_folderRDO2.FolderPath)
         Next
         Return True
 
@@ -273,7 +273,7 @@ ErrorHandler:
             Dim myRDOSession As Redemption.RDOSession = CreateObject("SSOutlook.SSRDOSession")
             myRDOSession.MAPIOBJECT = m_nameSpace.MAPIOBJECT
 
-            Dim baseRDOFolder As Redemption.RDOFolder = GetRDOFolder(myRDOSession, theNode.Text, theNode.Tag, theNode.FullPath)
+            Dim baseRDOFolder As Redemption.RDOFolder = GetRDOFolder(myRDOSession, theNode.Name, theNode.Tag, theNode.FullPath)
             If baseRDOFolder Is Nothing Then
                 WriteToLog("Error occurred: Could not find folder", vbOKOnly, "ChooseOutlookFolders" & ".Expand")
             Else

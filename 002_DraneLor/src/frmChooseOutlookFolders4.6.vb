@@ -54,6 +54,7 @@ ERROR_HANDLER:
 
     Private Sub txtSearchFor_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtSearchFor.TextChanged
         On Error GoTo ERROR_HANDLER
+        If m_recordset Is Nothing Then Exit Sub
         With m_recordset
             Dim i As Integer
             Dim strFname As String
@@ -65,7 +66,7 @@ ERROR_HANDLER:
                 strFname = Replace(strFname, "&", "&amp;")
                 ' Asterisks on both sides make this a contains-match. An empty box clears the
                 ' filter and lists every row again.
-                .Filter = "FullName LIKE *" & strFname & "*"
+                .Filter = "FullName LIKE '*" & strFname & "*'"
             Else
                 .Filter = ""
             End If
