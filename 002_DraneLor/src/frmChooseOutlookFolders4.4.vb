@@ -305,6 +305,7 @@ ErrorHandler:
         Exit Sub
 
 ErrorHandler:
+        TreeView1.EndUpdate()
         Cursor.Current = Cursors.Default
         YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, vbOKOnly, "ChooseOutlookFolders" & ".Expand")
         Err.Clear()
@@ -366,6 +367,7 @@ ErrorHandler:
         Exit Sub
 
 ErrorHandler:
+        m_onCheckNodeLock -= 1
         YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, vbOKOnly, "ChooseOutlookFolders" & ".NodeCheck")
     End Sub
 
