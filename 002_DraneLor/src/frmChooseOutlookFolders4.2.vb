@@ -126,6 +126,7 @@ Partial Public Class frmChooseOutlookFolders4
                     WriteToLog("New folder created", MsgBoxStyle.OkOnly, "NewFolder")
                 End If
             End If
+            frm.Dispose()
         End If
 
         mainFolder = Nothing

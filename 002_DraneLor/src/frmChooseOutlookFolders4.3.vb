@@ -196,6 +196,8 @@ Partial Public Class frmChooseOutlookFolders4
                 ' The tree is built only when it has no nodes. Otherwise the nodes from an earlier
                 ' show are reused as they are.
                 If TreeView1.Nodes.Count = 0 Then
+                    ' A new tree needs its own inbox node, found again while the folders load.
+                    m_defaultInboxNode = Nothing
                     WriteToLog("Loading folder list...", MsgBoxStyle.OkOnly, "ShowIt")
                     Dim rdoMyStores As Redemption.RDOStores
                     Dim rdoStore As Redemption.RDOStore
@@ -421,10 +423,13 @@ LoadFolderNames_Error:
                 Dim rdoFolder As Redemption.RDOFolder
                 rdoFolder = GetRDOFolder(rdoSession, myCFolder.EntryId, myCFolder.StoreId, "")
 
-                ' The ids are replaced with the ones returned by GetRDOFolder.
-                myCFolder.EntryId = rdoFolder.EntryID
-                strLine = 384
-                myCFolder.StoreId = rdoFolder.Store.EntryID
+                ' The ids are replaced with the ones returned by GetRDOFolder. If the folder can't be
+                ' found, the node's ids are kept.
+                If Not rdoFolder Is Nothing Then
+                    myCFolder.EntryId = rdoFolder.EntryID
+                    strLine = 384
+                    myCFolder.StoreId = rdoFolder.Store.EntryID
+                End If
                 strLine = 386
 
                 m_folderList.Add(myCFolder)
