@@ -27,6 +27,14 @@ Public Class OutlookItemTests
                    Dim editor As New DraneLor.CEditorFormat
                    Assert.Equal(expected, editor.GetEditorFormat(mail))
                    Assert.Equal(expectedRdo, editor.GetEditorFormatRDO(session.GetRDOObjectFromOutlookObject(mail)))
+                   ' The item the user has open stays open while other items are checked.
+                   Dim open As Outlook.Inspector = mail.GetInspector()
+                   open.Activate()
+                   Dim other As Outlook.MailItem = NewMail(app)
+                   other.BodyFormat = format
+                   Assert.Equal(expected, editor.GetEditorFormat(other))
+                   Assert.Equal(expected, editor.GetEditorFormat(other))
+                   Assert.Same(open, app.ActiveInspector())
                End Sub)
         Assert.Empty(Ui.Boxes)
     End Sub

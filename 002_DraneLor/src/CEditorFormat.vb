@@ -132,6 +132,7 @@ HandleErrors:
                 CType(m_insp, Outlook._Inspector).Close(Outlook.OlInspectorClose.olDiscard)
                 System.Windows.Forms.Application.DoEvents()
             End If
+            m_insp = Nothing
         Else
             title = "GetEditorFormat"
             thismethod = "No inspector found"
