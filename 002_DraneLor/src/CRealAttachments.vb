@@ -115,18 +115,18 @@ Public Class CRealAttachments
                 WriteToLog("CRealAttachments", "Count", "RDOAttachment.FileName: " & myRDOAttachment.FileName)
                 WriteToLog("CRealAttachments", "Count", "RDOAttachment.Type: " & myRDOAttachment.Type.ToString)
 
-                ' The two lists stay index-aligned only while every visible attachment finds its
-                ' Outlook match. A miss shifts every later Outlook entry down by one.
+                ' Each visible attachment adds its Outlook match, or Nothing where there is none,
+                ' so the two lists stay index-aligned.
                 If olItemType.StartsWith("RDO") Then
                     Continue For
                 ElseIf olItemType.StartsWith("Safe") Then
                     ' For a type named Safe..., the object in its Item property is searched
                     ' instead.
                     Dim olItemReplacement As Object = olItem.Item
-                    AddOutlookAttachment(olItemReplacement, myRDOAttachment)
+                    If Not AddOutlookAttachment(olItemReplacement, myRDOAttachment) Then m_listOfRealOutlookAttachments.Add(Nothing)
                     olItemReplacement = Nothing
                 Else
-                    AddOutlookAttachment(olItem, myRDOAttachment)
+                    If Not AddOutlookAttachment(olItem, myRDOAttachment) Then m_listOfRealOutlookAttachments.Add(Nothing)
                 End If
 skip:
                 myRDOAttachment = Nothing
@@ -171,8 +171,8 @@ ErrorHandler:
     End Function
 
     ''' <summary>
-    ''' Appends the first Outlook attachment whose normalized name matches. Returns True even when
-    ''' nothing matched, after a message, and False only after an error.
+    ''' Appends the first Outlook attachment whose normalized name matches, or Nothing when none
+    ''' does. Returns True even when nothing matched, after a message, and False only after an error.
     ''' </summary>
     Private Function AddOutlookAttachment(ByVal olItem As Object, ByVal myRDOAttachment As Redemption.RDOAttachment) As Boolean
         On Error GoTo ErrorHandler
@@ -247,6 +247,7 @@ ErrorHandler:
             Dim myMsgBoxResult As MsgBoxResult = MsgBoxResult.Ok
             Dim sectionName As String = m_section & ".RealAttachments.AddOutlookAttachment"
             YSUtil_MsgBox(errorString, myMsgBoxResult, sectionName)
+            m_listOfRealOutlookAttachments.Add(Nothing)
         End If
 
         myOlAttachments = Nothing
