@@ -364,7 +364,7 @@ ErrHandler:
         rootLocation = "Software\Microsoft\Office\" & versionNumber & ".0\Outlook\Options\Spelling"
         openSts = CInt(ySReg.OpenKey(rootLocation, Microsoft.Win32.RegistryHive.CurrentUser, Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree))
 
-        If openSts = 0 Then
+        If openSts <> 0 Then
             spellCheckValue = ySReg.GetLong("Check", 0)
             If spellCheckValue Then
                 spellCheckSetting = True
@@ -491,7 +491,7 @@ ErrHandler:
         openSts = CInt(ySReg.OpenKey(rootLocation, Microsoft.Win32.RegistryHive.CurrentUser, Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree))
         lastLineNumber = 12
 
-        If openSts = 0 Then
+        If openSts <> 0 Then
             lastLineNumber = 14
             If useWord Then
                 If UCase(editorFormat) = "TEXT" Then
