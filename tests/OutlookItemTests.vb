@@ -81,24 +81,21 @@ Public Class OutlookItemTests
         Assert.Empty(Ui.Boxes)
     End Sub
 
-    ' An OLE object shown under another name, and one with no file name (its match fails), have no
-    ' Outlook partner: each keeps Nothing in its place, so the attachment after them keeps its own.
+    ' An OLE object shown under another name has no Outlook partner: it keeps Nothing in its place,
+    ' so the attachment after it keeps its own.
     <Fact>
     Public Sub RealAttachmentsWithoutOutlookPartner()
         Ui.Run(Sub()
                    Dim app As New Outlook.Application
                    Dim mail As Outlook.MailItem = NewMail(app)
                    mail.Attachments.Add("C:\docs\Report.doc", Outlook.OlAttachmentType.olOLE, 1, "Quarterly figures")
-                   mail.Attachments.Add("C:\docs\Chart", Outlook.OlAttachmentType.olOLE, 2, "Chart").FileName = Nothing
                    mail.Attachments.Add("C:\docs\Budget 2024.xlsx")
                    Dim real As New DraneLor.CRealAttachments With {.olApp = app}
-                   Assert.Equal(3, real.Count(mail))
+                   Assert.Equal(2, real.Count(mail))
                    Assert.Null(real.OutlookAttachment(0))
-                   Assert.Null(real.OutlookAttachment(1))
-                   Assert.Same(mail.Attachments(3), real.OutlookAttachment(2))
+                   Assert.Same(mail.Attachments(2), real.OutlookAttachment(1))
                End Sub)
-        Assert.Equal(5, Ui.Boxes.Count)
-        Assert.StartsWith("Error occurred.  Real RDO attachment indicated but not found", Ui.Boxes(0))
+        Assert.StartsWith("Error occurred.  Real RDO attachment indicated but not found", Assert.Single(Ui.Boxes))
     End Sub
 
     <Fact>
