@@ -27,6 +27,14 @@ Public Class OutlookItemTests
                    Dim editor As New DraneLor.CEditorFormat
                    Assert.Equal(expected, editor.GetEditorFormat(mail))
                    Assert.Equal(expectedRdo, editor.GetEditorFormatRDO(session.GetRDOObjectFromOutlookObject(mail)))
+                   ' The item the user has open stays open while other items are checked.
+                   Dim open As Outlook.Inspector = mail.GetInspector()
+                   open.Activate()
+                   Dim other As Outlook.MailItem = NewMail(app)
+                   other.BodyFormat = format
+                   Assert.Equal(expected, editor.GetEditorFormat(other))
+                   Assert.Equal(expected, editor.GetEditorFormat(other))
+                   Assert.Same(open, app.ActiveInspector())
                End Sub)
         Assert.Empty(Ui.Boxes)
     End Sub
@@ -71,6 +79,23 @@ Public Class OutlookItemTests
                    Assert.Same(mail.Attachments(3), real.OutlookAttachment(1))
                End Sub)
         Assert.Empty(Ui.Boxes)
+    End Sub
+
+    ' An OLE object shown under another name has no Outlook partner: it keeps Nothing in its place,
+    ' so the attachment after it keeps its own.
+    <Fact>
+    Public Sub RealAttachmentsWithoutOutlookPartner()
+        Ui.Run(Sub()
+                   Dim app As New Outlook.Application
+                   Dim mail As Outlook.MailItem = NewMail(app)
+                   mail.Attachments.Add("C:\docs\Report.doc", Outlook.OlAttachmentType.olOLE, 1, "Quarterly figures")
+                   mail.Attachments.Add("C:\docs\Budget 2024.xlsx")
+                   Dim real As New DraneLor.CRealAttachments With {.olApp = app}
+                   Assert.Equal(2, real.Count(mail))
+                   Assert.Null(real.OutlookAttachment(0))
+                   Assert.Same(mail.Attachments(2), real.OutlookAttachment(1))
+               End Sub)
+        Assert.StartsWith("Error occurred.  Real RDO attachment indicated but not found", Assert.Single(Ui.Boxes))
     End Sub
 
     <Fact>
