@@ -127,6 +127,30 @@ Public Class FolderDialog3Tests
     End Sub
 
     <Fact>
+    Public Sub UntickingLeavesOutTheFolderWhetherCtrlIsHeldAsAtTheTickOrNot()
+        Dim list As Dictionary(Of String, CFolder) = Preselected("Personal Folders\Projects\Beta")
+        Dim picked As Boolean
+        Dim f As frmChooseOutlookFolders3 = Nothing
+        Ui.Run(Sub()
+                   Ui.Steps(Function()
+                                If Not Ready(f) Then Return False
+                                FolderDialogTests.Node(f.TreeView1, "Archive").Expand()
+                                FolderDialogTests.HoldCtrl(True)
+                                FolderDialogTests.Node(f.TreeView1, "Personal Folders\Projects\Beta").Checked = False
+                                FolderDialogTests.Node(f.TreeView1, "Archive\2019").Checked = True
+                                FolderDialogTests.HoldCtrl(False)
+                                FolderDialogTests.Node(f.TreeView1, "Archive\2019").Checked = False
+                                FolderDialogTests.Node(f.TreeView1, "Personal Folders\Inbox").Checked = True
+                                Return FolderDialogTests.Post(Sub() f.cmdOK.PerformClick())
+                            End Function)
+                   picked = Pick(True, list)
+               End Sub)
+        Assert.Empty(Ui.Boxes)
+        Assert.True(picked)
+        Assert.Equal("Inbox", FolderDialogTests.Names(list.Values))
+    End Sub
+
+    <Fact>
     Public Sub ClearAllUnticksAndCancelLeavesTheCallersList()
         Dim list As Dictionary(Of String, CFolder) = Preselected("Personal Folders\Projects\Beta")
         Dim picked As Boolean

@@ -66,6 +66,7 @@ Partial Public Class frmChooseOutlookFolders3
 
 ErrHandler:
         Cursor.Current = Cursors.Default
+        TreeView1.EndUpdate()
         Call YSUtil_MsgBox("Error occurred at line " & counter & ".  Reason: " & Err.Description, MsgBoxStyle.OkOnly, "ChooseOutlookFolders.Expand")
         Err.Clear()
     End Sub
@@ -283,11 +284,12 @@ ErrHandler:
                 End If
             Else
                 If counter = 1 Then
-                    If Control.ModifierKeys = Keys.Control Then
+                    ' The folder leaves whichever list its check put it in, with Control held or
+                    ' not. Single-folder mode keeps no subfolders-wanted list.
+                    If Not m_singleFolderOnly Then
                         Call RemoveFromSubfoldersWantedList(myNode.Text, myNode.Name, myNode.Tag)
-                    Else
-                        Call RemoveFromFolderList(myNode.Text, myNode.Name, myNode.Tag)
                     End If
+                    Call RemoveFromFolderList(myNode.Text, myNode.Name, myNode.Tag)
                 End If
 
                 If Control.ModifierKeys = Keys.Control Then
@@ -303,6 +305,7 @@ ErrHandler:
         Exit Sub
 
 Err_Handler:
+        counter -= 1
         Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxStyle.OkOnly, "ChooseOutlookFolders.NodeCheck")
     End Sub
 
@@ -464,7 +467,7 @@ ErrHandler:
             cFolder.EntryId = subfolder.EntryID
             cFolder.StoreId = subfolder.StoreID
             ' Like the root, each subfolder is added only if absent. Any error here ends the walk
-            ' silently with the list as filled so far.
+            ' and is reported, with the list as filled so far.
             If Not m_folderList.ContainsKey(cFolder.EntryId & ":" & cFolder.StoreId) Then
                 m_folderList.Add(cFolder.EntryId & ":" & cFolder.StoreId, cFolder)
             End If
@@ -478,8 +481,10 @@ ErrHandler:
             cFolder = Nothing
             subfolder = Nothing
         Next
+        Exit Sub
 
 ErrHandler:
+        Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxStyle.OkOnly, "ChooseOutlookFolders.EnumerateAllChildrenIntoList")
     End Sub
 
     Private Function FindRecursive(givenPath As String, theNode As TreeNode) As TreeNode
