@@ -121,6 +121,7 @@ Partial Public Class frmChooseOutlookFolders3
                                 selectedEntryID = rdoFolder.EntryID
                             Else
                                 YSUtil_MsgBox("Error occurred trying to fetch IDs of folder '" & kvp.Value.Name & "'.  Reason: " & Err.Description, MsgBoxStyle.OkOnly, m_section & "...NativePickFolder")
+                                selectedEntryID = ""
                             End If
                             rdoFolder = Nothing
                         End If

@@ -646,9 +646,12 @@ ErrHandler:
                 .Open(CYSUtil.YSUtil_GetAppDataFolder(False) & "\MyFolderList.xml", "Provider=MSPersist;", ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockReadOnly, -1)
                 con = 6
                 ' Moving to the end and back leaves the cursor on the first record for the loop
-                ' below, which walks RecordCount rows with MoveNext.
-                .MoveLast()
-                .MoveFirst()
+                ' below, which walks RecordCount rows with MoveNext. An empty list has no record
+                ' to move to.
+                If .RecordCount > 0 Then
+                    .MoveLast()
+                    .MoveFirst()
+                End If
                 con = 8
 
                 'Fill the listbox with the data from the recordset:
@@ -680,6 +683,9 @@ ErrHandler:
         Exit Function
 ErrHandler:
         YSUtil_MsgBox("Error occurred at line " & con & ".  Reason: " & Err.Description, MsgBoxResult.Ok, m_section & ".LoadFolderList")
+        ' A recordset whose Open failed was never opened. It is dropped, as closing it would fail
+        ' the next load.
+        If con = 4 Then m_recordset = Nothing
         Exit Function
     End Function
 
@@ -697,6 +703,8 @@ ErrHandler:
         Dim i As Integer
         Dim wk As String
 
+        ' Without a loaded folder list there is no recordset to search.
+        If m_recordset Is Nothing Then Exit Sub
         With m_recordset
             If Me.txtSearchFor.Text <> "" Then
                 'Resolve single quote problem:

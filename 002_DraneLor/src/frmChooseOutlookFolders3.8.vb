@@ -518,6 +518,7 @@ Partial Public Class frmChooseOutlookFolders3
 
 ErrorHandler:
         Cursor.Current = Cursors.Default
+        TreeView1.EndUpdate()
         msg = "Error occurred at line " & line & ".  Reason: " & Err.Description
         YSUtil_MsgBox(msg, MsgBoxResult.Ok, "frmChooseOutlookFolders3.ChooseOutlookFolders")
 
