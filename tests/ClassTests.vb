@@ -138,7 +138,8 @@ Public Class ClassTests
         Assert.Equal("12025550100", parse.StripPhoneNumber("+1 (202) 555-0100"))
     End Sub
 
-    ' D12: a seed that is not a number is caught and gives an empty text.
+    ' D12: text outside the code page comes back whole; a seed that makes a character fail (not a
+    ' number, too large, or the wrong one) gives an empty text.
     <Fact>
     Public Sub EncryptionRoundTrips()
         Dim crypt As New CEncryption
@@ -147,6 +148,9 @@ Public Class ClassTests
         Assert.NotEqual(secret, crypt.Encrypt("Licence: Jo Bloggs, 2024!", 5))
         Assert.Equal("Licence: Jo Bloggs, 2024!", crypt.Decrypt(secret, 3))
         Assert.Equal("", crypt.Encrypt("abc", "seed"))
+        Assert.Equal(ChrW(937) & "mega", crypt.Decrypt(crypt.Encrypt(ChrW(937) & "mega", 3), 3))
+        Assert.Equal("", crypt.Encrypt("Licence", 200))
+        Assert.Equal("", crypt.Decrypt(crypt.Encrypt("abc", 3), 53))
     End Sub
 
     ' D13

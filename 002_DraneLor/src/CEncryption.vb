@@ -19,6 +19,7 @@ Public Class CEncryption
         Next ct
 
 HandleErrors:
+        If Err.Number <> 0 Then eString = ""
         Encrypt = eString
     End Function
 
@@ -40,6 +41,7 @@ HandleErrors:
         Next ct
 
 HandleErrors:
+        If Err.Number <> 0 Then eString = ""
         sString = HexToString(eString, Len(eString))
         Decrypt = sString
     End Function
@@ -174,6 +176,11 @@ HandleErrors:
 
         For ctstr = 1 To maxlength
             bExp = 15
+            ' A character that one byte of the code page cannot hold goes as U and its four hex digits.
+            If Asc(Mid(myString, ctstr, 1)) > 255 OrElse Chr(Asc(Mid(myString, ctstr, 1))) <> Mid(myString, ctstr, 1) Then
+                hString = hString & "U" & Right("000" & Hex(AscW(Mid(myString, ctstr, 1))), 4)
+                Continue For
+            End If
             sExp = Asc(Mid(myString, ctstr, 1))
             For ctExp = 1 To 2
                 Flag0 = sExp And bExp
@@ -202,6 +209,11 @@ HandleErrors:
 
         For ctstr = 1 To Len(myString) Step 2
             sExp = Mid(myString, ctstr, 2)
+            If Left(sExp, 1) = "U" Then
+                sString = sString & ChrW(CInt("&H" & Mid(myString, ctstr + 1, 4)))
+                ctstr = ctstr + 3
+                Continue For
+            End If
             For ctHex = 1 To 2
                 Select Case Mid(sExp, ctHex, 1)
                     Case "A"
