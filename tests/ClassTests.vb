@@ -184,6 +184,10 @@ Public Class ClassTests
         listed.KeywordList = "'cat'" & vbCrLf & ",fish"
         Assert.Equal("cat", listed.PhraseItem(0))
         Assert.Equal("fish", listed.PhraseItem(1))
+        listed.KeywordList = "cow"
+        Assert.Equal(1, listed.PhraseCount())
+        listed.KeywordList = "cow,'"
+        Assert.Equal(1, listed.PhraseCount())
     End Sub
 
     ' D15

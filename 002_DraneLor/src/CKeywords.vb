@@ -89,6 +89,7 @@ Imports System.Runtime.InteropServices
         If subText = vbCrLf Then
             endAt = endAt - 2
         End If
+        If endAt < startAt Then Return NULL_STRING
         subText = Mid(text, endAt, 1)
         If subText = "'" Or subText = Chr(34) Then
             endAt = endAt - 1
@@ -104,6 +105,7 @@ Imports System.Runtime.InteropServices
         Dim i2 As Int32
         Dim phrase As String
 
+        m_phraseList.Clear()
         i1 = 1
         ' The comparison is binary, so a letter delimiter matches case-sensitively. InStr returns
         ' 0 when the delimiter is absent, which ends the loop.
