@@ -85,6 +85,7 @@ Public Class ClassTests
     <InlineData("When: tomorrow at 8:00pm|Location: Room 5|Subject: Lunch", 7, "Lunch", "Room 5", False)>
     <InlineData("Subject: Lunch|Location: Room 5|When: 8:00pm", 6, "Lunch", "Room 5", False)>
     <InlineData("When: Friday 8:00pm|All day event: true|Message: Team lunch", 8, "Team lunch", "", True)>
+    <InlineData("When: Sat 8:00pm|Subject: Lunch", 9, "Lunch", "", False)>
     Public Sub AppointmentIsReadFromTheMessage(ByVal text As String, ByVal day As Integer, ByVal subject As String, ByVal location As String, ByVal allDay As Boolean)
         Dim appointment As New Microsoft.Office.Interop.Outlook.AppointmentItem
         Dim reply As String = ""
@@ -96,6 +97,18 @@ Public Class ClassTests
         Assert.Equal(subject, appointment.Subject)
         Assert.Equal(location, appointment.Location)
         Assert.Equal(allDay, appointment.AllDayEvent)
+        ' The same date where the week starts on Monday.
+        Dim mondayFirst As Globalization.CultureInfo = CType(Globalization.CultureInfo.CurrentCulture.Clone(), Globalization.CultureInfo)
+        mondayFirst.DateTimeFormat.FirstDayOfWeek = DayOfWeek.Monday
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = mondayFirst
+        Try
+            Dim again As New Microsoft.Office.Interop.Outlook.AppointmentItem
+            Assert.Equal(0, New CParse().ParseAppointment(text.Replace("|", vbCrLf), again, reply, received))
+            Assert.Equal(appointment.Start, again.Start)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
     <Fact>
@@ -132,6 +145,9 @@ Public Class ClassTests
         Dim words As New Collection
         parse.BreakDown(words, "Find 'New York' PIZZA")
         Assert.Equal({"find", "new york", "pizza"}, words.Cast(Of String)())
+        Dim spaced As New Collection
+        parse.BreakDown(spaced, " Lunch at noon")
+        Assert.Equal({"lunch", "at", "noon"}, spaced.Cast(Of String)())
         Assert.Equal(11, parse.IsMonthName("Nov,"))
         Assert.Equal(-1, parse.IsMonthName("Novel"))
         Assert.Equal(2, parse.IsDayOfWeek("monday"))

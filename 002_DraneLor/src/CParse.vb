@@ -284,7 +284,7 @@ Option Explicit On
 		Do While pos2 < Len(theString)
 			oneWord = LCase(Trim(Mid(theString, pos1, pos2 - pos1)))
 			oneWord = Unquote(oneWord)
-			words.Add(oneWord)
+			If oneWord <> "" Then words.Add(oneWord)
 			pos1 = AdvanceToNextWord(theString, pos1)
 			pos2 = FindEndOfNextWord(theString, pos1)
 		Loop 
@@ -376,9 +376,9 @@ haveError:
 		' ***Convert "today", "tomorrow", "next Tuesday" (for example)
 		theDateString = InitializeReceivedDate(receivedDate)
 		theDateString = FormatDateTime(theDateString, vbShortDate)
-		' Every "at " is removed in any case, so "tomorrow at 8:00pm" becomes "tomorrow 8:00pm"
+		' Every word "at " is removed in any case, so "tomorrow at 8:00pm" becomes "tomorrow 8:00pm"
 		' before "tomorrow" is replaced by a date.
-		txt = Replace(message, "at ", "",  ,  , vbTextCompare)
+		txt = Replace(" " & message, " at ", " ",  ,  , vbTextCompare)
 		' Relative words count from the received date. They count from now only when no usable
 		' received date was given.
 		txt = Replace(txt, "today", theDateString,  ,  , vbTextCompare)
@@ -395,10 +395,10 @@ haveError:
 		If desiredDayOfWeek <> -1 Then
 			'UPGRADE_WARNING: DayOfWeek has a new behavior. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6BA9B8D2-2A32-4B6E-8D36-44949974A5B4"'
 			'UPGRADE_WARNING: DateAndTime.DatePart has new optional parameters. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="06DD04C0-721C-48B1-8693-1BA23FB9EBBD"'
-			todaysDayOfWeek = DatePart(Microsoft.VisualBasic.DateInterval.Weekday, CDate(theDateString))
+			todaysDayOfWeek = DatePart(Microsoft.VisualBasic.DateInterval.Weekday, CDate(theDateString), vbUseSystemDayOfWeek)
 			' The same weekday as the received date means a week ahead, never the same day.
-			' Counting Sunday = 1, from Wednesday (4): Friday (6) adds 2 days, Monday (2) adds 7 -
-			' 2 = 5, and Wednesday adds 7.
+			' Both count from the system's first day. With Sunday = 1, from Wednesday (4): Friday (6)
+			' adds 2 days, Monday (2) adds 7 - 2 = 5, and Wednesday adds 7.
 			If todaysDayOfWeek < desiredDayOfWeek Then
 				daysToAdd = desiredDayOfWeek - todaysDayOfWeek
 			Else 
