@@ -39,7 +39,7 @@ Public Class CStringSet
     End Function
 
     Public Function Contains(ByRef theString As String) As Boolean
-        Dim index As Int16
+        Dim index As Int32
 
         Contains = False
 
