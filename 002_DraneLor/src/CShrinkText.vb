@@ -95,11 +95,11 @@ Public Class CShrinkText
             ' Matching ignores case, but replacements have fixed case. The surrounding spaces are
             ' needed, so words at either end of the text or next to punctuation stay unchanged.
             outText = Replace(outText, " are ", " R ", 1, -1, CompareMethod.Text)
+            outText = Replace(outText, " thank you", " thx", 1, -1, CompareMethod.Text)
             outText = Replace(outText, " you ", " U ", 1, -1, CompareMethod.Text)
             outText = Replace(outText, " for ", " 4 ", 1, -1, CompareMethod.Text)
             ' " thanks" has no trailing space, so it also matches the start of longer words.
             outText = Replace(outText, " thanks", " thx", 1, -1, CompareMethod.Text)
-            outText = Replace(outText, " thank you", " thx", 1, -1, CompareMethod.Text)
         End If
 
         If m_takeOutBasicWhiteSpace = True Then
@@ -180,10 +180,10 @@ Public Class CShrinkText
                     Else
                         lastSpace = InStrRev(tempText, " ", i, CompareMethod.Binary)
                         nextSpace = InStr(i, tempText, " ", CompareMethod.Binary)
-                        ' With no space after it, the text length stands in, so the last word
-                        ' counts one short. In "hello world", "hello" gives 6-1=5 and loses its
-                        ' "e", while "world" gives 11-7=4 and is kept whole.
-                        If nextSpace = 0 Then nextSpace = Len(tempText)
+                        ' With no space after it, the position past the text stands in, so the
+                        ' last word counts like the others. In "hello world", "hello" gives 6-1=5
+                        ' and loses its "e", and "world" gives 12-7=5 and loses its "o".
+                        If nextSpace = 0 Then nextSpace = Len(tempText) + 1
                         diff = nextSpace - (lastSpace + 1)
                         If diff <= 4 Then
                             outText = outText + testChar
@@ -216,9 +216,9 @@ Public Class CShrinkText
                     converseCase = True
                 Else
                     If converseCase = True Then
-                        ' Any code from 97 upward is shifted down by 32, which maps a-z to A-Z.
+                        ' Any code from 97 upward is uppercased, which maps a-z to A-Z.
                         If Asc(testChar) >= 97 Then
-                            testChar = Chr(Asc(testChar) - 32)
+                            testChar = UCase(testChar)
                         End If
                         converseCase = False
                     End If
