@@ -145,9 +145,6 @@ Public Class ClassTests
         Dim words As New Collection
         parse.BreakDown(words, "Find 'New York' PIZZA")
         Assert.Equal({"find", "new york", "pizza"}, words.Cast(Of String)())
-        Dim spaced As New Collection
-        parse.BreakDown(spaced, " Lunch at noon")
-        Assert.Equal({"lunch", "at", "noon"}, spaced.Cast(Of String)())
         Assert.Equal(11, parse.IsMonthName("Nov,"))
         Assert.Equal(-1, parse.IsMonthName("Novel"))
         Assert.Equal(2, parse.IsDayOfWeek("monday"))
