@@ -85,6 +85,7 @@ Public Class ClassTests
     <InlineData("When: tomorrow at 8:00pm|Location: Room 5|Subject: Lunch", 7, "Lunch", "Room 5", False)>
     <InlineData("Subject: Lunch|Location: Room 5|When: 8:00pm", 6, "Lunch", "Room 5", False)>
     <InlineData("When: Friday 8:00pm|All day event: true|Message: Team lunch", 8, "Team lunch", "", True)>
+    <InlineData("When: Sat 8:00pm|Subject: Lunch", 9, "Lunch", "", False)>
     Public Sub AppointmentIsReadFromTheMessage(ByVal text As String, ByVal day As Integer, ByVal subject As String, ByVal location As String, ByVal allDay As Boolean)
         Dim appointment As New Microsoft.Office.Interop.Outlook.AppointmentItem
         Dim reply As String = ""
@@ -96,6 +97,18 @@ Public Class ClassTests
         Assert.Equal(subject, appointment.Subject)
         Assert.Equal(location, appointment.Location)
         Assert.Equal(allDay, appointment.AllDayEvent)
+        ' The same date where the week starts on Monday.
+        Dim mondayFirst As Globalization.CultureInfo = CType(Globalization.CultureInfo.CurrentCulture.Clone(), Globalization.CultureInfo)
+        mondayFirst.DateTimeFormat.FirstDayOfWeek = DayOfWeek.Monday
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = mondayFirst
+        Try
+            Dim again As New Microsoft.Office.Interop.Outlook.AppointmentItem
+            Assert.Equal(0, New CParse().ParseAppointment(text.Replace("|", vbCrLf), again, reply, received))
+            Assert.Equal(appointment.Start, again.Start)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
     <Fact>
@@ -138,7 +151,8 @@ Public Class ClassTests
         Assert.Equal("12025550100", parse.StripPhoneNumber("+1 (202) 555-0100"))
     End Sub
 
-    ' D12: a seed that is not a number is caught and gives an empty text.
+    ' D12: text outside the code page comes back whole; a seed that makes a character fail (not a
+    ' number, too large, or the wrong one) gives an empty text.
     <Fact>
     Public Sub EncryptionRoundTrips()
         Dim crypt As New CEncryption
@@ -147,6 +161,9 @@ Public Class ClassTests
         Assert.NotEqual(secret, crypt.Encrypt("Licence: Jo Bloggs, 2024!", 5))
         Assert.Equal("Licence: Jo Bloggs, 2024!", crypt.Decrypt(secret, 3))
         Assert.Equal("", crypt.Encrypt("abc", "seed"))
+        Assert.Equal(ChrW(937) & "mega", crypt.Decrypt(crypt.Encrypt(ChrW(937) & "mega", 3), 3))
+        Assert.Equal("", crypt.Encrypt("Licence", 200))
+        Assert.Equal("", crypt.Decrypt(crypt.Encrypt("abc", 3), 53))
     End Sub
 
     ' D13
@@ -180,6 +197,10 @@ Public Class ClassTests
         listed.KeywordList = "'cat'" & vbCrLf & ",fish"
         Assert.Equal("cat", listed.PhraseItem(0))
         Assert.Equal("fish", listed.PhraseItem(1))
+        listed.KeywordList = "cow"
+        Assert.Equal(1, listed.PhraseCount())
+        listed.KeywordList = "cow,'"
+        Assert.Equal(1, listed.PhraseCount())
     End Sub
 
     ' D15
