@@ -22,8 +22,11 @@ Partial Public Class frmChooseOutlookFolders4
             m_recordset = New ADODB.Recordset
             m_recordset.Open(CYSUtil.YSUtil_GetAppDataFolder(False) & "\MyFolderList.xml", "Provider=MSPersist;", ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockReadOnly)
             iLine = 6
-            m_recordset.MoveLast()
-            m_recordset.MoveFirst()
+            ' An empty list has no record to move to.
+            If m_recordset.RecordCount > 0 Then
+                m_recordset.MoveLast()
+                m_recordset.MoveFirst()
+            End If
             iLine = 8
             lstSearchResults.Items.Clear()
             For i = 1 To m_recordset.RecordCount()
@@ -44,6 +47,9 @@ Partial Public Class frmChooseOutlookFolders4
         Return True
 ERROR_HANDLER:
         YSUtil_MsgBox("Error occurred at line " & iLine & ".  Reason: " & Err.Description, MsgBoxResult.Ok, m_section & ".LoadFolderList")
+        ' A recordset whose Open failed was never opened. It is dropped, as closing it would fail
+        ' the next load.
+        If iLine = 4 Then m_recordset = Nothing
         Return False
     End Function
 
