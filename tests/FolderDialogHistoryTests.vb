@@ -279,6 +279,47 @@ Public Class FolderDialogHistoryTests
         Assert.Equal("Beta,Inbox", FolderDialogTests.Names(m_chosen.Values))
     End Sub
 
+    ' The caller's list keyed by index; ticking Projects leaves the history line of Alpha below it alone;
+    ' Ctrl-ticking Projects over a ticked Alpha returns the whole branch, each folder once. Shown again, the
+    ' dialog has one set of controls, its images and its own Inbox.
+    <Fact>
+    Public Sub IndexKeyedListBranchesAndHistoryAgreeAndTheDialogShowsAgain()
+        SaveSetting(GetAppTitle(), m_section, "FolderHistory0", Line("Personal Folders\Projects\Alpha"))
+        Dim f As frmChooseOutlookFoldersWithHistory = Nothing
+        Dim first As String = ""
+        Dim noted As String = ""
+        Dim again As String = ""
+        Ui.Run(Sub()
+                   f = Chooser(False)
+                   f.folderList = New Dictionary(Of String, CFolder) From {{"0", m_stores.Entry("Personal Folders\Projects\Beta")}}
+                   Ui.Steps(Function()
+                                If Not Ready(f) Then Return False
+                                first = f.Controls.Count & "|" & f.ImageList1.Images.Count
+                                Node(f, "Personal Folders\Projects").Expand()
+                                Node(f, "Personal Folders\Projects").Checked = True
+                                noted = Lines(f) & "|" & Node(f, "Personal Folders\Projects\Alpha").Checked
+                                Node(f, "Personal Folders\Projects").Checked = False
+                                Node(f, "Personal Folders\Projects\Alpha").Checked = True
+                                FolderDialogTests.HoldCtrl(True)
+                                Node(f, "Personal Folders\Projects").Checked = True
+                                FolderDialogTests.HoldCtrl(False)
+                                Return Post(Sub() f.cmdOK.PerformClick())
+                            End Function)
+                   f.ShowIt()
+                   f.folderList = New Dictionary(Of String, CFolder)
+                   Ui.Steps(Function()
+                                If Not Ready(f) Then Return False
+                                again = f.Controls.Count & "|" & f.ImageList1.Images.Count & "|" & (f.TreeView1.SelectedNode.TreeView Is f.TreeView1)
+                                Return Post(Sub() f.cmdCancel.PerformClick())
+                            End Function)
+                   f.ShowIt()
+               End Sub)
+        Assert.Empty(Ui.Boxes)
+        Assert.Equal("+" & Line("Personal Folders\Projects\Beta") & "|-" & Line("Personal Folders\Projects\Alpha") & "|False", noted)
+        Assert.Equal("Alpha,Beta,Old,Projects", FolderDialogTests.Names(m_chosen.Values))
+        Assert.Equal(first & "|True", again)
+    End Sub
+
     ' The caller's Calendar is ticked while the tree loads, so no node is selected or expanded.
     <Fact>
     Public Sub NewFolderWithNoFolderSelectedAsksForOne()

@@ -47,9 +47,8 @@ Public Class frmChooseOutlookFoldersWithHistory
     Private m_defaultJournalEntryId As String
     Private m_defaultJournalStoreId As String
     ''' <summary>
-    ''' After a pick, keys are "EntryId:StoreId" and each value holds Name, EntryId and StoreId.
-    ''' NativePickFolder reads a caller-supplied list by index keys ("1" in single mode, "0" to
-    ''' Count-1 in multi mode).
+    ''' Keys are "EntryId:StoreId" and each value holds Name, EntryId and StoreId. The folderList
+    ''' setter keys a caller-supplied list that way, whatever its own keys.
     ''' </summary>
     Private m_folderList As System.Collections.Generic.Dictionary(Of String, CFolder)
     ''' <summary>
@@ -131,9 +130,9 @@ Public Class frmChooseOutlookFoldersWithHistory
     End Property
 
     ''' <summary>
-    ''' The list is a copy of the caller's dictionary, so Cancel leaves that alone. Each entry is
-    ''' then passed to AddToFolderList, which adds an "EntryId:StoreId" key unless that key already
-    ''' exists, and ticks the recently-used line.
+    ''' The list is a copy of the caller's dictionary keyed "EntryId:StoreId", whatever the caller's
+    ''' keys, so Cancel leaves that alone. Each entry is then passed to AddToFolderList, which finds
+    ''' that key and adds nothing while the list is enumerated.
     ''' </summary>
     Public Property folderList() As System.Collections.Generic.Dictionary(Of String, CFolder)
         Get
@@ -142,7 +141,7 @@ Public Class frmChooseOutlookFoldersWithHistory
         Set(ByVal Value As System.Collections.Generic.Dictionary(Of String, CFolder))
             m_folderList = Nothing
             m_folderList = New System.Collections.Generic.Dictionary(Of String, CFolder)
-            m_folderList = New System.Collections.Generic.Dictionary(Of String, CFolder)(Value)
+            m_folderList = Value.Values.ToDictionary(Function(f) f.EntryId & ":" & f.StoreId)
             Dim item As System.Collections.Generic.KeyValuePair(Of String, CFolder)
             With m_folderList
                 For Each item In m_folderList
@@ -750,6 +749,11 @@ ErrHandler:
         m_pickedMRU = False
         m_errorOccurred = False
         line = 4
+        ' The controls are made anew on each showing, so a hidden form shown again first drops
+        ' the old controls, the image list's loaded flag and the old tree's Inbox node.
+        Me.Controls.Clear()
+        m_imageListLoaded = False
+        m_defaultInboxNode = Nothing
         InitializeComponent()
         lblMain.Text = m_mainLabel
         CYSUtil.YSUtil_LoadLanguageStrings(m_langStrings, m_engineSection)
@@ -1781,8 +1785,8 @@ mShowError:
     End Function
 
     ''' <summary>
-    ''' The root is added only if it is absent. A child whose key is already present makes Add
-    ''' raise, and ErrHandler then leaves this level of the walk without a message.
+    ''' The root and each child are added only if absent. Any error makes ErrHandler leave this
+    ''' level of the walk without a message.
     ''' </summary>
     Private Sub EnumerateAllChildrenIntoList(ByRef rootFolder As Redemption.RDOFolder)
         On Error GoTo ErrHandler
@@ -1805,7 +1809,7 @@ mShowError:
             myFolder.Name = childFolder.Name
             myFolder.EntryId = childFolder.EntryID
             myFolder.StoreId = childFolder.StoreID
-            m_folderList.Add(myFolder.EntryId & ":" & myFolder.StoreId, myFolder)
+            If m_folderList.ContainsKey(myFolder.EntryId & ":" & myFolder.StoreId) = False Then m_folderList.Add(myFolder.EntryId & ":" & myFolder.StoreId, myFolder)
             If childFolder.Folders Is Nothing = False Then
                 If childFolder.Folders.Count > 0 Then
                     EnumerateAllChildrenIntoList(childFolder)
@@ -2106,10 +2110,10 @@ ErrHandler:
 
     End Sub
     ''' <summary>
-    ''' The match uses Contains, so a parent path also hits its descendants. For example,
-    ''' "\\S\Inbox" also ticks the entry Bills "\\S\Inbox\Bills". m_initializing is raised around
-    ''' each change so the ItemCheck-to-tree round trip does not reach AfterCheck and edit the
-    ''' folder lists again.
+    ''' The match is on the quoted path, so a parent path does not hit its descendants. For
+    ''' example, "\\S\Inbox" ticks Inbox "\\S\Inbox" but not Bills "\\S\Inbox\Bills".
+    ''' m_initializing is raised around each change so the ItemCheck-to-tree round trip does not
+    ''' reach AfterCheck and edit the folder lists again.
     ''' </summary>
     Public Sub UpdateCheckInCheckBoxList(ByVal EntryId As String, ByVal StoreId As String, ByVal Checked As Boolean)
         Try
@@ -2119,7 +2123,7 @@ ErrHandler:
             Dim i As Integer
 
             For i = 0 To CLBRecentlyUsed.Items.Count - 1
-                If CLBRecentlyUsed.Items(i).ToString.Contains(currentFolderPath) Then
+                If CLBRecentlyUsed.Items(i).ToString.Contains("""" & currentFolderPath & """") Then
                     m_initializing = True
                     CLBRecentlyUsed.SetItemChecked(i, Checked)
                     m_initializing = False
