@@ -1423,9 +1423,8 @@ ErrHandler:
             currentNode.FirstNode.Remove()
             WriteToLog("Full folder text: \\" & currentNode.FullPath, , "ChooseOutlookFolders.Expand")
             currentLine = 6
-            ' The node text goes in the entry-ID slot, so the lookup depends on the full path,
-            ' which GetRDOFolder tries first.
-            myRDOFolder = GetRDOFolder(currentNode.Text, currentNode.Tag, currentNode.FullPath)
+            ' GetRDOFolder tries the full path first, then the node's entry ID from its Name.
+            myRDOFolder = GetRDOFolder(currentNode.Name, currentNode.Tag, currentNode.FullPath)
             If myRDOFolder Is Nothing Then
                 WriteToLog("Error occurred: Could not find folder", , "ChooseOutlookFolders.Expand")
             Else
@@ -1463,7 +1462,7 @@ ErrHandler:
         If theNode.Checked Then
             Exit Sub
         End If
-        Dim myRDOFolder As Redemption.RDOFolder = GetRDOFolder(theNode.Text, theNode.Tag, theNode.FullPath)
+        Dim myRDOFolder As Redemption.RDOFolder = GetRDOFolder(theNode.Name, theNode.Tag, theNode.FullPath)
         If myRDOFolder Is Nothing = False Then
             e.Cancel = IsInvalidFolder(myRDOFolder)
         End If
@@ -1477,7 +1476,7 @@ ErrHandler:
         If m_initializing Then Exit Sub
         If m_singleFolderOnly Then
             If theNode Is Nothing = False Then
-                Dim myRDOFolder As Redemption.RDOFolder = GetRDOFolder(theNode.Text, theNode.Tag, theNode.FullPath)
+                Dim myRDOFolder As Redemption.RDOFolder = GetRDOFolder(theNode.Name, theNode.Tag, theNode.FullPath)
                 If myRDOFolder Is Nothing = False Then
                     Dim myRDOFolder2 As Redemption.RDOFolder2 = myRDOFolder
                     WriteToLog("Considering node: " & myRDOFolder2.FolderPath, MsgBoxStyle.OkCancel, "frmChooseOutlookFolders5.BeforeSelect")
