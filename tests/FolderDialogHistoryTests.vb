@@ -58,8 +58,9 @@ Public Class FolderDialogHistoryTests
                                 If Not Ready(f) Then Return False
                                 loaded = f.Text & "|" & f.TreeView1.SelectedNode.FullPath & "|" & Lines(f) & "|" & Node(f, "Archive").FirstNode.Text
                                 Node(f, "Archive").Expand()
-                                Return Post(Sub() f.TreeView1.SelectedNode = Node(f, "Archive\2019"))
+                                Return Post(Sub() f.txtSearchFor.Text = "beta")
                             End Function,
+                            Function() Post(Sub() f.TreeView1.SelectedNode = Node(f, "Archive\2019")),
                             Function() f.TreeView1.SelectedNode.Text = "2019" AndAlso Post(Sub() f.cmdOK.PerformClick()))
                    f.ShowIt()
                End Sub)

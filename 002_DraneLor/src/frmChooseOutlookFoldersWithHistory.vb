@@ -2023,16 +2023,18 @@ ErrHandler:
     ''' <summary>
     ''' A single quote is stored as the literal text Chr$(39) and "&amp;" as "&amp;amp;". Each is
     ''' turned back for display. Example: "Bob's" is filtered as "Bob" followed by "Chr$(39)s". The
-    ''' LIKE pattern has wildcards on both sides.
+    ''' LIKE pattern has wildcards on both sides, in quotes.
     ''' </summary>
     Private Sub txtSearchFor_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtSearchFor.TextChanged
         On Error GoTo ErrHandler
+        ' Without a loaded folder list there is no recordset to search.
+        If m_recordset Is Nothing Then Exit Sub
         With m_recordset
             If txtSearchFor.Text = "" = False Then
                 Dim search As String = txtSearchFor.Text
                 search = Replace(search, "'", "Chr$(" & 39 & ")")
                 search = Replace(search, "&", "&amp;")
-                .Filter = "FullName LIKE *" & search & "*"
+                .Filter = "FullName LIKE '*" & search & "*'"
             Else
                 .Filter = ""
             End If
