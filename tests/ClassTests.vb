@@ -29,8 +29,8 @@ Public Class ClassTests
     Public Sub RegistryKeyKeepsStringsAndNumbers()
         Dim reg As New CRegistry
         Assert.True(reg.OpenKey("Software\SuiteTest\Reg"))
-        reg.PutString("Name", "Value")
-        reg.PutLong("Count", 42)
+        Assert.True(reg.PutString("Name", "Value"))
+        Assert.True(reg.PutLong("Count", 42))
         reg.CloseKey()
         reg.CloseKey()
         Assert.True(reg.OpenKey("Software\SuiteTest\Reg"))

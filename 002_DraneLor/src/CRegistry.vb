@@ -48,6 +48,7 @@ Public Class CRegistry
         OpenKey = False ' set to failure
 
         Dim keyToOpen As String
+        Dim heldKey As RegistryKey = m_registryKey
         ' An empty name opens DefaultKey.
         If keyName = "" Then
             keyToOpen = m_defaultKey
@@ -60,6 +61,8 @@ Public Class CRegistry
         ElseIf hKey = RegistryHive.LocalMachine Then
             m_registryKey = Registry.LocalMachine.CreateSubKey(keyToOpen, samDesired)
         End If
+        ' A key held before is released once another has replaced it.
+        If Not heldKey Is Nothing AndAlso Not heldKey Is m_registryKey Then heldKey.Close()
 
         m_keyIsOpen = True
         OpenKey = True
@@ -111,9 +114,11 @@ ErrorHandler:
     Public Function PutLong(ByVal name As String, ByVal value As Integer) As Boolean
         ' An Integer value is written as a DWORD.
         m_registryKey.SetValue(name, value)
+        PutLong = True
     End Function
 
     Public Function PutString(ByVal name As String, ByVal value As String) As Boolean
         m_registryKey.SetValue(name, value)
+        PutString = True
     End Function
 End Class
