@@ -18,6 +18,8 @@ Public Class ClassTests
         Assert.Equal(2, files.FileCount())
         Assert.Equal({"a.txt", "b.txt"}, {files.FileName(0), files.FileName(1)}.OrderBy(Function(n) n))
         Assert.Equal("", files.FileName(5))
+        files.FolderName = folder
+        Assert.Equal(2, files.FileCount())
         Dim missing As New CFileList
         Ui.Run(Sub() missing.FolderName = folder & "/missing")
         Assert.Equal(0, missing.FileCount())
@@ -182,6 +184,17 @@ Public Class ClassTests
         Assert.Equal("fish", listed.PhraseItem(1))
     End Sub
 
+    ' D14: a new list or delimiter parses the list anew, with no phrases of the parse before.
+    <Fact>
+    Public Sub KeywordsAreParsedAnewWhenSetAgain()
+        Dim keywords As New CKeywords With {.KeywordList = "red, blue"}
+        keywords.KeywordListDelimiter = ","
+        Assert.Equal(2, keywords.PhraseCount())
+        Assert.Equal("blue", keywords.PhraseItem(1))
+        keywords.KeywordList = "green"
+        Assert.Equal(1, keywords.PhraseCount())
+    End Sub
+
     ' D15
     <Fact>
     Public Sub CategoriesSplitAtSemicolons()
@@ -191,6 +204,9 @@ Public Class ClassTests
         Assert.Equal("Red", categories.Item(0))
         Assert.Equal("Green", categories.Item(2))
         Assert.Equal("", categories.Item(9))
+        categories.List = "Blue"
+        Assert.Equal(1, categories.Count())
+        Assert.Equal("Blue", categories.Item(0))
     End Sub
 
     ' D3, D14, D15: the lists are zero-based, so the index at the count is past the end and gives "".

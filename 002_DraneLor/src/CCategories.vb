@@ -33,6 +33,7 @@ Public Class CCategories
         Dim sCategory As String
         Dim index As Integer
 
+        m_categories.Clear()
         index = 1
         index1 = InStr(index, m_list, ";")
         Do Until index1 = 0

@@ -83,6 +83,7 @@ Public Class CFileList
         Dim filename As String
         Dim attributes As Int32
 
+        m_fileList.Clear()
         files = folderInfo.GetFiles(m_fileNameMask)
         For Each fileInfo In files
             attributes = fileInfo.Attributes

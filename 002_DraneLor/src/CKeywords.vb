@@ -104,6 +104,7 @@ Imports System.Runtime.InteropServices
         Dim i2 As Int32
         Dim phrase As String
 
+        m_phraseList.Clear()
         i1 = 1
         ' The comparison is binary, so a letter delimiter matches case-sensitively. InStr returns
         ' 0 when the delimiter is absent, which ends the loop.
