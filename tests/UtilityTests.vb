@@ -79,6 +79,27 @@ Public Class UtilityTests
         Assert.EndsWith("line03000 " & New String("x"c, 988) & vbLf, kept)
     End Sub
 
+    ' D2: a log that cannot be written still lets go of its mutex, so a writer on another thread is not held up.
+    <Fact>
+    Public Sub LogThatCannotBeWrittenLetsGoOfItsMutex()
+        SaveSetting(GetAppTitle(), m_section, "LogFilePathName", NewFolder() & "/missing/log.txt")
+        Try
+            Call New CLog().SaveMessage("Module", "Title", "Text", True)
+        Finally
+            DeleteSetting(GetAppTitle(), m_section, "LogFilePathName")
+        End Try
+        Dim free As Boolean
+        Dim other As New Threading.Thread(Sub()
+                                              Using mut As New Threading.Mutex(False, "D432EAFA-2C3C-4DDE-8807-DEBDFB152E3E")
+                                                  free = mut.WaitOne(2000)
+                                                  If free Then mut.ReleaseMutex()
+                                              End Using
+                                          End Sub)
+        other.Start()
+        other.Join()
+        Assert.True(free)
+    End Sub
+
     ' D3
     <Fact>
     Public Sub PathHelpersMakeNameAndDelete()

@@ -55,6 +55,11 @@ Imports System.Threading
 ErrHandler:
         Err.Clear()
         'Couldn't open the file for writing.  Do nothing.  The important thing here is not to generate an error.
+        ' The writer and the mutex taken above are still let go, and no error leaves here either.
+        On Error GoTo -1
+        On Error Resume Next
+        If Not logWriter Is Nothing Then logWriter.Dispose()
+        If Not mut Is Nothing Then mut.ReleaseMutex() : mut.Dispose()
 
     End Sub
 
