@@ -133,6 +133,8 @@ Public Class UtilityTests
     <Theory>
     <InlineData(New Byte() {&HEF, &HBB, &HBF, 65}, 65001)>
     <InlineData(New Byte() {&HFE, &HFF, 0, 65}, 1201)>
+    <InlineData(New Byte() {&HFF, &HFE, 65, 0}, 1200)>
+    <InlineData(New Byte() {&HFF, &HFE, 0, 0}, 12000)>
     <InlineData(New Byte() {0, 0, &HFE, &HFF}, 12001)>
     Public Sub FileEncodingFollowsByteOrderMark(ByVal bytes() As Byte, ByVal codePage As Integer)
         Dim fileName As String = Path.Combine(NewFolder(), "text.txt")

@@ -134,7 +134,7 @@ Public Class CYSUtil
         Dim Ok As Boolean = False
         If My.Computer.FileSystem.FileExists(FileName) Then
             My.Computer.FileSystem.DeleteFile(FileName)
-            Ok = True
+            Ok = (Err.Number = 0)
         End If
 
         Return Ok
@@ -444,7 +444,7 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
         file_bytes(3) = 0
         file_bytes(4) = 0
         ' Retrieve the byte order mark, if it exists
-        file_stream = New FileStream(fileName, FileMode.Open)
+        file_stream = New FileStream(fileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
         file_stream.Read(file_bytes, 0, 5)
         file_stream.Close()
         file_stream.Dispose()
@@ -452,6 +452,10 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
         'Start check of all possible Encodings
         If (file_bytes(0) = &HEF And file_bytes(1) = &HBB And file_bytes(2) = &HBF) Then
             unicode = System.Text.Encoding.UTF8
+        ElseIf (file_bytes(0) = &HFF And file_bytes(1) = &HFE And file_bytes(2) = 0 And file_bytes(3) = 0) Then
+            unicode = System.Text.Encoding.UTF32
+        ElseIf (file_bytes(0) = &HFF And file_bytes(1) = &HFE) Then
+            unicode = System.Text.Encoding.Unicode
         ElseIf (file_bytes(0) = &HFE And file_bytes(1) = &HFF) Then
             unicode = System.Text.Encoding.BigEndianUnicode
         ElseIf (file_bytes(0) = 0 And file_bytes(1) = 0 And file_bytes(2) = &HFE And file_bytes(3) = &HFF) Then
