@@ -277,5 +277,22 @@ Public Class UtilityTests
             Assert.Equal("Elneto Software", locations.OpenSubKey("Location1").GetValue("Description"))
             Assert.Equal(GetUserTempFolder(), locations.OpenSubKey("Location1").GetValue("Path"))
         Next
+        ' A location without a description and a gap in the numbers: the others are kept, ours is added once.
+        For Each app As String In apps
+            Dim locations As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.CreateSubKey("Software\Microsoft\Office\97.0\" & app & "\Security\Trusted Locations")
+            locations.CreateSubKey("Location0").SetValue("Path", "/plain")
+            locations.CreateSubKey("Location2").SetValue("Description", "Other")
+        Next
+        Ui.Run(Sub()
+                   Assert.True(CYSUtil.YSUtil_CheckAndSetTrustFolders("97"))
+                   Assert.True(CYSUtil.YSUtil_CheckAndSetTrustFolders("97"))
+               End Sub)
+        Assert.Empty(Ui.Boxes)
+        For Each app As String In apps
+            Dim locations As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\97.0\" & app & "\Security\Trusted Locations")
+            Assert.Equal(3, locations.SubKeyCount)
+            Assert.Equal("Other", locations.OpenSubKey("Location2").GetValue("Description"))
+            Assert.Equal("Elneto Software", locations.OpenSubKey("Location3").GetValue("Description"))
+        Next
     End Sub
 End Class

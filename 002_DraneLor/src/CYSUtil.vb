@@ -281,14 +281,14 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
         WordTrustExists = False
         Try
             TrustLocations = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\" & olVersion & ".0\Word\Security\Trusted Locations", True)
-            ' Get subkey count and loop through, checking to see if Elneto is there
-            For i = 0 To TrustLocations.SubKeyCount - 1
-                RegsubKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\" & olVersion & ".0\Word\Security\Trusted Locations\Location" & i.ToString, True)
+            ' Loop through the subkeys, checking to see if Elneto is there
+            For Each strKeyName In TrustLocations.GetSubKeyNames()
+                RegsubKey = TrustLocations.OpenSubKey(strKeyName, True)
                 RegValueName = "Description"
                 With RegsubKey
-                    If .GetValue(RegValueName).ToString.Contains("Elneto Software") Then
+                    If .GetValue(RegValueName, "").ToString.Contains("Elneto Software") Then
                         'Check folder is in TrustLocation, add if not
-                        TrustLocationPath = .GetValue("Path").ToString
+                        TrustLocationPath = .GetValue("Path", "").ToString
                         TrustLocationDescription = YSUtil_GetUserTempFolder()
                         If TrustLocationDescription <> TrustLocationPath Then
                             .SetValue("Path", TrustLocationDescription, Microsoft.Win32.RegistryValueKind.ExpandString)
@@ -299,10 +299,14 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
                     End If
                     .Close()
                 End With
-            Next i
+            Next
             If Not WordTrustExists Then
-                ' Create a new Trust Location at the end of the list
-                strKeyName = TrustLocations.SubKeyCount.ToString
+                ' Create a new Trust Location at the end of the list, under a number no location has
+                i = TrustLocations.SubKeyCount
+                Do While TrustLocations.GetSubKeyNames().Contains("Location" & i.ToString, StringComparer.OrdinalIgnoreCase)
+                    i = i + 1
+                Loop
+                strKeyName = i.ToString
                 My.Computer.Registry.CurrentUser.CreateSubKey("Software\Microsoft\Office\" & olVersion & ".0\Word\Security\Trusted Locations\Location" & strKeyName)
                 RegsubKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\" & olVersion & ".0\Word\Security\Trusted Locations\Location" & strKeyName, True)
                 RegsubKey.SetValue("Path", YSUtil_GetUserTempFolder(), Microsoft.Win32.RegistryValueKind.ExpandString)
@@ -313,7 +317,7 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
             TrustLocations.Close()
 
             If WordTrustExists Then
-                WriteToLog(m_section, "CheckAndSetTrustFolders", "Found Word Trust at: Software\Microsoft\Office\" & olVersion & ".0\Word\Security\Trusted Locations\Location" & i.ToString)
+                WriteToLog(m_section, "CheckAndSetTrustFolders", "Found Word Trust at: Software\Microsoft\Office\" & olVersion & ".0\Word\Security\Trusted Locations\" & strKeyName)
             Else
                 WriteToLog(m_section, "CheckAndSetTrustFolders", "Created Word Trust at: Software\Microsoft\Office\" & olVersion & ".0\Word\Security\Trusted Locations\Location" & i.ToString)
             End If
@@ -326,16 +330,16 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
         ExcelTrustExists = False
         Try
             TrustLocations = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\" & olVersion & ".0\Excel\Security\Trusted Locations", True)
-            ' Get subkey count and loop through, checking to see if Elneto is there
+            ' Loop through the subkeys, checking to see if Elneto is there
 
-            For i = 0 To TrustLocations.SubKeyCount - 1
-                RegsubKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\" & olVersion & ".0\Excel\Security\Trusted Locations\Location" & i.ToString, True)
+            For Each strKeyName In TrustLocations.GetSubKeyNames()
+                RegsubKey = TrustLocations.OpenSubKey(strKeyName, True)
                 RegValueName = "Description"
 
                 With RegsubKey
-                    If .GetValue(RegValueName).ToString.Contains("Elneto Software") Then
+                    If .GetValue(RegValueName, "").ToString.Contains("Elneto Software") Then
                         ' Check folder is in TrustLocation, add if not
-                        TrustLocationPath = .GetValue("Path").ToString
+                        TrustLocationPath = .GetValue("Path", "").ToString
                         TrustLocationDescription = YSUtil_GetUserTempFolder()
                         If TrustLocationDescription <> TrustLocationPath Then
                             .SetValue("Path", TrustLocationDescription, Microsoft.Win32.RegistryValueKind.ExpandString)
@@ -346,11 +350,15 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
                     End If
                     .Close()
                 End With
-            Next i
+            Next
 
             If Not ExcelTrustExists Then
-                ' Create a new Trust Location at the end of the list
-                strKeyName = TrustLocations.SubKeyCount.ToString
+                ' Create a new Trust Location at the end of the list, under a number no location has
+                i = TrustLocations.SubKeyCount
+                Do While TrustLocations.GetSubKeyNames().Contains("Location" & i.ToString, StringComparer.OrdinalIgnoreCase)
+                    i = i + 1
+                Loop
+                strKeyName = i.ToString
                 My.Computer.Registry.CurrentUser.CreateSubKey("Software\Microsoft\Office\" & olVersion & ".0\Excel\Security\Trusted Locations\Location" & strKeyName)
                 RegsubKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\" & olVersion & ".0\Excel\Security\Trusted Locations\Location" & strKeyName, True)
                 RegsubKey.SetValue("Path", YSUtil_GetUserTempFolder(), Microsoft.Win32.RegistryValueKind.ExpandString)
@@ -361,7 +369,7 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
             TrustLocations.Close()
 
             If ExcelTrustExists Then
-                WriteToLog(m_section, "CheckAndSetTrustFolders", "Found Excel Trust at: Software\Microsoft\Office\" & olVersion & ".0\Excel\Security\Trusted Locations\Location" & i.ToString)
+                WriteToLog(m_section, "CheckAndSetTrustFolders", "Found Excel Trust at: Software\Microsoft\Office\" & olVersion & ".0\Excel\Security\Trusted Locations\" & strKeyName)
             Else
                 WriteToLog(m_section, "CheckAndSetTrustFolders", "Create Excel Trust at: Software\Microsoft\Office\" & olVersion & ".0\Excel\Security\Trusted Locations\Location" & i.ToString)
             End If
@@ -374,16 +382,16 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
         OtherTrustExists = False
         Try
             TrustLocations = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\" & olVersion & ".0\PowerPoint\Security\Trusted Locations", True)
-            ' Get subkey count and loop through, checking to see if Elneto is there
+            ' Loop through the subkeys, checking to see if Elneto is there
 
-            For i = 0 To TrustLocations.SubKeyCount - 1
-                RegsubKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\" & olVersion & ".0\PowerPoint\Security\Trusted Locations\Location" & i.ToString, True)
+            For Each strKeyName In TrustLocations.GetSubKeyNames()
+                RegsubKey = TrustLocations.OpenSubKey(strKeyName, True)
                 RegValueName = "Description"
 
                 With RegsubKey
-                    If .GetValue(RegValueName).ToString.Contains("Elneto Software") Then
+                    If .GetValue(RegValueName, "").ToString.Contains("Elneto Software") Then
                         'Check folder is in TrustLocation, add if not
-                        TrustLocationPath = .GetValue("Path").ToString
+                        TrustLocationPath = .GetValue("Path", "").ToString
                         TrustLocationDescription = YSUtil_GetUserTempFolder()
                         If TrustLocationDescription <> TrustLocationPath Then
                             .SetValue("Path", TrustLocationDescription, Microsoft.Win32.RegistryValueKind.ExpandString)
@@ -394,11 +402,15 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
                     End If
                     .Close()
                 End With
-            Next i
+            Next
 
             If Not OtherTrustExists Then
-                ' Create a new Trust Location at the end of the list
-                strKeyName = TrustLocations.SubKeyCount.ToString
+                ' Create a new Trust Location at the end of the list, under a number no location has
+                i = TrustLocations.SubKeyCount
+                Do While TrustLocations.GetSubKeyNames().Contains("Location" & i.ToString, StringComparer.OrdinalIgnoreCase)
+                    i = i + 1
+                Loop
+                strKeyName = i.ToString
                 My.Computer.Registry.CurrentUser.CreateSubKey("Software\Microsoft\Office\" & olVersion & ".0\PowerPoint\Security\Trusted Locations\Location" & strKeyName)
                 RegsubKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\" & olVersion & ".0\PowerPoint\Security\Trusted Locations\Location" & strKeyName, True)
                 RegsubKey.SetValue("Path", YSUtil_GetUserTempFolder(), Microsoft.Win32.RegistryValueKind.ExpandString)
@@ -409,7 +421,7 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
             TrustLocations.Close()
 
             If OtherTrustExists Then
-                WriteToLog(m_section, "CheckAndSetTrustFolders", "Found PowerPoint Trust at: Software\Microsoft\Office\" & olVersion & ".0\PowerPoint\Security\Trusted Locations\Location" & i.ToString)
+                WriteToLog(m_section, "CheckAndSetTrustFolders", "Found PowerPoint Trust at: Software\Microsoft\Office\" & olVersion & ".0\PowerPoint\Security\Trusted Locations\" & strKeyName)
             Else
                 WriteToLog(m_section, "CheckAndSetTrustFolders", "Create PowerPoint Trust at: Software\Microsoft\Office\" & olVersion & ".0\PowerPoint\Security\Trusted Locations\Location" & i.ToString)
             End If
