@@ -41,8 +41,8 @@ Option Explicit On
 		
 		OS_Version = My.Computer.Info.OSVersion
 		
-		' Any major version 6 matches.
-		If OS_Version.StartsWith("6.") Then bRet = True
+		' Vista is version 6.0; 6.1 and above are later systems.
+		If OS_Version.StartsWith("6.0") Then bRet = True
 		
 		Return bRet
 		
@@ -54,7 +54,8 @@ Option Explicit On
 		
 		OS_Version = My.Computer.Info.OSVersion
 		
-		If OS_Version.StartsWith("7.") Then bRet = True
+		' Windows 7 reports version 6.1.
+		If OS_Version.StartsWith("6.1") Then bRet = True
 		
 		Return bRet
 		
