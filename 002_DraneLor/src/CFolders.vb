@@ -92,9 +92,9 @@ ErrHandler:
             anElementList = configDoc.GetElementsByTagName("FolderName" & recentFolder)
             If Not anElementList Is Nothing Then
                 If anElementList.Count > 0 Then
-                    ' Only the first element with each tag is used. The name is decoded and the
-                    ' ids are taken as stored.
-                    anElement.Name = XMLDecode(anElementList.Item(0).InnerText)
+                    ' Only the first element with each tag is used. InnerText has already undone
+                    ' XMLEncode, so the name and the ids are taken as read.
+                    anElement.Name = anElementList.Item(0).InnerText
                     m_mruList.Add(anElement)
                     Call WriteToLog("ReadSettingsFromXML", "FolderName" & recentFolder & ": " & anElement.Name)
                 End If
