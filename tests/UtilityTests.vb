@@ -79,6 +79,27 @@ Public Class UtilityTests
         Assert.EndsWith("line03000 " & New String("x"c, 988) & vbLf, kept)
     End Sub
 
+    ' D2: a log that cannot be written still lets go of its mutex, so a writer on another thread is not held up.
+    <Fact>
+    Public Sub LogThatCannotBeWrittenLetsGoOfItsMutex()
+        SaveSetting(GetAppTitle(), m_section, "LogFilePathName", NewFolder() & "/missing/log.txt")
+        Try
+            Call New CLog().SaveMessage("Module", "Title", "Text", True)
+        Finally
+            DeleteSetting(GetAppTitle(), m_section, "LogFilePathName")
+        End Try
+        Dim free As Boolean
+        Dim other As New Threading.Thread(Sub()
+                                              Using mut As New Threading.Mutex(False, "D432EAFA-2C3C-4DDE-8807-DEBDFB152E3E")
+                                                  free = mut.WaitOne(2000)
+                                                  If free Then mut.ReleaseMutex()
+                                              End Using
+                                          End Sub)
+        other.Start()
+        other.Join()
+        Assert.True(free)
+    End Sub
+
     ' D3
     <Fact>
     Public Sub PathHelpersMakeNameAndDelete()
@@ -112,6 +133,8 @@ Public Class UtilityTests
     <Theory>
     <InlineData(New Byte() {&HEF, &HBB, &HBF, 65}, 65001)>
     <InlineData(New Byte() {&HFE, &HFF, 0, 65}, 1201)>
+    <InlineData(New Byte() {&HFF, &HFE, 65, 0}, 1200)>
+    <InlineData(New Byte() {&HFF, &HFE, 0, 0}, 12000)>
     <InlineData(New Byte() {0, 0, &HFE, &HFF}, 12001)>
     Public Sub FileEncodingFollowsByteOrderMark(ByVal bytes() As Byte, ByVal codePage As Integer)
         Dim fileName As String = Path.Combine(NewFolder(), "text.txt")
@@ -253,6 +276,23 @@ Public Class UtilityTests
             Assert.Equal(2, locations.SubKeyCount)
             Assert.Equal("Elneto Software", locations.OpenSubKey("Location1").GetValue("Description"))
             Assert.Equal(GetUserTempFolder(), locations.OpenSubKey("Location1").GetValue("Path"))
+        Next
+        ' A location without a description and a gap in the numbers: the others are kept, ours is added once.
+        For Each app As String In apps
+            Dim locations As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.CreateSubKey("Software\Microsoft\Office\97.0\" & app & "\Security\Trusted Locations")
+            locations.CreateSubKey("Location0").SetValue("Path", "/plain")
+            locations.CreateSubKey("Location2").SetValue("Description", "Other")
+        Next
+        Ui.Run(Sub()
+                   Assert.True(CYSUtil.YSUtil_CheckAndSetTrustFolders("97"))
+                   Assert.True(CYSUtil.YSUtil_CheckAndSetTrustFolders("97"))
+               End Sub)
+        Assert.Empty(Ui.Boxes)
+        For Each app As String In apps
+            Dim locations As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\97.0\" & app & "\Security\Trusted Locations")
+            Assert.Equal(3, locations.SubKeyCount)
+            Assert.Equal("Other", locations.OpenSubKey("Location2").GetValue("Description"))
+            Assert.Equal("Elneto Software", locations.OpenSubKey("Location3").GetValue("Description"))
         Next
     End Sub
 End Class

@@ -134,7 +134,7 @@ Public Class CYSUtil
         Dim Ok As Boolean = False
         If My.Computer.FileSystem.FileExists(FileName) Then
             My.Computer.FileSystem.DeleteFile(FileName)
-            Ok = True
+            Ok = (Err.Number = 0)
         End If
 
         Return Ok
@@ -281,14 +281,14 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
         WordTrustExists = False
         Try
             TrustLocations = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\" & olVersion & ".0\Word\Security\Trusted Locations", True)
-            ' Get subkey count and loop through, checking to see if Elneto is there
-            For i = 0 To TrustLocations.SubKeyCount - 1
-                RegsubKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\" & olVersion & ".0\Word\Security\Trusted Locations\Location" & i.ToString, True)
+            ' Loop through the subkeys, checking to see if Elneto is there
+            For Each strKeyName In TrustLocations.GetSubKeyNames()
+                RegsubKey = TrustLocations.OpenSubKey(strKeyName, True)
                 RegValueName = "Description"
                 With RegsubKey
-                    If .GetValue(RegValueName).ToString.Contains("Elneto Software") Then
+                    If .GetValue(RegValueName, "").ToString.Contains("Elneto Software") Then
                         'Check folder is in TrustLocation, add if not
-                        TrustLocationPath = .GetValue("Path").ToString
+                        TrustLocationPath = .GetValue("Path", "").ToString
                         TrustLocationDescription = YSUtil_GetUserTempFolder()
                         If TrustLocationDescription <> TrustLocationPath Then
                             .SetValue("Path", TrustLocationDescription, Microsoft.Win32.RegistryValueKind.ExpandString)
@@ -299,10 +299,14 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
                     End If
                     .Close()
                 End With
-            Next i
+            Next
             If Not WordTrustExists Then
-                ' Create a new Trust Location at the end of the list
-                strKeyName = TrustLocations.SubKeyCount.ToString
+                ' Create a new Trust Location at the end of the list, under a number no location has
+                i = TrustLocations.SubKeyCount
+                Do While TrustLocations.GetSubKeyNames().Contains("Location" & i.ToString, StringComparer.OrdinalIgnoreCase)
+                    i = i + 1
+                Loop
+                strKeyName = i.ToString
                 My.Computer.Registry.CurrentUser.CreateSubKey("Software\Microsoft\Office\" & olVersion & ".0\Word\Security\Trusted Locations\Location" & strKeyName)
                 RegsubKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\" & olVersion & ".0\Word\Security\Trusted Locations\Location" & strKeyName, True)
                 RegsubKey.SetValue("Path", YSUtil_GetUserTempFolder(), Microsoft.Win32.RegistryValueKind.ExpandString)
@@ -313,7 +317,7 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
             TrustLocations.Close()
 
             If WordTrustExists Then
-                WriteToLog(m_section, "CheckAndSetTrustFolders", "Found Word Trust at: Software\Microsoft\Office\" & olVersion & ".0\Word\Security\Trusted Locations\Location" & i.ToString)
+                WriteToLog(m_section, "CheckAndSetTrustFolders", "Found Word Trust at: Software\Microsoft\Office\" & olVersion & ".0\Word\Security\Trusted Locations\" & strKeyName)
             Else
                 WriteToLog(m_section, "CheckAndSetTrustFolders", "Created Word Trust at: Software\Microsoft\Office\" & olVersion & ".0\Word\Security\Trusted Locations\Location" & i.ToString)
             End If
@@ -326,16 +330,16 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
         ExcelTrustExists = False
         Try
             TrustLocations = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\" & olVersion & ".0\Excel\Security\Trusted Locations", True)
-            ' Get subkey count and loop through, checking to see if Elneto is there
+            ' Loop through the subkeys, checking to see if Elneto is there
 
-            For i = 0 To TrustLocations.SubKeyCount - 1
-                RegsubKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\" & olVersion & ".0\Excel\Security\Trusted Locations\Location" & i.ToString, True)
+            For Each strKeyName In TrustLocations.GetSubKeyNames()
+                RegsubKey = TrustLocations.OpenSubKey(strKeyName, True)
                 RegValueName = "Description"
 
                 With RegsubKey
-                    If .GetValue(RegValueName).ToString.Contains("Elneto Software") Then
+                    If .GetValue(RegValueName, "").ToString.Contains("Elneto Software") Then
                         ' Check folder is in TrustLocation, add if not
-                        TrustLocationPath = .GetValue("Path").ToString
+                        TrustLocationPath = .GetValue("Path", "").ToString
                         TrustLocationDescription = YSUtil_GetUserTempFolder()
                         If TrustLocationDescription <> TrustLocationPath Then
                             .SetValue("Path", TrustLocationDescription, Microsoft.Win32.RegistryValueKind.ExpandString)
@@ -346,11 +350,15 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
                     End If
                     .Close()
                 End With
-            Next i
+            Next
 
             If Not ExcelTrustExists Then
-                ' Create a new Trust Location at the end of the list
-                strKeyName = TrustLocations.SubKeyCount.ToString
+                ' Create a new Trust Location at the end of the list, under a number no location has
+                i = TrustLocations.SubKeyCount
+                Do While TrustLocations.GetSubKeyNames().Contains("Location" & i.ToString, StringComparer.OrdinalIgnoreCase)
+                    i = i + 1
+                Loop
+                strKeyName = i.ToString
                 My.Computer.Registry.CurrentUser.CreateSubKey("Software\Microsoft\Office\" & olVersion & ".0\Excel\Security\Trusted Locations\Location" & strKeyName)
                 RegsubKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\" & olVersion & ".0\Excel\Security\Trusted Locations\Location" & strKeyName, True)
                 RegsubKey.SetValue("Path", YSUtil_GetUserTempFolder(), Microsoft.Win32.RegistryValueKind.ExpandString)
@@ -361,7 +369,7 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
             TrustLocations.Close()
 
             If ExcelTrustExists Then
-                WriteToLog(m_section, "CheckAndSetTrustFolders", "Found Excel Trust at: Software\Microsoft\Office\" & olVersion & ".0\Excel\Security\Trusted Locations\Location" & i.ToString)
+                WriteToLog(m_section, "CheckAndSetTrustFolders", "Found Excel Trust at: Software\Microsoft\Office\" & olVersion & ".0\Excel\Security\Trusted Locations\" & strKeyName)
             Else
                 WriteToLog(m_section, "CheckAndSetTrustFolders", "Create Excel Trust at: Software\Microsoft\Office\" & olVersion & ".0\Excel\Security\Trusted Locations\Location" & i.ToString)
             End If
@@ -374,16 +382,16 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
         OtherTrustExists = False
         Try
             TrustLocations = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\" & olVersion & ".0\PowerPoint\Security\Trusted Locations", True)
-            ' Get subkey count and loop through, checking to see if Elneto is there
+            ' Loop through the subkeys, checking to see if Elneto is there
 
-            For i = 0 To TrustLocations.SubKeyCount - 1
-                RegsubKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\" & olVersion & ".0\PowerPoint\Security\Trusted Locations\Location" & i.ToString, True)
+            For Each strKeyName In TrustLocations.GetSubKeyNames()
+                RegsubKey = TrustLocations.OpenSubKey(strKeyName, True)
                 RegValueName = "Description"
 
                 With RegsubKey
-                    If .GetValue(RegValueName).ToString.Contains("Elneto Software") Then
+                    If .GetValue(RegValueName, "").ToString.Contains("Elneto Software") Then
                         'Check folder is in TrustLocation, add if not
-                        TrustLocationPath = .GetValue("Path").ToString
+                        TrustLocationPath = .GetValue("Path", "").ToString
                         TrustLocationDescription = YSUtil_GetUserTempFolder()
                         If TrustLocationDescription <> TrustLocationPath Then
                             .SetValue("Path", TrustLocationDescription, Microsoft.Win32.RegistryValueKind.ExpandString)
@@ -394,11 +402,15 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
                     End If
                     .Close()
                 End With
-            Next i
+            Next
 
             If Not OtherTrustExists Then
-                ' Create a new Trust Location at the end of the list
-                strKeyName = TrustLocations.SubKeyCount.ToString
+                ' Create a new Trust Location at the end of the list, under a number no location has
+                i = TrustLocations.SubKeyCount
+                Do While TrustLocations.GetSubKeyNames().Contains("Location" & i.ToString, StringComparer.OrdinalIgnoreCase)
+                    i = i + 1
+                Loop
+                strKeyName = i.ToString
                 My.Computer.Registry.CurrentUser.CreateSubKey("Software\Microsoft\Office\" & olVersion & ".0\PowerPoint\Security\Trusted Locations\Location" & strKeyName)
                 RegsubKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\" & olVersion & ".0\PowerPoint\Security\Trusted Locations\Location" & strKeyName, True)
                 RegsubKey.SetValue("Path", YSUtil_GetUserTempFolder(), Microsoft.Win32.RegistryValueKind.ExpandString)
@@ -409,7 +421,7 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
             TrustLocations.Close()
 
             If OtherTrustExists Then
-                WriteToLog(m_section, "CheckAndSetTrustFolders", "Found PowerPoint Trust at: Software\Microsoft\Office\" & olVersion & ".0\PowerPoint\Security\Trusted Locations\Location" & i.ToString)
+                WriteToLog(m_section, "CheckAndSetTrustFolders", "Found PowerPoint Trust at: Software\Microsoft\Office\" & olVersion & ".0\PowerPoint\Security\Trusted Locations\" & strKeyName)
             Else
                 WriteToLog(m_section, "CheckAndSetTrustFolders", "Create PowerPoint Trust at: Software\Microsoft\Office\" & olVersion & ".0\PowerPoint\Security\Trusted Locations\Location" & i.ToString)
             End If
@@ -444,7 +456,7 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
         file_bytes(3) = 0
         file_bytes(4) = 0
         ' Retrieve the byte order mark, if it exists
-        file_stream = New FileStream(fileName, FileMode.Open)
+        file_stream = New FileStream(fileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
         file_stream.Read(file_bytes, 0, 5)
         file_stream.Close()
         file_stream.Dispose()
@@ -452,6 +464,10 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
         'Start check of all possible Encodings
         If (file_bytes(0) = &HEF And file_bytes(1) = &HBB And file_bytes(2) = &HBF) Then
             unicode = System.Text.Encoding.UTF8
+        ElseIf (file_bytes(0) = &HFF And file_bytes(1) = &HFE And file_bytes(2) = 0 And file_bytes(3) = 0) Then
+            unicode = System.Text.Encoding.UTF32
+        ElseIf (file_bytes(0) = &HFF And file_bytes(1) = &HFE) Then
+            unicode = System.Text.Encoding.Unicode
         ElseIf (file_bytes(0) = &HFE And file_bytes(1) = &HFF) Then
             unicode = System.Text.Encoding.BigEndianUnicode
         ElseIf (file_bytes(0) = 0 And file_bytes(1) = 0 And file_bytes(2) = &HFE And file_bytes(3) = &HFF) Then
