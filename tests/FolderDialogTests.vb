@@ -331,6 +331,20 @@ Public Class FolderDialogTests
         Assert.Equal(Folder("Personal Folders\Projects\Beta").EntryID, chosen.Cast(Of CFolder).Single().EntryId)
         Assert.Same(chosen, f.folderList)
         Assert.Equal("\\Personal Folders\Projects\Beta", GetSetting(GetAppTitle(), m_section, "MRUFolder1"))
+        ' Shown again with the folder cache flushed and no folder given: the reloaded Inbox is bold and selected.
+        Dim inbox As Boolean
+        SaveSetting(GetAppTitle(), m_section, "FlushOutlookFolderCache", "True")
+        Ui.Run(Sub()
+                   f.folderList = New Collection
+                   Ui.Steps(Function()
+                                If Not Ready(f) Then Return False
+                                inbox = f.TreeView1.SelectedNode Is Node(f.TreeView1, "Personal Folders\Inbox") AndAlso f.TreeView1.SelectedNode.NodeFont.Bold
+                                Return Post(Sub() f.cmdCancel.PerformClick())
+                            End Function)
+                   f.ShowIt()
+               End Sub)
+        Assert.Empty(Ui.Boxes)
+        Assert.True(inbox)
     End Sub
 
     <Fact>
@@ -450,21 +464,29 @@ Public Class FolderDialogTests
         Dim f As frmChooseOutlookFolders2 = Nothing
         Dim folders As New Collection From {Entry("Personal Folders\Calendar")}
         Dim preselected As Boolean
+        Dim again As Boolean = True
         Ui.Run(Sub()
                    f = Chooser2(False, folders)
                    Ui.Steps(Function()
                                 If Ui.Open(Of frmChooseOutlookFolders2)() Is Nothing Then Return False
                                 preselected = Node(f.TreeView1, "Personal Folders\Calendar").Checked
                                 Node(f.TreeView1, "Personal Folders\Inbox").Checked = True
+                                Node(f.TreeView1, "Personal Folders").Expand()
+                                Node(f.TreeView1, "Personal Folders\Projects\Alpha").Checked = True
                                 HoldCtrl(True)
                                 Node(f.TreeView1, "Personal Folders\Projects").Checked = True
                                 HoldCtrl(False)
                                 Return Post(Sub() f.cmdOK.PerformClick())
                             End Function)
                    Assert.True(f.ShowIt())
+                   ' Alpha, ticked by itself and under its Ctrl-ticked parent, is listed once, so the
+                   ' list is taken again when the dialog is shown again.
+                   Ui.Steps(Function() Ui.Open(Of frmChooseOutlookFolders2)() IsNot Nothing AndAlso Post(Sub() f.cmdCancel.PerformClick()))
+                   again = f.ShowIt()
                End Sub)
         Assert.Empty(Ui.Boxes)
         Assert.True(preselected)
+        Assert.False(again)
         Assert.Equal("Alpha,Beta,Calendar,Inbox,Old,Projects", Names(folders))
     End Sub
 
@@ -489,6 +511,30 @@ Public Class FolderDialogTests
         Assert.Equal(0, count)
         Assert.False(picked)
         Assert.Equal("Calendar", Names(folders))
+    End Sub
+
+    ' A caller's list holding a folder that is no longer in Outlook: frmChooseOutlookFolders2 reports it
+    ' and returns False. No caller's list at all: frmChooseOutlookFolders5 ticks, unticks and returns folders.
+    <Fact>
+    Public Sub Chooser2FailsOnAGoneFolderAndChooser5WorksWithoutACallersList()
+        Dim gone As New CFolder With {.Name = "Gone", .EntryId = "FFFFFFFFFFFFFFFF", .StoreId = Folder("Personal Folders\Inbox").StoreID}
+        Dim picked As Boolean = True
+        Ui.Run(Sub() picked = Chooser2(False, New Collection From {gone}).ShowIt())
+        Assert.StartsWith("Error occurred.", Assert.Single(Ui.Boxes))
+        Assert.False(picked)
+        Dim f As frmChooseOutlookFolders5 = Nothing
+        Dim chosen As Collection = Nothing
+        Ui.Run(Sub()
+                   f = New frmChooseOutlookFolders5 With {.Application = m_app, .SingleFolderOnly = False, .MainLabel = "Choose"}
+                   AddHandler f.FoldersChosen, Sub(ByRef c As Collection) chosen = c
+                   Ui.Steps(Function() Ready(f) AndAlso Post(Sub() Node(f.TreeView1, "Personal Folders\Inbox").Checked = True),
+                            Function() Post(Sub() Node(f.TreeView1, "Personal Folders\Inbox").Checked = False),
+                            Function() Post(Sub() Node(f.TreeView1, "Personal Folders\Calendar").Checked = True),
+                            Function() Post(Sub() f.cmdOK.PerformClick()))
+                   f.ShowIt()
+               End Sub)
+        Assert.Empty(Ui.Boxes)
+        Assert.Equal("Calendar", Names(chosen))
     End Sub
 
     <Fact>

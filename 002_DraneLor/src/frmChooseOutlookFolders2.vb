@@ -157,7 +157,7 @@ L0:
     Public Function ShowIt() As Boolean
         On Error GoTo L0
 
-        Dim bReturnValue As Boolean = True
+        Dim bReturnValue As Boolean = False
 
         Dim k As Integer
         Dim theFolder As CFolder
@@ -280,7 +280,7 @@ L0:
                 End If
 
                 ' Each Ctrl-ticked folder is expanded into m_folderList together with all of its
-                ' descendants. These entries are added without keys.
+                ' descendants, each keyed like the others and added only if absent.
                 For k = 1 To m_subfoldersWantedList.Count
                     theFolder = m_subfoldersWantedList(k)
                     myOutlookFolder = CType(m_nameSpace, Outlook._NameSpace).GetFolderFromID(theFolder.EntryId, theFolder.StoreId)
@@ -652,6 +652,7 @@ L0:
 L0:
         Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxStyle.OkOnly,
                        "ChooseOutlookFolders.NodeCheck")
+        singleCheck = singleCheck - 1
         Err.Clear()
     End Sub
     Private Sub AddToFolderList(ByVal folderName As String,
@@ -759,8 +760,8 @@ L0:
         Return Nothing
     End Function
     ''' <summary>
-    ''' Adds rootFolder, then each child. Each grandchild is passed back in here, so every folder
-    ''' below rootFolder ends up in the list once per call.
+    ''' Adds rootFolder, then each child, each unless already listed. Each grandchild is passed
+    ''' back in here, so every folder below rootFolder ends up in the list once.
     ''' </summary>
     Private Sub EnumerateAllChildrenIntoList(ByRef rootFolder As Outlook.MAPIFolder)
         On Error GoTo L0
@@ -773,7 +774,7 @@ L0:
         theFolder.Name = rootFolder.Name
         theFolder.EntryId = rootFolder.EntryID
         theFolder.StoreId = rootFolder.StoreID
-        m_folderList.Add(theFolder)
+        If Not m_folderList.Contains(theFolder.EntryId & ":" & theFolder.StoreId) Then m_folderList.Add(theFolder, theFolder.EntryId & ":" & theFolder.StoreId)
         theFolder = Nothing
 
         childFolders = rootFolder.Folders
@@ -786,7 +787,7 @@ L0:
             theFolder.Name = childOutlookFolder.Name
             theFolder.EntryId = childOutlookFolder.EntryID
             theFolder.StoreId = childOutlookFolder.StoreID
-            m_folderList.Add(theFolder)
+            If Not m_folderList.Contains(theFolder.EntryId & ":" & theFolder.StoreId) Then m_folderList.Add(theFolder, theFolder.EntryId & ":" & theFolder.StoreId)
             theFolder = Nothing
 
             If Not (childOutlookFolder.Folders Is Nothing) Then

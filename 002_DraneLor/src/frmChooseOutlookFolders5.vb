@@ -980,6 +980,7 @@ PROC_ERR:
         If blnFlushCache Then
             'Clear the items in the treeview
             TreeView1.Nodes.Clear()
+            m_defaultInboxNode = Nothing
         End If
 
         cLine = 20
@@ -1657,8 +1658,8 @@ PROC_ERR:
     End Function
 
     ''' <summary>
-    ''' Requires m_folderList and m_rdoSession. Folders that cannot be opened are reported in
-    ''' message boxes and left out, so they will not appear checked.
+    ''' Requires m_rdoSession; with no m_folderList set, it starts an empty one. Folders that cannot
+    ''' be opened are reported in message boxes and left out, so they will not appear checked.
     ''' </summary>
     Private Function CreateFolderListFullPaths() As Boolean
         'scan m_folderList and create a collection of fullpaths
@@ -1672,6 +1673,7 @@ PROC_ERR:
         CreateFolderListFullPaths = False
 
         m_folderListFullPaths = New Collection
+        If m_folderList Is Nothing Then m_folderList = New Collection
 
         For I = 1 To m_folderList.Count
             myCFolder = m_folderList.Item(I)
@@ -1763,7 +1765,7 @@ PROC_ERR:
             WriteToLog("Full folder text: \\" & myNewNode.FullPath, vbOKOnly, "ChooseOutlookFolders.Expand")
             cLine = 6
             ' GetRDOFolder tries the node's full path first.
-            myNewRDOFolder = Me.GetRDOFolder(myNewNode.Text, myNewNode.Tag, myNewNode.FullPath)
+            myNewRDOFolder = Me.GetRDOFolder(myNewNode.Name, myNewNode.Tag, myNewNode.FullPath)
 
             If myNewRDOFolder Is Nothing Then
                 WriteToLog("Error occurred: Could not find folder", vbOKOnly, "ChooseOutlookFolders.Expand")
@@ -1820,7 +1822,7 @@ PROC_ERR:
         Dim myRDOFolder As RDOFolder
 
         'If it has already been checked, ok, but if it is new, enforce validity rules.
-        myRDOFolder = Me.GetRDOFolder(myNode.Text, myNode.Tag, myNode.FullPath)
+        myRDOFolder = Me.GetRDOFolder(myNode.Name, myNode.Tag, myNode.FullPath)
 
         ' A folder that cannot be opened may still be checked.
         If myRDOFolder is Nothing Then 
@@ -1856,7 +1858,7 @@ PROC_ERR:
             Dim myRDOFolder As RDOFolder
 
             'If it has already been checked, ok, but if it is new, enforce validity rules.
-            myRDOFolder = Me.GetRDOFolder(myNode.Text, myNode.Tag, myNode.FullPath)
+            myRDOFolder = Me.GetRDOFolder(myNode.Name, myNode.Tag, myNode.FullPath)
 
             If Not myRDOFolder Is Nothing Then
                 WriteToLog("Considering node: " + CType(myRDOFolder, RDOFolder2).FolderPath, vbOKCancel, "frmChooseOutlookFolders5.BeforeSelect")
@@ -2087,6 +2089,7 @@ PROC_ERR:
 PROC_ERR:
         YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, , _
             "ChooseOutlookFolders5.NodeCheck")
+        checkingNode -= 1
 
         Exit Sub
     End Sub
