@@ -309,6 +309,7 @@ Public Class frmChooseOutlookFolders
                                 Else
                                     YSUtil_MsgBox("Error occurred trying to fetch IDs of folder '" & kvp.Value.Name & "'.  Reason: " _
                                         & Err.Description, vbOKOnly, m_Section & "...NativePickFolder")
+                                    myID = ""
                                 End If
                             End If
                             myRdoFolder = Nothing
@@ -751,7 +752,7 @@ ErrorHandler:
         m_deleted = False
         m_pickedMRU = False
         m_errorOccurred = False
-        ' The tree path returns False when the dialog is cancelled; an error keeps True. Results
+        ' The tree path returns False when the dialog is cancelled or an error ends it. Results
         ' also travel through FoldersChosen.
         ShowIt = True
 
@@ -855,7 +856,10 @@ ErrorHandler:
         ' forces a full reload, because stores load only into an empty tree.
         clearCache = GetSetting(YSUtil_GetAppTitle(), m_engineSection, "FlushOutlookFolderCache", CStr(False))
         SaveSetting(YSUtil_GetAppTitle(), m_engineSection, "FlushOutlookFolderCache", CStr(False)) 'Don't clear it on return here
-        If clearCache Then TreeView1.Nodes.Clear()
+        If clearCache Then
+            TreeView1.Nodes.Clear()
+            m_defaultInboxNode = Nothing
+        End If
 
         i = 20
         If TreeView1.ImageList Is Nothing Then TreeView1.ImageList = ImageList1 'Use the same image list for all treeviews
@@ -987,8 +991,9 @@ ErrorHandler:
 
         Exit Function
 ' Any error here saves UseNativeOutlookPickFolders as 1, so later calls use the native picker.
-' This call still returns True and raises no FoldersChosen.
+' This call returns False and raises no FoldersChosen.
 ErrorHandler:
+        ShowIt = False
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
         YSUtil_MsgBox("Error occurred at line " & i & ".  Reason: " & Err.Description, , "frmChooseOutlookFolders.ChooseOutlookFolders")
         YSUtil_MsgBox("More Information => Switching to using native Outlook folders", , "frmChooseOutlookFolders.ChooseOutlookFolders")
@@ -1512,7 +1517,7 @@ ErrorHandler:
             myLineNumber = 6
             ' GetRDOFolder tries the node's full path first. If nothing is found, GetFolderNames
             ' receives Nothing and its handler reports the error.
-            myRDOFolder = GetRDOFolder(myNode.Text, CStr(myNode.Tag), myNode.FullPath)
+            myRDOFolder = GetRDOFolder(myNode.Name, CStr(myNode.Tag), myNode.FullPath)
             If myRDOFolder Is Nothing Then
                 WriteToLog("Error occurred: Could not find folder", MsgBoxStyle.OkOnly, "ChooseOutlookFolders.Expand")
             Else
@@ -1562,7 +1567,7 @@ ErrorHandler:
         If myNode.Checked Then
             Exit Sub
         Else
-            myBaseRDOFolder = GetRDOFolder(myNode.Text, CStr(myNode.Tag), myNode.FullPath)
+            myBaseRDOFolder = GetRDOFolder(myNode.Name, CStr(myNode.Tag), myNode.FullPath)
             If Not myBaseRDOFolder Is Nothing Then
                 e.Cancel = IsInvalidFolder(myBaseRDOFolder)
                 Exit Sub
@@ -1588,7 +1593,7 @@ ErrorHandler:
 
         If myNode Is Nothing Then Exit Sub
 
-        myBaseRDOFolder = GetRDOFolder(myNode.Text, CStr(myNode.Tag), myNode.FullPath)
+        myBaseRDOFolder = GetRDOFolder(myNode.Name, CStr(myNode.Tag), myNode.FullPath)
         If Not myBaseRDOFolder Is Nothing Then
             myRdoFolder2 = myBaseRDOFolder
             e.Cancel = IsInvalidFolder(myBaseRDOFolder)
@@ -1786,6 +1791,7 @@ ErrorHandler:
         Exit Sub
 ErrorHandler:
         YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, , "ChooseOutlookFolders5.NodeCheck")
+        numsThrough = -1 + numsThrough
         Exit Sub
     End Sub
 
