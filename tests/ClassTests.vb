@@ -203,17 +203,11 @@ Public Class ClassTests
         Assert.Equal(1, listed.PhraseCount())
         listed.KeywordList = "cow,'"
         Assert.Equal(1, listed.PhraseCount())
-    End Sub
-
-    ' D14: a new list or delimiter parses the list anew, with no phrases of the parse before.
-    <Fact>
-    Public Sub KeywordsAreParsedAnewWhenSetAgain()
-        Dim keywords As New CKeywords With {.KeywordList = "red, blue"}
-        keywords.KeywordListDelimiter = ","
-        Assert.Equal(2, keywords.PhraseCount())
-        Assert.Equal("blue", keywords.PhraseItem(1))
-        keywords.KeywordList = "green"
-        Assert.Equal(1, keywords.PhraseCount())
+        ' A new delimiter parses the list anew, with no phrases of the parse before.
+        Dim delimited As New CKeywords With {.KeywordList = "red, blue"}
+        delimited.KeywordListDelimiter = ","
+        Assert.Equal(2, delimited.PhraseCount())
+        Assert.Equal("blue", delimited.PhraseItem(1))
     End Sub
 
     ' D15

@@ -48,6 +48,11 @@ Public Class FolderDialog3Tests
                                 loaded = f.TreeView1.SelectedNode.FullPath & "|" & FolderDialogTests.Node(f.TreeView1, "Archive").FirstNode.Text
                                 FolderDialogTests.Node(f.TreeView1, "Archive").Expand()
                                 loaded &= "|" & (FolderDialogTests.Node(f.TreeView1, "Archive\2019") IsNot Nothing)
+                                m_stores.Folder("Personal Folders\Projects").Name = "Work"
+                                Return FolderDialogTests.Post(Sub() FolderDialogTests.Node(f.TreeView1, "Personal Folders\Projects").Expand())
+                            End Function,
+                            Function()
+                                loaded &= "|" & String.Join(",", FolderDialogTests.Node(f.TreeView1, "Personal Folders\Projects").Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
                                 Return FolderDialogTests.Post(Sub() f.TreeView1.SelectedNode = FolderDialogTests.Node(f.TreeView1, "Archive"))
                             End Function,
                             Function() FolderDialogTests.Post(Sub() f.TreeView1.SelectedNode = FolderDialogTests.Node(f.TreeView1, "Personal Folders\Outbox")),
@@ -56,7 +61,7 @@ Public Class FolderDialog3Tests
                    picked = Pick(False, list)
                End Sub)
         Assert.Equal({Refused, Refused, "Warning: This folder can be selected, but it is not recommended.  Are you sure you want to select this folder?"}, Ui.Boxes)
-        Assert.Equal("Personal Folders\Inbox|Expanding subfolders...|True", loaded)
+        Assert.Equal("Personal Folders\Inbox|Expanding subfolders...|True|Alpha,Beta", loaded)
         Assert.True(picked)
         Assert.Equal(m_stores.Key("Personal Folders\Drafts"), list.Keys.Single())
         Dim recent As New CFolders

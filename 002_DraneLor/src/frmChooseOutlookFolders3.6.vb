@@ -40,7 +40,7 @@ Partial Public Class frmChooseOutlookFolders3
             myNode.FirstNode.Remove()
             WriteToLog("Full folder text: \\" & myNode.FullPath, MsgBoxStyle.OkOnly, "ChooseOutlookFolders.Expand")
             counter = 6
-            rdoFolder = GetRDOFolder(myNode.Text, myNode.Tag, myNode.FullPath)
+            rdoFolder = GetRDOFolder(myNode.Name, myNode.Tag, myNode.FullPath)
             If rdoFolder Is Nothing Then
                 WriteToLog("Error occurred: Could not find folder", MsgBoxStyle.OkOnly, "ChooseOutlookFolders.Expand")
             Else
@@ -83,7 +83,7 @@ ErrHandler:
             If myNode.Checked Then
             Else
                 'If it's invalid, you can't select it
-                Dim myFolder As Redemption.RDOFolder = GetRDOFolder(myNode.Text, myNode.Tag, myNode.FullPath)
+                Dim myFolder As Redemption.RDOFolder = GetRDOFolder(myNode.Name, myNode.Tag, myNode.FullPath)
                 If myFolder IsNot Nothing Then
                     e.Cancel = IsInvalidFolder(myFolder)
                 End If
@@ -101,7 +101,7 @@ ErrHandler:
             ' choice.
             If m_singleFolderOnly Then
                 If Not (myNode Is Nothing) Then
-                    Dim myFolder As Redemption.RDOFolder = GetRDOFolder(myNode.Text, myNode.Tag, myNode.FullPath)
+                    Dim myFolder As Redemption.RDOFolder = GetRDOFolder(myNode.Name, myNode.Tag, myNode.FullPath)
                     If myFolder IsNot Nothing Then
                         ' Implicit conversion to RDOFolder2, which provides FolderPath.
                         Dim extendedFolder As Redemption.RDOFolder2 = myFolder
