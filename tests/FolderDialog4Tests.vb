@@ -70,6 +70,18 @@ Public Class FolderDialog4Tests
         Assert.Equal(m_stores.Folder("Personal Folders\Projects\Beta").EntryID, m_chosen.Cast(Of CFolder).Single().EntryId)
         Assert.Equal({"\\Personal Folders\Projects\Beta", m_stores.Folder("Personal Folders\Projects\Beta").EntryID, m_stores.Folder("Personal Folders\Projects\Beta").StoreID, "\\Personal Folders\Calendar"},
                      {GetSetting(GetAppTitle(), m_section, "MRUFolder1"), GetSetting(GetAppTitle(), m_section, "MRUEntryId1"), GetSetting(GetAppTitle(), m_section, "MRUStoreId1"), GetSetting(GetAppTitle(), m_section, "MRUFolder2")})
+        ' Shown again, the form has the controls and icons of its first showing.
+        Dim first As String = f.Controls.Count & "|" & f.ImageList1.Images.Count
+        Dim again As String = ""
+        Ui.Run(Sub()
+                   Ui.Steps(Function()
+                                If Not Ready(f) Then Return False
+                                again = f.Controls.Count & "|" & f.ImageList1.Images.Count
+                                Return FolderDialogTests.Post(Sub() f.cmdCancel.PerformClick())
+                            End Function)
+                   f.ShowIt()
+               End Sub)
+        Assert.Equal(first, again)
     End Sub
 
     <Fact>

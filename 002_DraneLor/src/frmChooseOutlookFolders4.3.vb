@@ -27,6 +27,10 @@ Partial Public Class frmChooseOutlookFolders4
         ' Stays True unless the dialog is cancelled or fails to show.
         ShowIt = True
 
+        ' The controls are made anew on each showing, so a form shown again first drops the old
+        ' controls and the image list's loaded flag.
+        Me.Controls.Clear()
+        m_imageListLoaded = False
         InitializeComponent()
 
         CYSUtil.YSUtil_LoadLanguageStrings(m_langStrings, m_engineSection)
