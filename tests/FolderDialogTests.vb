@@ -359,6 +359,8 @@ Public Class FolderDialogTests
                                 If Not Ready(f) Then Return False
                                 preselected = Node(f.TreeView1, "Personal Folders\Calendar").Checked
                                 Node(f.TreeView1, "Personal Folders\Inbox").Checked = True
+                                Node(f.TreeView1, "Personal Folders\Projects").Expand()
+                                Node(f.TreeView1, "Personal Folders\Projects\Alpha").Checked = True
                                 HoldCtrl(True)
                                 Node(f.TreeView1, "Personal Folders\Projects").Checked = True
                                 HoldCtrl(False)

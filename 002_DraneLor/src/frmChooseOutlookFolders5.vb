@@ -2164,8 +2164,8 @@ PROC_ERR:
         ByVal folderEntryId As String, ByVal folderStoreId As String)
         Dim longTermEntryId As String
 
-        ' Only keyed entries can be removed. Items added by NativePickFolder, PrepareFolderlist or
-        ' EnumerateAllChildrenIntoList have no key.
+        ' Only keyed entries can be removed. Items added by NativePickFolder or PrepareFolderlist
+        ' have no key.
         If (m_folderList.Contains(folderEntryId & ":" & folderStoreId)) Then
             m_folderList.Remove(folderEntryId & ":" & folderStoreId)
             Exit Sub
@@ -2268,7 +2268,7 @@ PROC_ERR:
 
     ''' <summary>
     ''' Depth-first: adds rootFolder, then every descendant found in MAPI, whether or not it is in
-    ''' the tree. These entries have no key.
+    ''' the tree. Each is keyed "entryId:storeId" and added only if not already listed.
     ''' </summary>
     Private Sub EnumerateAllChildrenIntoList(ByRef rootFolder As RDOFolder)
         On Error GoTo PROC_ERR
@@ -2285,7 +2285,7 @@ PROC_ERR:
         myCFolder.EntryId = rootFolder.EntryID
         myCFolder.StoreId = rootFolder.StoreID
 
-        m_folderList.Add(Item:=myCFolder)
+        If Not m_folderList.Contains(myCFolder.EntryId & ":" & myCFolder.StoreId) Then m_folderList.Add(Item:=myCFolder, key:=myCFolder.EntryId & ":" & myCFolder.StoreId)
         myCFolder = Nothing
 
         folderCount = rootFolder.Folders.Count
@@ -2307,7 +2307,7 @@ PROC_ERR:
                 myCFolder.Name = subfolder.Name
                 myCFolder.EntryId = subfolder.EntryID
                 myCFolder.StoreId = subfolder.StoreID
-                m_folderList.Add(Item:=myCFolder)
+                If Not m_folderList.Contains(myCFolder.EntryId & ":" & myCFolder.StoreId) Then m_folderList.Add(Item:=myCFolder, key:=myCFolder.EntryId & ":" & myCFolder.StoreId)
             End If
 
             myCFolder = Nothing
