@@ -105,6 +105,14 @@ Public Class FolderDialog4Tests
         Assert.True(preselected)
         Assert.True(picked)
         Assert.Equal("Alpha,Beta,Inbox,Old,Projects", FolderDialogTests.Names(m_chosen))
+        ' With no caller's list, the ticked folder is returned.
+        Ui.Run(Sub()
+                   Ui.Steps(Function() Ready(f) AndAlso FolderDialogTests.Post(Sub() Node(f, "Personal Folders\Calendar").Checked = True),
+                            Function() FolderDialogTests.Post(Sub() f.cmdOK.PerformClick()))
+                   Chooser(False, Nothing).ShowIt()
+               End Sub)
+        Assert.Empty(Ui.Boxes)
+        Assert.Equal("Calendar", FolderDialogTests.Names(m_chosen))
     End Sub
 
     <Fact>

@@ -273,7 +273,8 @@ Partial Public Class frmChooseOutlookFolders4
                 End If
 
                 strLine = 20
-                ' The inbox is shown and bolded only when no folder list was passed in.
+                ' The inbox is shown and bolded only when no folder list was passed in. An empty
+                ' list then takes the folders ticked.
                 If m_folderList Is Nothing Then
                     If m_defaultInboxNode Is Nothing Then
                         strLine = 210
@@ -286,6 +287,7 @@ Partial Public Class frmChooseOutlookFolders4
                         m_defaultInboxNode.NodeFont = New Drawing.Font(TreeView1.Font, FontStyle.Bold)
                     End If
                     m_node = m_defaultInboxNode
+                    m_folderList = New Collection
                 End If
                 myNode = Nothing
                 TreeView1.EndUpdate()
