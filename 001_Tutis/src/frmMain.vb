@@ -54,7 +54,7 @@ Public Class frmMain
         InitializeMode(XDTransportMode.Compatibility)
         GiveFocusBack()
 
-        Me.m_broadcast.SendToChannel("OutlookCommand", (m_commandReady.ToString & Me.Handle.ToString))
+        Me.m_broadcast.SendToChannel("OutlookCommand", (m_commandReady & Me.Handle.ToString))
 
         ' Hidden once Show has finished: a form hidden inside its own Load event is shown all the same.
         Me.BeginInvoke(New MethodInvoker(AddressOf Me.Hide))
@@ -131,7 +131,7 @@ Error_Handler:
             Case m_commandCheckForUpdatesShowProgress
                 CheckForUpgrades(commandData, True)
             Case m_commandReady
-                Me.m_broadcast.SendToChannel("OutlookCommand", (m_commandReady.ToString & Me.Handle.ToString))
+                Me.m_broadcast.SendToChannel("OutlookCommand", (m_commandReady & Me.Handle.ToString))
             Case m_commandExit
                 Me.Close()
                 System.Windows.Forms.Application.Exit()
@@ -200,7 +200,7 @@ Error_Handler:
         On Error GoTo Error_Handler
         GiveFocusBack = False
 
-        m_broadcast.SendToChannel("OutlookCommand", m_commandOutlookTakeFocusBack.ToString)
+        m_broadcast.SendToChannel("OutlookCommand", m_commandOutlookTakeFocusBack)
 
         Return True
 Error_Handler:
@@ -397,7 +397,7 @@ Error_Handler:
 
         myUpgrade = New ElnetoRegistration.CUpgrade
         line = 8
-        enginePartOfCommandData = CStr("Unknown")
+        enginePartOfCommandData = "Unknown"
         upgradeDetailsDict = New System.Collections.Generic.Dictionary(Of String, String)
 
         Dim commandDataSplit() As String
@@ -410,19 +410,19 @@ Error_Handler:
         line = 810
         For i = commandDataSplit.GetLowerBound(0) To commandDataSplit.GetUpperBound(0)
             line = 820
-            keyValue = CStr(commandDataSplit(i))
+            keyValue = commandDataSplit(i)
             commandDataKeyValueSplit = keyValue.Split("="c)
-            WriteToLog("CheckForUpgrades", "KeyValueElement: " & CStr(commandDataKeyValueSplit(0)))
+            WriteToLog("CheckForUpgrades", "KeyValueElement: " & commandDataKeyValueSplit(0))
             line = 830
             WriteToLog("CheckForUpgrades", "KeyValueElement.Length: " & CStr(commandDataKeyValueSplit.Length))
             If commandDataKeyValueSplit.Length > 1 Then
-                upgradeDetailsDict.Add(Trim(CStr(commandDataKeyValueSplit(0))), Trim(CStr(commandDataKeyValueSplit(1))))
+                upgradeDetailsDict.Add(Trim(commandDataKeyValueSplit(0)), Trim(commandDataKeyValueSplit(1)))
             End If
             line = 840
         Next i
 
         line = 850
-        enginePartOfCommandData = "ElnetoSoftwareEngine-v" & CStr(upgradeDetailsDict.Item("AddInVersion1"))
+        enginePartOfCommandData = "ElnetoSoftwareEngine-v" & upgradeDetailsDict.Item("AddInVersion1")
         line = 860
         response = myUpgrade.IsUpgradeAvailable(enginePartOfCommandData, myCommandData, showProgress)
         upgradeDetailsDict = Nothing
@@ -433,14 +433,14 @@ Error_Handler:
             commandDataSplit = response.Split("|"c)
             line = 91
             For i = commandDataSplit.GetLowerBound(0) To commandDataSplit.GetUpperBound(0)
-                WriteToLog("CheckForUpgrades", "keyValue " & CStr(i) & ": " & CStr(commandDataSplit(i)))
+                WriteToLog("CheckForUpgrades", "keyValue " & CStr(i) & ": " & commandDataSplit(i))
                 line = 92
-                keyValue = CStr(commandDataSplit(i))
+                keyValue = commandDataSplit(i)
                 commandDataKeyValueSplit = keyValue.Split("="c)
                 line = 93
                 If commandDataKeyValueSplit.Length > 1 Then
                     line = 94
-                    upgradeDetailsDict.Add(Trim(CStr(commandDataKeyValueSplit(0))), Trim(CStr(commandDataKeyValueSplit(1))))
+                    upgradeDetailsDict.Add(Trim(commandDataKeyValueSplit(0)), Trim(commandDataKeyValueSplit(1)))
                 End If
             Next i
 
@@ -473,10 +473,8 @@ Error_Handler:
                 upgradeResponse = CType(theFormEx.ShowDialog(Me), MsgBoxResult)
                 WriteToLog("CheckForUpgrades", "User Response: " & upgradeResponse.ToString)
                 If upgradeResponse = MsgBoxResult.Yes Then
-                    Dim theURL As String
-                    theURL = upgradeableURL
-                    WriteToLog("CheckForUpgrades", "URL: " & theURL & "; showProgress: " & CStr(showProgress))
-                    myUpgrade.InstallUpdate(m_broadcast, theURL, showProgress)
+                    WriteToLog("CheckForUpgrades", "URL: " & upgradeableURL & "; showProgress: " & CStr(showProgress))
+                    myUpgrade.InstallUpdate(m_broadcast, upgradeableURL, showProgress)
                 End If
             End If
         Else
