@@ -36,8 +36,8 @@ Public Class CYSUtil
 
     Public Shared Sub YSUtil_SetTheme(ByRef Window As Object)
         Dim sThemeNameForm As String = GetSetting("ElnetoSoftware", "ElnetoSoftware", "ThemeName", "ElnetoOffice2013Gray")
-        Dim m_theme As C1.Win.C1Themes.C1Theme = C1ThemeController.GetThemeByName(sThemeNameForm, False)
-        C1ThemeController.ApplyThemeToControlTree(Window, m_theme)
+        Dim theme As C1.Win.C1Themes.C1Theme = C1ThemeController.GetThemeByName(sThemeNameForm, False)
+        C1ThemeController.ApplyThemeToControlTree(Window, theme)
     End Sub
 
     Public Shared Sub YSUtil_InitThemes()
@@ -268,12 +268,12 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
         Dim CheckOK As Boolean = False
         Dim WordTrustExists As Boolean = False
         Dim ExcelTrustExists As Boolean = False
-        Dim OtherTrustExists As Boolean = False
+        Dim PowerPointTrustExists As Boolean = False
         Dim RegsubKey As Microsoft.Win32.RegistryKey
         Dim TrustLocations As Microsoft.Win32.RegistryKey
         Dim RegValueName As String
         Dim TrustLocationPath As String
-        Dim TrustLocationDescription As String
+        Dim TempFolderPath As String
         Dim strKeyName As String
         Dim i As Integer
 
@@ -289,9 +289,9 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
                     If .GetValue(RegValueName, "").ToString.Contains("Elneto Software") Then
                         'Check folder is in TrustLocation, add if not
                         TrustLocationPath = .GetValue("Path", "").ToString
-                        TrustLocationDescription = YSUtil_GetUserTempFolder()
-                        If TrustLocationDescription <> TrustLocationPath Then
-                            .SetValue("Path", TrustLocationDescription, Microsoft.Win32.RegistryValueKind.ExpandString)
+                        TempFolderPath = YSUtil_GetUserTempFolder()
+                        If TempFolderPath <> TrustLocationPath Then
+                            .SetValue("Path", TempFolderPath, Microsoft.Win32.RegistryValueKind.ExpandString)
                         End If
                         WordTrustExists = True
                         .Close()
@@ -340,9 +340,9 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
                     If .GetValue(RegValueName, "").ToString.Contains("Elneto Software") Then
                         ' Check folder is in TrustLocation, add if not
                         TrustLocationPath = .GetValue("Path", "").ToString
-                        TrustLocationDescription = YSUtil_GetUserTempFolder()
-                        If TrustLocationDescription <> TrustLocationPath Then
-                            .SetValue("Path", TrustLocationDescription, Microsoft.Win32.RegistryValueKind.ExpandString)
+                        TempFolderPath = YSUtil_GetUserTempFolder()
+                        If TempFolderPath <> TrustLocationPath Then
+                            .SetValue("Path", TempFolderPath, Microsoft.Win32.RegistryValueKind.ExpandString)
                         End If
                         ExcelTrustExists = True
                         .Close()
@@ -379,7 +379,7 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
         End Try
 
         ' Next do PowerPoint folders
-        OtherTrustExists = False
+        PowerPointTrustExists = False
         Try
             TrustLocations = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\" & olVersion & ".0\PowerPoint\Security\Trusted Locations", True)
             ' Loop through the subkeys, checking to see if Elneto is there
@@ -392,11 +392,11 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
                     If .GetValue(RegValueName, "").ToString.Contains("Elneto Software") Then
                         'Check folder is in TrustLocation, add if not
                         TrustLocationPath = .GetValue("Path", "").ToString
-                        TrustLocationDescription = YSUtil_GetUserTempFolder()
-                        If TrustLocationDescription <> TrustLocationPath Then
-                            .SetValue("Path", TrustLocationDescription, Microsoft.Win32.RegistryValueKind.ExpandString)
+                        TempFolderPath = YSUtil_GetUserTempFolder()
+                        If TempFolderPath <> TrustLocationPath Then
+                            .SetValue("Path", TempFolderPath, Microsoft.Win32.RegistryValueKind.ExpandString)
                         End If
-                        OtherTrustExists = True
+                        PowerPointTrustExists = True
                         .Close()
                         Exit For
                     End If
@@ -404,7 +404,7 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
                 End With
             Next
 
-            If Not OtherTrustExists Then
+            If Not PowerPointTrustExists Then
                 ' Create a new Trust Location at the end of the list, under a number no location has
                 i = TrustLocations.SubKeyCount
                 Do While TrustLocations.GetSubKeyNames().Contains("Location" & i.ToString, StringComparer.OrdinalIgnoreCase)
@@ -420,7 +420,7 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
             End If
             TrustLocations.Close()
 
-            If OtherTrustExists Then
+            If PowerPointTrustExists Then
                 WriteToLog(m_section, "CheckAndSetTrustFolders", "Found PowerPoint Trust at: Software\Microsoft\Office\" & olVersion & ".0\PowerPoint\Security\Trusted Locations\" & strKeyName)
             Else
                 WriteToLog(m_section, "CheckAndSetTrustFolders", "Create PowerPoint Trust at: Software\Microsoft\Office\" & olVersion & ".0\PowerPoint\Security\Trusted Locations\Location" & i.ToString)
@@ -435,7 +435,7 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
 
 
     Public Shared Function YSUtil_GetFileEncoding(ByVal fileName As String) As System.Text.Encoding
-        Dim unicode As System.Text.Encoding = System.Text.Encoding.Default   ' by default set as default
+        Dim fileEncoding As System.Text.Encoding = System.Text.Encoding.Default   ' by default set as default
         Dim file_bytes(5) As Byte  'read buffer
         Dim file_stream As FileStream
         On Error GoTo L0
@@ -448,8 +448,8 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
         '   FE FF   UTF-16, big endian
         '   EF BB BF    UTF-8
         '
-        unicode = System.Text.Encoding.Default
-        YSUtil_GetFileEncoding = unicode
+        fileEncoding = System.Text.Encoding.Default
+        YSUtil_GetFileEncoding = fileEncoding
         file_bytes(0) = 0
         file_bytes(1) = 0
         file_bytes(2) = 0
@@ -463,23 +463,23 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
         file_stream = Nothing
         'Start check of all possible Encodings
         If (file_bytes(0) = &HEF And file_bytes(1) = &HBB And file_bytes(2) = &HBF) Then
-            unicode = System.Text.Encoding.UTF8
+            fileEncoding = System.Text.Encoding.UTF8
         ElseIf (file_bytes(0) = &HFF And file_bytes(1) = &HFE And file_bytes(2) = 0 And file_bytes(3) = 0) Then
-            unicode = System.Text.Encoding.UTF32
+            fileEncoding = System.Text.Encoding.UTF32
         ElseIf (file_bytes(0) = &HFF And file_bytes(1) = &HFE) Then
-            unicode = System.Text.Encoding.Unicode
+            fileEncoding = System.Text.Encoding.Unicode
         ElseIf (file_bytes(0) = &HFE And file_bytes(1) = &HFF) Then
-            unicode = System.Text.Encoding.BigEndianUnicode
+            fileEncoding = System.Text.Encoding.BigEndianUnicode
         ElseIf (file_bytes(0) = 0 And file_bytes(1) = 0 And file_bytes(2) = &HFE And file_bytes(3) = &HFF) Then
-            unicode = New System.Text.UTF32Encoding(True, True)
+            fileEncoding = New System.Text.UTF32Encoding(True, True)
         ElseIf (file_bytes(0) = &H2B And file_bytes(1) = &H2F And file_bytes(2) = &H76) Then
-            unicode = System.Text.Encoding.UTF7
+            fileEncoding = System.Text.Encoding.UTF7
         End If
         '
         '   UTF-32, big-endian   00 00 FE FF
         '   UTF-32, little-endian    FF FE 00 00
         '   UTF-7    2B 2F 76 
-        Return unicode
+        Return fileEncoding
 L0:
         YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, m_section & ".GetFileEncoding")
     End Function
@@ -505,7 +505,7 @@ L0:
         Dim findText As String = find.Trim
         Dim Filters() As String
         Dim Filter As String
-        Dim s1 As String
+        Dim msg As String
         Dim i As Integer
         Dim status As Boolean = False
 
@@ -565,8 +565,8 @@ L0:
 
 lbl_error:
         result = 0
-        s1 = "Error occurred comparing '" & find & "' and '" & pattern & "'.  Reason: " & Err.Description
-        YSUtil_MsgBox(s1, MsgBoxResult.Ok, "YSUtil_CompareFilter")
+        msg = "Error occurred comparing '" & find & "' and '" & pattern & "'.  Reason: " & Err.Description
+        YSUtil_MsgBox(msg, MsgBoxResult.Ok, "YSUtil_CompareFilter")
         Return result
     End Function
 
@@ -653,19 +653,19 @@ lbl_error:
 
     Private Shared Function PrepareName(ByRef rawName As String) As String
         On Error GoTo lbl_error
-        Dim result As Integer = 1
+        Dim startPos As Integer = 1
         Dim s As String
         s = Mid(rawName, 1, 1)
         If s = "'" Then
-            result = 2
+            startPos = 2
         End If
-        Dim resultEnd As Integer = Len(rawName)
+        Dim endPos As Integer = Len(rawName)
         s = Mid(rawName, Len(rawName), 1)
         If s = "'" Then
-            resultEnd = Len(rawName) - 1
+            endPos = Len(rawName) - 1
         End If
 
-        Return Mid(rawName, result, ((resultEnd) - result) + 1)
+        Return Mid(rawName, startPos, ((endPos) - startPos) + 1)
 
 lbl_error:
         YSUtil_MsgBox("Error occurred. Could not prepare name: " & Err.Description,, "YSUtil.PrepareName")
@@ -911,9 +911,9 @@ L0:
         Dim digest As Org.BouncyCastle.Crypto.IDigest = New Org.BouncyCastle.Crypto.Digests.MD5Digest()
         data = Encoding.Unicode.GetBytes(MD5Str)
         digest.BlockUpdate(data, 0, data.Length)
-        Dim ARes As Byte() = Nothing
-        ReDim ARes(digest.GetDigestSize() - 1)
-        digest.DoFinal(ARes, 0)
+        Dim hashBytes As Byte() = Nothing
+        ReDim hashBytes(digest.GetDigestSize() - 1)
+        digest.DoFinal(hashBytes, 0)
 
         ' Create a new Stringbuilder to collect the bytes
         ' and create a string.
@@ -922,8 +922,8 @@ L0:
         ' Loop through each byte of the hashed data 
         ' and format each one as a hexadecimal string.
         Dim i As Integer
-        For i = 0 To ARes.Length - 1
-            sBuilder.Append(ARes(i).ToString("x2"))
+        For i = 0 To hashBytes.Length - 1
+            sBuilder.Append(hashBytes(i).ToString("x2"))
         Next i
 
         Dim RGuid As System.Guid = System.Guid.Parse(sBuilder.ToString.ToUpper)
@@ -962,22 +962,22 @@ L0:
             ' First the working set is reduced to zero, it will be restored.
             For Each pProcess As Process In Process.GetProcessesByName("Outlook")
                 ' Record memory at start
-                Dim byteCountBefore As Long = CLng(pProcess.WorkingSet64 / (1024 * 1024))
-                If byteCountBefore > 400 Or forceIt Then
+                Dim megabytesBefore As Long = CLng(pProcess.WorkingSet64 / (1024 * 1024))
+                If megabytesBefore > 400 Or forceIt Then
                     SafeNativeMethods.SetProcessWorkingSetSize(pProcess.Handle, -1, -1)
                     result = True
                     Dim s1 As String
-                    s1 = "Flushing Outlook memory - currently at " & byteCountBefore & "MB"
+                    s1 = "Flushing Outlook memory - currently at " & megabytesBefore & "MB"
                     YSUtil_MsgBox(s1, MsgBoxResult.Ok, m_section & ".YSUtil_FlushMemoryOutLook")
                 Else
-                    WriteToLog(m_section, "YSUtil_FlushMemoryOutlook", "Outlook memory used: " & byteCountBefore & "MB")
+                    WriteToLog(m_section, "YSUtil_FlushMemoryOutlook", "Outlook memory used: " & megabytesBefore & "MB")
                 End If
             Next
 
         Catch ex As Exception
-            Dim s1 As String
-            s1 = "Error occurred freeing memory. Reason: " & ex.Message
-            YSUtil_MsgBox(s1,, m_section & ".YSUtil_FlushMemoryOutlook")
+            Dim msg As String
+            msg = "Error occurred freeing memory. Reason: " & ex.Message
+            YSUtil_MsgBox(msg,, m_section & ".YSUtil_FlushMemoryOutlook")
         End Try
         If result = True Or forceIt Then
             GC.Collect(GC.MaxGeneration)
