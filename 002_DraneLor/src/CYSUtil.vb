@@ -251,9 +251,7 @@ L0:     YSUtil_MsgBox("Error occurred at line " & myLineNo & ".  Reason: " & Err
 
         Dim defFolder As String
         defFolder = GetAppDataFolder(RawPathOnly)
-        Dim folder As String
-        folder = GetSetting(xAppTitle, m_section, "AppDataFolder", defFolder)
-        Return folder
+        Return GetSetting(xAppTitle, m_section, "AppDataFolder", defFolder)
     End Function
 
     Public Shared Function YSUtil_GetUserDefaultFolder(Optional ByRef RawPathOnly As Boolean = False) As String
@@ -846,11 +844,9 @@ L0:
 
     Public Shared Function OutlookTypeName(myItem As Object) As String
         Dim myItemTypeName As String
-        Dim myItemTypeNameResulting As String
 
         myItemTypeName = TypeName(myItem)
-        myItemTypeNameResulting = myItemTypeName.Replace("Class", "")
-        Return myItemTypeNameResulting
+        Return myItemTypeName.Replace("Class", "")
 
 
     End Function
@@ -926,9 +922,7 @@ L0:
             sBuilder.Append(hashBytes(i).ToString("x2"))
         Next i
 
-        Dim RGuid As System.Guid = System.Guid.Parse(sBuilder.ToString.ToUpper)
-
-        Return RGuid
+        Return System.Guid.Parse(sBuilder.ToString.ToUpper)
 lbl_ErrHandler:
         YSUtil_MsgBox("Error occurred.  Reason: " + Err.Description, MsgBoxResult.Ok, m_section & ".YSUtil_GetMD5FromStringConvertToGUID")
 
