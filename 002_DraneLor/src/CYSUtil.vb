@@ -960,9 +960,9 @@ L0:
                 If megabytesBefore > 400 Or forceIt Then
                     SafeNativeMethods.SetProcessWorkingSetSize(pProcess.Handle, -1, -1)
                     result = True
-                    Dim s1 As String
-                    s1 = "Flushing Outlook memory - currently at " & megabytesBefore & "MB"
-                    YSUtil_MsgBox(s1, MsgBoxResult.Ok, m_section & ".YSUtil_FlushMemoryOutLook")
+                    Dim msg As String
+                    msg = "Flushing Outlook memory - currently at " & megabytesBefore & "MB"
+                    YSUtil_MsgBox(msg, MsgBoxResult.Ok, m_section & ".YSUtil_FlushMemoryOutLook")
                 Else
                     WriteToLog(m_section, "YSUtil_FlushMemoryOutlook", "Outlook memory used: " & megabytesBefore & "MB")
                 End If
