@@ -73,11 +73,11 @@ ErrHandler:
         Dim pathname As String
         Dim logFileName As String
         Dim infile As System.IO.StreamReader
-        Dim allprices As String
+        Dim logText As String
         Dim result As Boolean = False
-        Dim maxLength As Int64
-        Dim smallerLength As Int64
-        Dim listLength As Int64
+        Dim fileLength As Int64
+        Dim keptLength As Int64
+        Dim textLength As Int64
         Dim idx As Int32
 
         logFileName = "ElnetoSoftwareLog.txt"
@@ -86,29 +86,29 @@ ErrHandler:
         Dim fName As String = pathname
         Dim fInfo As New System.IO.FileInfo(fName)
 
-        maxLength = fInfo.Length
-        If maxLength > 2097152 Then
+        fileLength = fInfo.Length
+        If fileLength > 2097152 Then
             'Truncate from the top
-            smallerLength = 512000
+            keptLength = 512000
             infile = New System.IO.StreamReader(pathname)
-            allprices = infile.ReadToEnd()
+            logText = infile.ReadToEnd()
             infile.Close()
             infile.Dispose()
             infile = Nothing
 
-            listLength = allprices.Length
+            textLength = logText.Length
             ' Keeps about the last 512000 characters. For a 3000000-character log, the search for
             ' a line break starts at 2488000.
-            idx = CInt(listLength - smallerLength)
+            idx = CInt(textLength - keptLength)
             ' A line ends in LF or CRLF, so the next LF ends the line either way.
-            idx = allprices.IndexOf(vbLf, idx)
+            idx = logText.IndexOf(vbLf, idx)
             ' The cut moves forward to the start of the next line, so no partial line remains. If
             ' no line break follows, the file is left unchanged.
             If idx > 0 Then
                 idx = idx + Len(vbLf)
-                allprices = allprices.Substring(idx, CInt(listLength - idx))
+                logText = logText.Substring(idx, CInt(textLength - idx))
                 Dim outfile As New System.IO.StreamWriter(pathname)
-                outfile.Write(allprices)
+                outfile.Write(logText)
                 outfile.Close()
                 outfile.Dispose()
                 outfile = Nothing
