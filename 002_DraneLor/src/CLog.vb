@@ -83,8 +83,7 @@ ErrHandler:
         logFileName = "ElnetoSoftwareLog.txt"
         pathname = GetSetting(GetAppTitle(), m_section, "LogFilePathName", GetAppDataFolder() & logFileName)
 
-        Dim fName As String = pathname
-        Dim fInfo As New System.IO.FileInfo(fName)
+        Dim fInfo As New System.IO.FileInfo(pathname)
 
         fileLength = fInfo.Length
         If fileLength > 2097152 Then
