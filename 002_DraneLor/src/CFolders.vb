@@ -78,51 +78,51 @@ ErrHandler:
 
         Dim configDoc As System.Xml.XmlDocument = Nothing
         Dim anElementList As System.Xml.XmlNodeList
-        Dim anElement As CFolder
-        Dim recentFolder As Int32
+        Dim anEntry As CFolder
+        Dim slot As Int32
 
         ReadSettingsFromXML = False
 
         configDoc = New System.Xml.XmlDocument
         configDoc.LoadXml(theXMLString)
-        For recentFolder = 1 To 15
-            anElement = New CFolder
+        For slot = 1 To 15
+            anEntry = New CFolder
 
             'Get the value
-            anElementList = configDoc.GetElementsByTagName("FolderName" & recentFolder)
+            anElementList = configDoc.GetElementsByTagName("FolderName" & slot)
             If Not anElementList Is Nothing Then
                 If anElementList.Count > 0 Then
                     ' Only the first element with each tag is used. InnerText has already undone
                     ' XMLEncode, so the name and the ids are taken as read.
-                    anElement.Name = anElementList.Item(0).InnerText
-                    m_mruList.Add(anElement)
-                    Call WriteToLog("ReadSettingsFromXML", "FolderName" & recentFolder & ": " & anElement.Name)
+                    anEntry.Name = anElementList.Item(0).InnerText
+                    m_mruList.Add(anEntry)
+                    Call WriteToLog("ReadSettingsFromXML", "FolderName" & slot & ": " & anEntry.Name)
                 End If
             End If
             anElementList = Nothing
 
             'Get the value
-            anElementList = configDoc.GetElementsByTagName("FolderEntryId" & recentFolder)
+            anElementList = configDoc.GetElementsByTagName("FolderEntryId" & slot)
             If Not anElementList Is Nothing Then
                 If anElementList.Count > 0 Then
-                    anElement.EntryId = anElementList.Item(0).InnerText
-                    Call WriteToLog("ReadSettingsFromXML", "FolderEntryId" & recentFolder & ": " & anElement.EntryId)
+                    anEntry.EntryId = anElementList.Item(0).InnerText
+                    Call WriteToLog("ReadSettingsFromXML", "FolderEntryId" & slot & ": " & anEntry.EntryId)
                 End If
             End If
             anElementList = Nothing
 
             'Get the value
-            anElementList = configDoc.GetElementsByTagName("FolderStoreId" & recentFolder)
+            anElementList = configDoc.GetElementsByTagName("FolderStoreId" & slot)
             If Not anElementList Is Nothing Then
                 If anElementList.Count > 0 Then
-                    anElement.StoreId = anElementList.Item(0).InnerText
-                    Call WriteToLog("ReadSettingsFromXML", "FolderStoreId" & recentFolder & ": " & anElement.StoreId)
+                    anEntry.StoreId = anElementList.Item(0).InnerText
+                    Call WriteToLog("ReadSettingsFromXML", "FolderStoreId" & slot & ": " & anEntry.StoreId)
                 End If
             End If
             anElementList = Nothing
 
-            anElement = Nothing
-        Next recentFolder
+            anEntry = Nothing
+        Next slot
         configDoc = Nothing
         ReadSettingsFromXML = True
 
@@ -158,16 +158,16 @@ ErrHandler:
         On Error GoTo ErrHandler
 
         Dim idx As Int32
-        Dim anElement As CFolder
-        Dim fileAlreadyThere As Boolean = False
+        Dim anEntry As CFolder
+        Dim nameAlreadyThere As Boolean = False
 
         For idx = m_mruList.Count To 1 Step -1
-            anElement = m_mruList.Item(idx - 1)
-            If anElement.Name = folder.Name Then
-                fileAlreadyThere = True
+            anEntry = m_mruList.Item(idx - 1)
+            If anEntry.Name = folder.Name Then
+                nameAlreadyThere = True
             End If
         Next
-        If fileAlreadyThere Then
+        If nameAlreadyThere Then
         Else
             m_mruList.Insert(0, folder)
         End If
@@ -193,7 +193,7 @@ ErrHandler:
 
         Dim xmlContent As String
         Dim i As Int32
-        Dim anElement As CFolder
+        Dim anEntry As CFolder
         Dim ErrLine As Int32
         Dim pathname As String
 
@@ -204,13 +204,13 @@ ErrHandler:
         xmlContent = xmlContent & "<MRUFolders>" & vbCrLf
         ErrLine = 6
         For i = 1 To m_mruList.Count
-            anElement = m_mruList.Item(i - 1)
-            If Not anElement Is Nothing Then
-                xmlContent = xmlContent & "  " & "<FolderName" & i & ">" & XMLEncode(anElement.Name) & "</FolderName" & i & ">" & vbCrLf
-                xmlContent = xmlContent & "  " & "<FolderEntryId" & i & ">" & anElement.EntryId & "</FolderEntryId" & i & ">" & vbCrLf
-                xmlContent = xmlContent & "  " & "<FolderStoreId" & i & ">" & anElement.StoreId & "</FolderStoreId" & i & ">" & vbCrLf
+            anEntry = m_mruList.Item(i - 1)
+            If Not anEntry Is Nothing Then
+                xmlContent = xmlContent & "  " & "<FolderName" & i & ">" & XMLEncode(anEntry.Name) & "</FolderName" & i & ">" & vbCrLf
+                xmlContent = xmlContent & "  " & "<FolderEntryId" & i & ">" & anEntry.EntryId & "</FolderEntryId" & i & ">" & vbCrLf
+                xmlContent = xmlContent & "  " & "<FolderStoreId" & i & ">" & anEntry.StoreId & "</FolderStoreId" & i & ">" & vbCrLf
             End If
-            anElement = Nothing
+            anEntry = Nothing
         Next
         xmlContent = xmlContent & "</MRUFolders>"
         ErrLine = 8
