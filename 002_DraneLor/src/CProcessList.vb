@@ -76,35 +76,35 @@ Option Explicit On
 	End Property
 	
 	Public Function IsProcessRunning(ByVal processExeName As String) As Boolean
-		Dim pc As System.Diagnostics.Process()
+		Dim processes As System.Diagnostics.Process()
 		
 		IsProcessRunning = False
 		' GetProcessesByName matches names given without the ".exe" extension.
-		pc = System.Diagnostics.Process.GetProcessesByName(processExeName)
-		If pc.GetLength(0) > 0 Then IsProcessRunning = True
+		processes = System.Diagnostics.Process.GetProcessesByName(processExeName)
+		If processes.GetLength(0) > 0 Then IsProcessRunning = True
 		
 	End Function
 	
 	Public Function ForceProcessTermination(ByVal processExeName As String) As Boolean
-		Dim p As System.Diagnostics.Process
-		Dim pc As System.Diagnostics.Process()
+		Dim process As System.Diagnostics.Process
+		Dim processes As System.Diagnostics.Process()
 		
 		Dim i As Integer
 		Dim first As Integer
 		Dim last As Integer
 		
 		ForceProcessTermination = False
-		pc = System.Diagnostics.Process.GetProcessesByName(processExeName)
+		processes = System.Diagnostics.Process.GetProcessesByName(processExeName)
 		
 		' An exception from Kill stops the loop, leaves later matches running, and reaches the
 		' caller.
-		If pc.GetLength(0) > 0 Then
-			first = pc.GetLowerBound(0)
-			last = pc.GetUpperBound(0)
+		If processes.GetLength(0) > 0 Then
+			first = processes.GetLowerBound(0)
+			last = processes.GetUpperBound(0)
 			For i = first To last
-				p = pc(i)
-				p.Kill()
-				p = Nothing
+				process = processes(i)
+				process.Kill()
+				process = Nothing
 			Next i
 		End If
 		' Also returns True when no process matched.
