@@ -29,16 +29,16 @@ Public Class CCategories
         'NOTE: This assumes that all
         'carriage returns and line
         'feeds have been removed.
-        Dim index1 As Integer
+        Dim semicolonIndex As Integer
         Dim sCategory As String
         Dim index As Integer
 
         m_categories.Clear()
         index = 1
-        index1 = InStr(index, m_list, ";")
-        Do Until index1 = 0
+        semicolonIndex = InStr(index, m_list, ";")
+        Do Until semicolonIndex = 0
             'Extract the next result.
-            sCategory = Trim(Mid(m_list, index, index1 - index))
+            sCategory = Trim(Mid(m_list, index, semicolonIndex - index))
             If sCategory <> "" Then
                 If sCategory <> ";" Then
                     'Add to collection.
@@ -46,8 +46,8 @@ Public Class CCategories
                 End If
             End If
             'Process the next keyword.
-            index = index1 + 1
-            index1 = InStr(index, m_list, ";")
+            index = semicolonIndex + 1
+            semicolonIndex = InStr(index, m_list, ";")
         Loop
         'Extract the last keyword.
         sCategory = Trim(Mid(m_list, index, Len(m_list) - index + 1))
@@ -67,16 +67,16 @@ Public Class CCategories
     End Function
 
     Public Function Item(ByRef index As Integer) As String
-        Dim sCategories As String
+        Dim sCategory As String
 
-        sCategories = ""
+        sCategory = ""
         If Not (m_categories Is Nothing) Then
             If m_categories.Count > index Then
-                sCategories = m_categories.Item(index)
+                sCategory = m_categories.Item(index)
             End If
         End If
 
-        Item = sCategories
+        Item = sCategory
 
     End Function
 
