@@ -80,7 +80,6 @@ Public Class CFileList
         Dim folderInfo As New System.IO.DirectoryInfo(FolderName)
         Dim files() As System.IO.FileInfo
         Dim fileInfo As System.IO.FileInfo
-        Dim filename As String
         Dim attributes As Int32
 
         m_fileList.Clear()
@@ -92,8 +91,7 @@ Public Class CFileList
                 'This "file" is really a directory (folder), or hidden, or a system file; ignore it
                 GoTo NextFile
             End If
-            filename = fileInfo.Name
-            m_fileList.Add(filename)
+            m_fileList.Add(fileInfo.Name)
 NextFile:
         Next
 
