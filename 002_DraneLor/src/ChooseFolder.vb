@@ -15,7 +15,6 @@ Module ChooseFolder
 
         Dim result As String = NULL_STRING
         Dim browser As FolderBrowserDialog = New FolderBrowserDialog
-        Dim rc As DialogResult
 
         browser.Description = title
 
@@ -29,8 +28,7 @@ Module ChooseFolder
         End If
         browser.ShowNewFolderButton = True
 
-        rc = browser.ShowDialog
-        If rc = System.Windows.Forms.DialogResult.OK Then
+        If browser.ShowDialog = System.Windows.Forms.DialogResult.OK Then
             result = browser.SelectedPath
         End If
 
