@@ -12,8 +12,8 @@ Option Explicit On
 	''' </summary>
 	Public Function IsDayOfWeek(ByRef dayString As String) As Integer
 		
-		Dim lSundayIsFirstDay As Integer
-		Dim monthName As String
+		Dim dayNum As Integer
+		Dim dayName As String
 		'UPGRADE_WARNING: DayOfWeek has a new behavior. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6BA9B8D2-2A32-4B6E-8D36-44949974A5B4"'
 		'UPGRADE_WARNING: DateAndTime.WeekdayName has new optional parameters. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="06DD04C0-721C-48B1-8693-1BA23FB9EBBD"'
 		
@@ -21,26 +21,26 @@ Option Explicit On
 		
 		IsDayOfWeek = -1
 		If Right(dayString, 1) = "," Then
-			monthName = LCase(Left(dayString, Len(dayString) - 1))
+			dayName = LCase(Left(dayString, Len(dayString) - 1))
 		Else
-			monthName = LCase(dayString)
+			dayName = LCase(dayString)
 		End If
 		
-		For lSundayIsFirstDay = 1 To 7
-			If monthName = LCase(WeekdayName(lSundayIsFirstDay, False, vbUseSystemDayOfWeek)) Then
-				IsDayOfWeek = lSundayIsFirstDay
+		For dayNum = 1 To 7
+			If dayName = LCase(WeekdayName(dayNum, False, vbUseSystemDayOfWeek)) Then
+				IsDayOfWeek = dayNum
 				Exit For
 			End If
-		Next lSundayIsFirstDay
+		Next dayNum
 		
 		'Check abreviated versions
 		If IsDayOfWeek = -1 Then
-			For lSundayIsFirstDay = 1 To 7
-				If monthName = LCase(WeekdayName(lSundayIsFirstDay, True, vbUseSystemDayOfWeek)) Then
-					IsDayOfWeek = lSundayIsFirstDay
+			For dayNum = 1 To 7
+				If dayName = LCase(WeekdayName(dayNum, True, vbUseSystemDayOfWeek)) Then
+					IsDayOfWeek = dayNum
 					Exit For
 				End If
-			Next lSundayIsFirstDay
+			Next dayNum
 		End If
 		
 	End Function
@@ -123,13 +123,13 @@ Option Explicit On
 	Function StripPhoneNumber(ByRef oldPhoneNumber As String) As String
 		
 		Dim l As Integer
-		Dim newPhoneNumberLen As Integer
+		Dim oldPhoneNumberLen As Integer
 		Dim digit As String
 		Dim newPhoneNumber As String
 		
 		newPhoneNumber = ""
-		newPhoneNumberLen = Len(oldPhoneNumber)
-		For l = 1 To newPhoneNumberLen
+		oldPhoneNumberLen = Len(oldPhoneNumber)
+		For l = 1 To oldPhoneNumberLen
 			digit = Mid(oldPhoneNumber, l, 1)
 			If IsNumericDigit(digit) Then newPhoneNumber = newPhoneNumber & digit
 		Next l
@@ -311,13 +311,13 @@ Option Explicit On
 	Private Function InitializeReceivedDate(ByRef receivedDate As String) As String
 		
 		'UPGRADE_WARNING: Dim has a new behavior. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="9B7D5ADD-D8FE-4819-A36C-6DEDAF088CC8"'
-		Dim n1 As Date
+		Dim parsedDate As Date
 		
 		On Error GoTo haveError
 		
 		If receivedDate <> "" Then
-			n1 = receivedDate
-			InitializeReceivedDate = n1
+			parsedDate = receivedDate
+			InitializeReceivedDate = parsedDate
 		Else 
 			InitializeReceivedDate = Now
 		End If
@@ -339,7 +339,7 @@ haveError:
 		Dim curDate As String
 		Dim theDate As String
 		Dim txt As String
-		Dim desiredMonth As String
+		Dim desiredDayName As String
 		Dim desiredDayOfWeek As Integer
 		Dim todaysDayOfWeek As Integer
 		Dim daysToAdd As Integer
@@ -358,7 +358,7 @@ haveError:
 		On Error GoTo haveError
 		
 		'UPGRADE_WARNING: Dim has a new behavior. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="9B7D5ADD-D8FE-4819-A36C-6DEDAF088CC8"'
-		Dim n7 As Date
+		Dim weekdayDate As Date
 		
 		' ***Get only one line (delay all repeating appointments do not follow this convention)
 		message = Mid(rawTxt, startingPosDate)
@@ -390,8 +390,8 @@ haveError:
 			startPos = AdvanceToNextWord(txt, startPos)
 		End If
 		endPos = FindEndOfNextWord(txt, startPos)
-		desiredMonth = LCase(Trim(Mid(txt, startPos, endPos - startPos)))
-		desiredDayOfWeek = IsDayOfWeek(desiredMonth)
+		desiredDayName = LCase(Trim(Mid(txt, startPos, endPos - startPos)))
+		desiredDayOfWeek = IsDayOfWeek(desiredDayName)
 		If desiredDayOfWeek <> -1 Then
 			'UPGRADE_WARNING: DayOfWeek has a new behavior. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6BA9B8D2-2A32-4B6E-8D36-44949974A5B4"'
 			'UPGRADE_WARNING: DateAndTime.DatePart has new optional parameters. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="06DD04C0-721C-48B1-8693-1BA23FB9EBBD"'
@@ -404,11 +404,11 @@ haveError:
 			Else 
 				daysToAdd = 7 - (todaysDayOfWeek - desiredDayOfWeek)
 			End If
-			n7 = CDate(theDateString)
-			n7 = DateAdd(Microsoft.VisualBasic.DateInterval.Day, daysToAdd, n7)
+			weekdayDate = CDate(theDateString)
+			weekdayDate = DateAdd(Microsoft.VisualBasic.DateInterval.Day, daysToAdd, weekdayDate)
 			' Puts the computed date in place of the weekday word, so the line parses as an
 			' ordinary date and time.
-			txt = Replace(txt, desiredMonth, CStr(n7),  ,  , vbTextCompare)
+			txt = Replace(txt, desiredDayName, CStr(weekdayDate),  ,  , vbTextCompare)
 		End If
 		
 		startPos = startingPosDate
@@ -454,10 +454,10 @@ haveError:
 		'UPGRADE_WARNING: Dim has a new behavior. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="9B7D5ADD-D8FE-4819-A36C-6DEDAF088CC8"'
 		Dim startPos As Integer
 		'UPGRADE_WARNING: Dim has a new behavior. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="9B7D5ADD-D8FE-4819-A36C-6DEDAF088CC8"'
-		Dim rdgStartPos As Integer
+		Dim valueStartPos As Integer
 		'UPGRADE_WARNING: Dim has a new behavior. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="9B7D5ADD-D8FE-4819-A36C-6DEDAF088CC8"'
 		Dim endPos As Integer
-		Dim str As String
+		Dim errorText As String
 		'UPGRADE_WARNING: Dim has a new behavior. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="9B7D5ADD-D8FE-4819-A36C-6DEDAF088CC8"'
 		Dim dateStr As String
 		'UPGRADE_WARNING: Dim has a new behavior. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="9B7D5ADD-D8FE-4819-A36C-6DEDAF088CC8"'
@@ -495,13 +495,13 @@ haveError:
 		End If
 		
 		'UPGRADE_WARNING: Dim has a new behavior. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="9B7D5ADD-D8FE-4819-A36C-6DEDAF088CC8"'
-		Dim reminderStartPos As Integer
+		Dim endingStartPos As Integer
 		
 		' ***Check for reminder date/time
-		reminderStartPos = InStr(1, message, "ending:")    ' location of first character of the date
-		If reminderStartPos > 0 Then
-			reminderStartPos = reminderStartPos + Len("ending:")
-			dateStr = ParseDateTime(message, reminderStartPos, receivedDate)
+		endingStartPos = InStr(1, message, "ending:")    ' location of first character of the date
+		If endingStartPos > 0 Then
+			endingStartPos = endingStartPos + Len("ending:")
+			dateStr = ParseDateTime(message, endingStartPos, receivedDate)
 			' An unreadable end time falls back to the one-hour default instead of failing the
 			' appointment.
 			If dateStr = "Invalid Date/Time" Then
@@ -532,8 +532,8 @@ haveError:
 		startPos = InStr(1, message, "location:")
 		If startPos <> 0 Then
 			endPos = AdvanceToEndOfLine(message, startPos)
-			rdgStartPos = startPos + Len("location:")
-			olAppointment.Location = Trim(Mid(emailMessage, rdgStartPos, endPos - rdgStartPos))
+			valueStartPos = startPos + Len("location:")
+			olAppointment.Location = Trim(Mid(emailMessage, valueStartPos, endPos - valueStartPos))
 			WriteToLog("AppointmentsByEmail.Parse", "Location:" & olAppointment.Location)
 		End If
 		
@@ -541,8 +541,8 @@ haveError:
 		startPos = InStr(1, message, "all day event:")
 		If startPos <> 0 Then
 			endPos = AdvanceToEndOfLine(message, startPos)
-			rdgStartPos = startPos + Len("all day event:")
-			value = Trim(Mid(message, rdgStartPos, endPos - rdgStartPos))
+			valueStartPos = startPos + Len("all day event:")
+			value = Trim(Mid(message, valueStartPos, endPos - valueStartPos))
 			' Only the exact text "true" sets the flag; any other value leaves AllDayEvent as it
 			' was.
 			If value = "true" Then
@@ -556,15 +556,15 @@ haveError:
 		If startPos <> 0 Then
 			
 			endPos = AdvanceToEndOfLine(message, startPos)
-			rdgStartPos = startPos + Len("subject:")
-			olAppointment.Subject = Trim(Mid(emailMessage, rdgStartPos, endPos - rdgStartPos))
+			valueStartPos = startPos + Len("subject:")
+			olAppointment.Subject = Trim(Mid(emailMessage, valueStartPos, endPos - valueStartPos))
 		Else 
 			' "message:" supplies the subject only when there is no "subject:" line.
 			startPos = InStr(1, message, "message:")
 			If startPos <> 0 Then
 				endPos = AdvanceToEndOfLine(message, startPos)
-				rdgStartPos = startPos + Len("message:")
-				olAppointment.Subject = Trim(Mid(emailMessage, rdgStartPos, endPos - rdgStartPos))
+				valueStartPos = startPos + Len("message:")
+				olAppointment.Subject = Trim(Mid(emailMessage, valueStartPos, endPos - valueStartPos))
 				WriteToLog("AppointmentsByEmail.Parse", "Subject:" & olAppointment.Subject)
 			End If
 		End If
@@ -582,8 +582,8 @@ haveError:
 haveError: 
 		Dim errMsg As String
 		errMsg = Err.Description
-		str = "Error occurred.  Reason: " & errMsg
-		Call Globals_Renamed.YSUtil_MsgBox(str, CType(0, MsgBoxResult), "Parse.ParseAppointment")
+		errorText = "Error occurred.  Reason: " & errMsg
+		Call Globals_Renamed.YSUtil_MsgBox(errorText, CType(0, MsgBoxResult), "Parse.ParseAppointment")
 		WriteToLog("AppointmentsByEmail.Parse", "Error occurred.  Reason: " & errMsg & vbCrLf & "Appointment not added.")
 		replyMessage = "Internal Error.  Appointment not added."
 		ParseAppointment = - 1
