@@ -50,7 +50,7 @@ HandleErrors:
         Dim bExp As Short
         Dim ctstr, ctbin As Integer
         Dim sExp, sString, bString, sRev As String
-        Dim Flag0 As Short
+        Dim maskedBits As Short
         Dim ctExp As Integer
 
         bString = ""
@@ -60,8 +60,8 @@ HandleErrors:
             bExp = 1
             sExp = Asc(Mid(myString, ctstr, 1))
             For ctExp = 1 To 8
-                Flag0 = sExp And bExp
-                If Flag0 > 0 Then
+                maskedBits = sExp And bExp
+                If maskedBits > 0 Then
                     bString = 1 & bString
                 Else
                     bString = 0 & bString
@@ -106,7 +106,7 @@ HandleErrors:
         Dim ctstr, ctoct As Integer
         Dim sString, bString As String
         Dim sExp As Short
-        Dim Flag0 As Short
+        Dim maskedBits As Short
         Dim ctExp As Integer
         Dim oString As String
 
@@ -118,9 +118,9 @@ HandleErrors:
             bExp = 7
             sExp = Asc(Mid(myString, ctstr, 1))
             For ctExp = 1 To 3
-                Flag0 = sExp And bExp
-                If Flag0 > 0 Then
-                    sString = 7 * Flag0 / bExp & sString
+                maskedBits = sExp And bExp
+                If maskedBits > 0 Then
+                    sString = 7 * maskedBits / bExp & sString
                 Else
                     sString = 0 & sString
                 End If
@@ -160,7 +160,7 @@ HandleErrors:
         Dim ctstr, ctHex As Integer
         Dim sString, bString As String
         Dim sExp As Short
-        Dim Flag0 As Short
+        Dim maskedBits As Short
         Dim ctExp As Integer
         Dim hString, myHex(6) As String
 
@@ -183,12 +183,12 @@ HandleErrors:
             End If
             sExp = Asc(Mid(myString, ctstr, 1))
             For ctExp = 1 To 2
-                Flag0 = sExp And bExp
-                Dim [myBase] As Short = 15 * Flag0 / bExp
-                If [myBase] < 10 Then
-                    sString = [myBase] & sString
+                maskedBits = sExp And bExp
+                Dim digitValue As Short = 15 * maskedBits / bExp
+                If digitValue < 10 Then
+                    sString = digitValue & sString
                 Else
-                    sString = myHex([myBase] - 10) & sString
+                    sString = myHex(digitValue - 10) & sString
                 End If
                 bExp = bExp * 16
             Next ctExp
@@ -205,7 +205,7 @@ HandleErrors:
         Dim sExp, sString, hString As String
         sString = ""
         bExp = 16
-        Dim hExp, Eval0, Flag0 As Short
+        Dim hExp, Eval0, digitValue As Short
 
         For ctstr = 1 To Len(myString) Step 2
             sExp = Mid(myString, ctstr, 2)
@@ -217,21 +217,21 @@ HandleErrors:
             For ctHex = 1 To 2
                 Select Case Mid(sExp, ctHex, 1)
                     Case "A"
-                        Flag0 = 10
+                        digitValue = 10
                     Case "B"
-                        Flag0 = 11
+                        digitValue = 11
                     Case "C"
-                        Flag0 = 12
+                        digitValue = 12
                     Case "D"
-                        Flag0 = 13
+                        digitValue = 13
                     Case "E"
-                        Flag0 = 14
+                        digitValue = 14
                     Case "F"
-                        Flag0 = 15
+                        digitValue = 15
                     Case Else
-                        Flag0 = Val(Mid(sExp, ctHex, 1))
+                        digitValue = Val(Mid(sExp, ctHex, 1))
                 End Select
-                hExp = hExp + (Flag0 * bExp)
+                hExp = hExp + (digitValue * bExp)
                 bExp = bExp / 16
             Next ctHex
             bExp = 16
