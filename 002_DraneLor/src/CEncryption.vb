@@ -25,7 +25,6 @@ HandleErrors:
 
     Public Function Decrypt(ByVal myString, ByVal mySeed) As String
         On Error GoTo HandleErrors
-        Dim sString As String
         Dim sChar As String
         Dim nChar As Short
         Dim eString As String
@@ -42,8 +41,7 @@ HandleErrors:
 
 HandleErrors:
         If Err.Number <> 0 Then eString = ""
-        sString = HexToString(eString, Len(eString))
-        Decrypt = sString
+        Decrypt = HexToString(eString, Len(eString))
     End Function
 
     Private Function StringToBinary(ByVal myString, ByVal maxlength) As String
