@@ -142,11 +142,11 @@ Public Class CShrinkText
             tempText = outText
             outText = ""
 
-            Dim goodToGo1 As Boolean
-            Dim goodToGo2 As Boolean
+            Dim afterWhitespace As Boolean
+            Dim beforeWhitespace As Boolean
             Dim prevChar As String = ""
             Dim nextChar As String
-            Dim lastSpace, nextSpace, diff As Integer
+            Dim lastSpace, nextSpace, wordLen As Integer
 
             For i = 1 To Len(tempText)
                 testChar = Mid(tempText, i, 1)
@@ -156,26 +156,26 @@ Public Class CShrinkText
                    testChar = "i" Or testChar = "I" Or _
                    testChar = "o" Or testChar = "O" Or _
                    testChar = "u" Or testChar = "U" Then
-                    goodToGo1 = False
-                    goodToGo2 = False
+                    afterWhitespace = False
+                    beforeWhitespace = False
 
                     If i > 1 Then
                         prevChar = Mid(tempText, i - 1, 1)
                         If prevChar = " " Or prevChar = vbCr Or prevChar = vbLf Or prevChar = vbTab Then
-                            goodToGo1 = True
+                            afterWhitespace = True
                         End If
                     End If
 
                     If i < Len(tempText) Then
                         nextChar = Mid(tempText, i + 1, 1)
                         If nextChar = " " Or nextChar = vbCr Or nextChar = vbLf Or nextChar = vbTab Then
-                            goodToGo2 = True
+                            beforeWhitespace = True
                         End If
                     End If
 
-                    If goodToGo1 = True Then
+                    If afterWhitespace = True Then
                         outText = outText + testChar
-                    ElseIf goodToGo2 = True Then
+                    ElseIf beforeWhitespace = True Then
                         outText = outText + testChar
                     Else
                         lastSpace = InStrRev(tempText, " ", i, CompareMethod.Binary)
@@ -184,8 +184,8 @@ Public Class CShrinkText
                         ' last word counts like the others. In "hello world", "hello" gives 6-1=5
                         ' and loses its "e", and "world" gives 12-7=5 and loses its "o".
                         If nextSpace = 0 Then nextSpace = Len(tempText) + 1
-                        diff = nextSpace - (lastSpace + 1)
-                        If diff <= 4 Then
+                        wordLen = nextSpace - (lastSpace + 1)
+                        If wordLen <= 4 Then
                             outText = outText + testChar
                         End If
                     End If
