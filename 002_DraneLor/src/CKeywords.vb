@@ -101,19 +101,19 @@ Imports System.Runtime.InteropServices
     End Function
 
     Private Sub ProcessKeywords()
-        Dim i1 As Int32
-        Dim i2 As Int32
+        Dim phraseStart As Int32
+        Dim delimiterPos As Int32
         Dim phrase As String
 
         m_phraseList.Clear()
-        i1 = 1
+        phraseStart = 1
         ' The comparison is binary, so a letter delimiter matches case-sensitively. InStr returns
         ' 0 when the delimiter is absent, which ends the loop.
-        i2 = InStr(i1, m_keywordList, m_keywordListDelimiter, CompareMethod.Binary)
-        Do Until i2 = 0
+        delimiterPos = InStr(phraseStart, m_keywordList, m_keywordListDelimiter, CompareMethod.Binary)
+        Do Until delimiterPos = 0
             ' Trim and LCase run before unquoting, so spaces inside quotes survive. For example, "
             ' "Big Cat" " becomes big cat.
-            phrase = LCase(Trim(Mid(m_keywordList, i1, i2 - i1)))
+            phrase = LCase(Trim(Mid(m_keywordList, phraseStart, delimiterPos - phraseStart)))
             phrase = Unquote(phrase)
             If phrase <> NULL_STRING Then
                 If phrase <> m_keywordListDelimiter Then
@@ -122,13 +122,13 @@ Imports System.Runtime.InteropServices
             End If
             ' Skips the whole delimiter, so a multi-character delimiter such as CRLF leaves no
             ' part behind.
-            i1 = i2 + Len(m_keywordListDelimiter)
-            i2 = InStr(i1, m_keywordList, m_keywordListDelimiter, CompareMethod.Binary)
+            phraseStart = delimiterPos + Len(m_keywordListDelimiter)
+            delimiterPos = InStr(phraseStart, m_keywordList, m_keywordListDelimiter, CompareMethod.Binary)
         Loop
 
         ' The text after the last delimiter, or the whole list if there is none, is the final
         ' phrase. Empty pieces are dropped, so "a,,b" with "," gives a and b.
-        phrase = LCase(Trim(Mid(m_keywordList, i1, Len(m_keywordList) - i1 + 1)))
+        phrase = LCase(Trim(Mid(m_keywordList, phraseStart, Len(m_keywordList) - phraseStart + 1)))
 
         phrase = Unquote(phrase)
         If phrase <> NULL_STRING Then
