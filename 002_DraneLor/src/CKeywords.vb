@@ -68,7 +68,6 @@ Imports System.Runtime.InteropServices
     ''' </summary>
     Private Function Unquote(ByRef text As String) As String
         'Remove quotes surrounding a phrase, plus a trailing line break
-        Dim unquoted As String
         Dim startAt As Int32
         Dim endAt As Int32
         Dim txtLen As Int32
@@ -95,8 +94,7 @@ Imports System.Runtime.InteropServices
             endAt = endAt - 1
         End If
 
-        unquoted = Mid(text, startAt, endAt - startAt + 1)
-        Unquote = unquoted
+        Unquote = Mid(text, startAt, endAt - startAt + 1)
 
     End Function
 
