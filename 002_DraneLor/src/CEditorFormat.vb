@@ -17,22 +17,22 @@ Public Class CEditorFormat
         lineNumber = 3
         sFormat = "RTF"
         lineNumber = 4
-        Dim title As String = "TypeName(Item): " & TypeName(olMailItem)
+        Dim msg As String = "TypeName(Item): " & TypeName(olMailItem)
         Dim olClass As Outlook.OlObjectClass = olMailItem.Class
-        WriteToLog(thismethod, title)
-        title = "Class: " & olClass
-        WriteToLog(thismethod, title)
+        WriteToLog(thismethod, msg)
+        msg = "Class: " & olClass
+        WriteToLog(thismethod, msg)
         If CYSUtil.OutlookTypeName(olMailItem) = "MailItem" Or CYSUtil.OutlookTypeName(olMailItem) = "PostItem" _
                 Or CYSUtil.OutlookTypeName(olMailItem) = "SafeMailItem" Or CYSUtil.OutlookTypeName(olMailItem) = "SafePostItem" Then
 
             lineNumber = 5
             sFormat = "HTML"
-            title = "Obtaining .BodyFormat"
-            WriteToLog(thismethod, title)
+            msg = "Obtaining .BodyFormat"
+            WriteToLog(thismethod, msg)
             olBodyFormat = olMailItem.BodyFormat
-            title = "Using Outlook 2007 or better.  BodyFormat: " _
+            msg = "Using Outlook 2007 or better.  BodyFormat: " _
                 & olBodyFormat
-            WriteToLog(thismethod, title)
+            WriteToLog(thismethod, msg)
             lineNumber = 6
             If olBodyFormat = Outlook.OlBodyFormat.olFormatHTML Then
                 sFormat = "HTML"
@@ -46,8 +46,8 @@ Public Class CEditorFormat
             End If
         End If
 
-        title = "Email Format: " & sFormat
-        WriteToLog(thismethod, title)
+        msg = "Email Format: " & sFormat
+        WriteToLog(thismethod, msg)
         GetEditorFormat = sFormat
         Exit Function
 
@@ -66,7 +66,7 @@ HandleErrors:
         Dim sFormat As String
         Dim olApp As Outlook.Application
         Dim bClose As Boolean
-        Dim thismethod As String = "GetEditorFormat"
+        Dim msg As String = "GetEditorFormat"
         Dim title As String
         Dim lineNumber As Integer = 2
 
@@ -93,14 +93,14 @@ HandleErrors:
 
             lineNumber = 9
             title = "GetEditorFormat"
-            thismethod = "Opening mailitem inspector"
-            WriteToLog(title, thismethod)
+            msg = "Opening mailitem inspector"
+            WriteToLog(title, msg)
             m_insp = olMailItem.GetInspector
             bClose = True
         Else
             title = "GetEditorFormat"
-            thismethod = "Opening active inspector"
-            WriteToLog(title, thismethod)
+            msg = "Opening active inspector"
+            WriteToLog(title, msg)
         End If
         SaveSetting(GetAppTitle(), m_section, "MapInspector", True)
 
@@ -110,8 +110,8 @@ HandleErrors:
         If Not m_insp Is Nothing Then
 
             title = "GetEditorFormat"
-            thismethod = "Getting inspector type"
-            WriteToLog(title, thismethod)
+            msg = "Getting inspector type"
+            WriteToLog(title, msg)
             lineNumber = 12
             If m_insp.EditorType = Outlook.OlEditorType.olEditorRTF Then
                 sFormat = "RTF"
@@ -127,29 +127,29 @@ HandleErrors:
 
             If bClose = True Then
                 title = "GetEditorFormat"
-                thismethod = "Closing inspector"
-                WriteToLog(title, thismethod)
+                msg = "Closing inspector"
+                WriteToLog(title, msg)
                 CType(m_insp, Outlook._Inspector).Close(Outlook.OlInspectorClose.olDiscard)
                 System.Windows.Forms.Application.DoEvents()
             End If
             m_insp = Nothing
         Else
             title = "GetEditorFormat"
-            thismethod = "No inspector found"
-            WriteToLog(title, thismethod)
+            msg = "No inspector found"
+            WriteToLog(title, msg)
         End If
 
         lineNumber = 16
         title = "GetEditorFormat"
-        thismethod = "Editor Type: " & sFormat
-        WriteToLog(title, thismethod)
+        msg = "Editor Type: " & sFormat
+        WriteToLog(title, msg)
         GetEditorType = sFormat
         Exit Function
 
 HandleErrors:
         title = "GetEditorFormat"
-        thismethod = "Error: " & Err.Description
-        WriteToLog(title, thismethod)
+        msg = "Error: " & Err.Description
+        WriteToLog(title, msg)
         Err.Clear()
         GetEditorType = sFormat
 
