@@ -773,7 +773,7 @@ ErrHandler:
         WaitForDownload = True
 
         If Left(outlookVersion, 1) = "1" Then
-            If olItem.DownloadState = 0 Then
+            If olItem.DownloadState = olHeaderOnly Then
                 WaitForDownload = False
                 olItem.MarkForDownload = olMarkedForDownload
 
@@ -787,7 +787,7 @@ ErrHandler:
                 ' roughly 4 seconds at most. DoEvents can run other event handlers while this
                 ' waits.
                 While loopWait
-                    If olItem.DownloadState = 0 Then
+                    If olItem.DownloadState = olHeaderOnly Then
                         ' Math.Abs keeps a clock moved backwards from producing a negative wait
                         ' that would never exceed the limit.
                         waitSec = Math.Abs(DateDiff(DateInterval.Second, waitStartTime, Now()))
@@ -805,7 +805,7 @@ ErrHandler:
 
                 ' Success requires the full-item state. Any other state after the wait counts as a
                 ' timeout.
-                If (olItem.DownloadState = 1) Then
+                If (olItem.DownloadState = olFullItem) Then
                     WaitForDownload = True
                 Else
                     Call YSUtil_MsgBox("Error occurred: Item not downloaded within allocated time for " _
