@@ -612,7 +612,7 @@ ErrHandler:
         Dim chooseFolders As frmChooseOutlookFolders3
         Dim dlgResult As DialogResult
         Dim theSts As Boolean
-        Dim theInt As Integer
+        Dim useNativePicker As Integer
         Dim theSection As String
         Dim theFunction As String
         Dim theMsg As String
@@ -630,8 +630,8 @@ ErrHandler:
             chooseFolders.LastFolderChosen = theLastFolderChosen
         End If
 
-        theInt = GetSetting(GetAppTitle, "ElnetoSoftware", "UseNativeOutlookPickFolders", 0)
-        If theInt Then
+        useNativePicker = GetSetting(GetAppTitle, "ElnetoSoftware", "UseNativeOutlookPickFolders", 0)
+        If useNativePicker Then
             theSts = chooseFolders.NativePickFolder()
             If theSts Then
                 ioFoldersCollection = chooseFolders.folderList
