@@ -459,14 +459,14 @@ ErrorHandler:
 
         On Error GoTo ErrorHandler
 
-        Dim myC1Graphics As Graphics 'Type for GDI+ graphics
+        Dim myGraphics As Graphics 'Type for GDI+ graphics
         Dim myFormWindow As IntPtr 'Handle to own window
         Dim myPixelsPerInchX As Single 'Pixels per inch X
         Dim myPixels As Integer
 
-        myC1Graphics = Me.CreateGraphics 'Create graphics GDI+ layer
-        myPixels = CInt(Twips * myC1Graphics.DpiX / 1440) ' 1440 twips per inch
-        myC1Graphics.Dispose() 'Dispose Graphics as recommended
+        myGraphics = Me.CreateGraphics 'Create graphics GDI+ layer
+        myPixels = CInt(Twips * myGraphics.DpiX / 1440) ' 1440 twips per inch
+        myGraphics.Dispose() 'Dispose Graphics as recommended
 
         TwipsToPixelsX = myPixels
 
@@ -616,7 +616,7 @@ ErrorHandler:
         On Error GoTo ErrorHandler
 
         Dim c As CFolder
-        Dim myParentEntryId As String
+        Dim newFolderEntryId As String
         Dim myOutlookFolder As RDOFolder
         Dim myNewOutlookFolder As RDOFolder
         Dim myNewFolder As frmNewOutlookFolder
@@ -685,12 +685,12 @@ ErrorHandler:
                     ' breadcrumb 6, and nothing is added to the tree.
                     myNewOutlookFolder = myOutlookFolder.Folders.Add(newFolderName)
 
-                    myParentEntryId = myNewOutlookFolder.EntryID
+                    newFolderEntryId = myNewOutlookFolder.EntryID
 
                     myLineNumber = 8
                     folderImage = GetFolderImage(myNewOutlookFolder)
                     ' The key is the new folder's EntryID, matching how loaded nodes use Name.
-                    newNode = m_node.Nodes.Add(myParentEntryId, myNewOutlookFolder.Name, folderImage)
+                    newNode = m_node.Nodes.Add(newFolderEntryId, myNewOutlookFolder.Name, folderImage)
                     newNode.Tag = myNewOutlookFolder.StoreID
 
                     myLineNumber = 10
@@ -1236,7 +1236,7 @@ ErrorHandler:
         Dim myRdoFolders As Redemption.RDOFolders
         Dim myMapiTable As Redemption.MAPITable
         Dim myRecords As Object
-        Dim myModuleName As String
+        Dim myLogMessage As String
 
         If parent_Renamed Is Nothing Then
             myLineNumber = 4
@@ -1277,8 +1277,8 @@ ErrorHandler:
         myMapiTable = myRdoFolders.MAPITable
 
         myLineNumber = 12
-        myModuleName = "Fetching folders from MAPI"
-        WriteToLog(myModuleName, MsgBoxStyle.OkOnly, "GetFolderNames")
+        myLogMessage = "Fetching folders from MAPI"
+        WriteToLog(myLogMessage, MsgBoxStyle.OkOnly, "GetFolderNames")
 
         myRecords = Nothing
 
@@ -1325,8 +1325,8 @@ ErrorHandler:
                         ' parentEntryId holds the previous row's ID. A repeated ID is only logged,
                         ' and the node is still added.
                         If folderEntryId = parentEntryId Then
-                            myModuleName = "ENTRYIds ARE NOT UNIQUE"
-                            WriteToLog(myModuleName, MsgBoxStyle.OkOnly, "GetFolderNames")
+                            myLogMessage = "ENTRYIds ARE NOT UNIQUE"
+                            WriteToLog(myLogMessage, MsgBoxStyle.OkOnly, "GetFolderNames")
                         End If
                         parentEntryId = folderEntryId
                         myNode2 = myNode.Nodes.Add(folderEntryId, folderName, folderImage)
@@ -1335,8 +1335,8 @@ ErrorHandler:
                     Else
                         myLineNumber = 24
                         If folderEntryId = parentEntryId Then
-                            myModuleName = "ENTRYIDS ARE NOT UNIQUE"
-                            WriteToLog(myModuleName, MsgBoxStyle.OkOnly, "GetFolderNames")
+                            myLogMessage = "ENTRYIDS ARE NOT UNIQUE"
+                            WriteToLog(myLogMessage, MsgBoxStyle.OkOnly, "GetFolderNames")
                         End If
                         parentEntryId = folderEntryId
                         myNode2 = parent_Renamed.Nodes.Add(folderEntryId, folderName, folderImage)
@@ -2012,12 +2012,12 @@ ErrorHandler:
     Private Function FindRecursive(ByVal givenPath As String, ByVal theNode As System.Windows.Forms.TreeNode) As System.Windows.Forms.TreeNode
 
         Dim searchFinished As Boolean
-        Dim sNode As System.Windows.Forms.TreeNode
+        Dim foundNode As System.Windows.Forms.TreeNode
         Dim thisNode As System.Windows.Forms.TreeNode
 
         If theNode.FullPath = givenPath Then
             searchFinished = True
-            sNode = theNode
+            foundNode = theNode
         Else
             If theNode.GetNodeCount(False) = 1 Then
                 If theNode.FirstNode.Text = m_expandingSubfoldersText Then
@@ -2030,21 +2030,21 @@ ErrorHandler:
             End If
             For Each thisNode In theNode.Nodes
                 If thisNode.FullPath = givenPath Then
-                    sNode = thisNode
+                    foundNode = thisNode
                     searchFinished = True
                     Exit For
                 Else
-                    sNode = FindRecursive(givenPath, thisNode)
-                    If sNode IsNot Nothing Then
+                    foundNode = FindRecursive(givenPath, thisNode)
+                    If foundNode IsNot Nothing Then
                         searchFinished = True
                         Exit For
                     End If
                 End If
             Next
-            If searchFinished = False Then sNode = Nothing
+            If searchFinished = False Then foundNode = Nothing
         End If
 
-        Return sNode
+        Return foundNode
 
     End Function
 
@@ -2055,24 +2055,24 @@ ErrorHandler:
 
         On Error GoTo ErrorHandler
 
-        Dim sNode As System.Windows.Forms.TreeNode
+        Dim foundNode As System.Windows.Forms.TreeNode
         Dim myNode As System.Windows.Forms.TreeNode
         Dim myPath As String
 
-        sNode = Nothing
+        foundNode = Nothing
         If givenPath.StartsWith("\\") Then
             myPath = givenPath.Substring(2)
         Else
             myPath = givenPath
         End If
         For Each myNode In TreeView1.Nodes
-            sNode = FindRecursive(myPath, myNode)
-            If sNode IsNot Nothing Then Return sNode
+            foundNode = FindRecursive(myPath, myNode)
+            If foundNode IsNot Nothing Then Return foundNode
         Next
-        Return sNode
+        Return foundNode
 ErrorHandler:
         YSUtil_MsgBox("Error occurred searching for '" & givenPath & "' .  Reason: " & Err.Description, , "FindNodeAtPath")
-        Return sNode
+        Return foundNode
     End Function
 
     ''' <summary>
