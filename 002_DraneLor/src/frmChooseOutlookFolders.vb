@@ -615,7 +615,7 @@ ErrorHandler:
 
         On Error GoTo ErrorHandler
 
-        Dim c As CFolder
+        Dim parentFolder As CFolder
         Dim newFolderEntryId As String
         Dim myOutlookFolder As RDOFolder
         Dim myNewOutlookFolder As RDOFolder
@@ -645,14 +645,14 @@ ErrorHandler:
         ' load.
         m_node.Expand()
 
-        c = New CFolder
-        c.Name = m_node.Text
+        parentFolder = New CFolder
+        parentFolder.Name = m_node.Text
         ' The node's Name holds the EntryID and its Tag the StoreID, as GetFolderNames sets them.
-        c.EntryId = m_node.Name
-        c.StoreId = m_node.Tag
+        parentFolder.EntryId = m_node.Name
+        parentFolder.StoreId = m_node.Tag
 
         myLineNumber = 4
-        myOutlookFolder = GetRDOFolder(c.EntryId, c.StoreId, "")
+        myOutlookFolder = GetRDOFolder(parentFolder.EntryId, parentFolder.StoreId, "")
         If Not myOutlookFolder Is Nothing Then
             myNewFolder = New frmNewOutlookFolder
             If myOutlookFolder.DefaultItemType = Redemption.rdoDefaultItemTypes.olAppointmentItem Then
@@ -713,7 +713,7 @@ ErrorHandler:
         End If
 
         myOutlookFolder = Nothing
-        c = Nothing
+        parentFolder = Nothing
 
         Exit Sub
 ErrorHandler:
@@ -1228,7 +1228,7 @@ ErrorHandler:
         Dim previousName As String
         Dim parentEntryId As String = ""
 
-        Dim myNode2 As System.Windows.Forms.TreeNode = Nothing
+        Dim folderNode As System.Windows.Forms.TreeNode = Nothing
         Dim expandingNode As System.Windows.Forms.TreeNode = Nothing
         Dim myNextNode As System.Windows.Forms.TreeNode
         Dim myLineNumber As Integer = 2
@@ -1318,7 +1318,7 @@ ErrorHandler:
                 If folderName = previousName Then
                     previousName = folderName
                 Else
-                    myNode2 = Nothing
+                    folderNode = Nothing
                     ' myNode is set only when this call created a store node. Children then go
                     ' under it; otherwise they go under parent_Renamed.
                     If (Not myNode Is Nothing) Then
@@ -1329,9 +1329,9 @@ ErrorHandler:
                             WriteToLog(myLogMessage, MsgBoxStyle.OkOnly, "GetFolderNames")
                         End If
                         parentEntryId = folderEntryId
-                        myNode2 = myNode.Nodes.Add(folderEntryId, folderName, folderImage)
+                        folderNode = myNode.Nodes.Add(folderEntryId, folderName, folderImage)
                         myLineNumber = 22
-                        myNode2.Tag = folderStoreId
+                        folderNode.Tag = folderStoreId
                     Else
                         myLineNumber = 24
                         If folderEntryId = parentEntryId Then
@@ -1339,25 +1339,25 @@ ErrorHandler:
                             WriteToLog(myLogMessage, MsgBoxStyle.OkOnly, "GetFolderNames")
                         End If
                         parentEntryId = folderEntryId
-                        myNode2 = parent_Renamed.Nodes.Add(folderEntryId, folderName, folderImage)
-                        myNode2.Tag = folderStoreId
+                        folderNode = parent_Renamed.Nodes.Add(folderEntryId, folderName, folderImage)
+                        folderNode.Tag = folderStoreId
                     End If
                     ' After initialization, setting Checked here raises BeforeCheck and AfterCheck
                     ' just as a user click does.
-                    If IsNodeInFolderList(myNode2.FullPath) Then
-                        myNode2.Checked = True
+                    If IsNodeInFolderList(folderNode.FullPath) Then
+                        folderNode.Checked = True
                     End If
                     ' The last checked node to be loaded becomes m_SelectedNode, which Timer1_Tick
                     ' selects.
-                    If myNode2.Checked Then
+                    If folderNode.Checked Then
                         m_ensureVisibleCalled = True
-                        myNode2.EnsureVisible()
-                        m_SelectedNode = myNode2
+                        folderNode.EnsureVisible()
+                        m_SelectedNode = folderNode
                     End If
 
                     myLineNumber = 18
                     If hasSubfolders Then
-                        myChildNode = myNode2.Nodes.Add("", m_expandingSubfoldersText, "TopLevelFolders")
+                        myChildNode = folderNode.Nodes.Add("", m_expandingSubfoldersText, "TopLevelFolders")
                     End If
 
                     'Check for default folders
@@ -1365,14 +1365,14 @@ ErrorHandler:
                         ' CompareEntryIDs matches different forms of the same ID; the store ID
                         ' must match exactly.
                         If m_rdoSession.CompareEntryIDs(folderEntryId, m_defaultInboxEntryId) And folderStoreId = m_defaultInboxStoreId Then
-                            m_defaultInboxNode = myNode2
+                            m_defaultInboxNode = folderNode
                         End If
                     End If
                 End If
                 previousName = folderName
                 myLineNumber = 20
                 myRecords.MoveNext()
-                myNode2 = Nothing
+                folderNode = Nothing
                 myChildNode = Nothing
             Next
 
@@ -1733,8 +1733,8 @@ ErrorHandler:
 
         Dim myNode As System.Windows.Forms.TreeNode
         Dim myCount As Integer
-        Dim myNode2 As System.Windows.Forms.TreeNode
-        Static numsThrough As Integer
+        Dim childNode As System.Windows.Forms.TreeNode
+        Static nestingDepth As Integer
 
         myNode = eventArgs.Node
 
@@ -1746,10 +1746,10 @@ ErrorHandler:
         ' during loading.
         If m_initializing Then Exit Sub
 
-        numsThrough = 1 + numsThrough
+        nestingDepth = 1 + nestingDepth
 
         If myNode.Checked Then
-            If numsThrough = 1 Then
+            If nestingDepth = 1 Then
                 WriteToLog("Modifiers: " & Control.ModifierKeys.ToString() & "; (Control = " & CStr(Keys.Control) & ")", MsgBoxStyle.OkOnly, "ChooseOutlookFolders5.AfterCheck")
                 If Control.ModifierKeys = Keys.Control Then
                     AddToSubfoldersWantedList(myNode.Text, myNode.Name, CStr(myNode.Tag))
@@ -1763,13 +1763,13 @@ ErrorHandler:
             If Control.ModifierKeys = Keys.Control Then
                 Dim k As Integer = myNode.Nodes.Count - 1
                 For myCount = 0 To k
-                    myNode2 = myNode.Nodes(myCount)
-                    myNode2.Checked = True
-                    myNode2 = Nothing
+                    childNode = myNode.Nodes(myCount)
+                    childNode.Checked = True
+                    childNode = Nothing
                 Next
             End If
         Else
-            If numsThrough = 1 Then
+            If nestingDepth = 1 Then
                 If Control.ModifierKeys = Keys.Control Then
                     RemoveFromSubfoldersWantedList(myNode.Text, myNode.Name, CStr(myNode.Tag))
                 Else
@@ -1779,19 +1779,19 @@ ErrorHandler:
             If Control.ModifierKeys = Keys.Control Then
                 Dim k As Integer = myNode.Nodes.Count - 1
                 For myCount = 0 To k
-                    myNode2 = myNode.Nodes(myCount)
-                    myNode2.Checked = False
-                    myNode2 = Nothing
+                    childNode = myNode.Nodes(myCount)
+                    childNode.Checked = False
+                    childNode = Nothing
                 Next
             End If
         End If
 
-        numsThrough = -1 + numsThrough
+        nestingDepth = -1 + nestingDepth
 
         Exit Sub
 ErrorHandler:
         YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, , "ChooseOutlookFolders5.NodeCheck")
-        numsThrough = -1 + numsThrough
+        nestingDepth = -1 + nestingDepth
         Exit Sub
     End Sub
 
@@ -1832,7 +1832,7 @@ ErrorHandler:
         ' are keyed by the long-term ID. m_folderList must exist.
         On Error GoTo ErrorHandler
 
-        Dim c As CFolder
+        Dim myFolder As CFolder
         Dim longTermEntryId As String
 
         If folderEntryId.StartsWith("0") Then
@@ -1846,11 +1846,11 @@ ErrorHandler:
             Exit Sub
         End If
 
-        c = New CFolder
-        c.Name = folderName
-        c.EntryId = longTermEntryId
-        c.StoreId = folderStoreId
-        m_folderList.Add(longTermEntryId & ":" & folderStoreId, c)
+        myFolder = New CFolder
+        myFolder.Name = folderName
+        myFolder.EntryId = longTermEntryId
+        myFolder.StoreId = folderStoreId
+        m_folderList.Add(longTermEntryId & ":" & folderStoreId, myFolder)
 
         Exit Sub
 ErrorHandler:
@@ -1882,7 +1882,7 @@ ErrorHandler:
         ' multi-folder mode.
         On Error GoTo ErrorHandler
 
-        Dim c As CFolder
+        Dim myFolder As CFolder
         Dim longTermEntryId As String
 
         If folderEntryId.StartsWith("0") Then
@@ -1894,11 +1894,11 @@ ErrorHandler:
         If m_subfoldersWantedList.ContainsKey(folderEntryId & ":" & folderStoreId) Or _
            m_subfoldersWantedList.ContainsKey(longTermEntryId & ":" & folderStoreId) Then Exit Sub
 
-        c = New CFolder
-        c.Name = folderName
-        c.EntryId = longTermEntryId
-        c.StoreId = folderStoreId
-        m_subfoldersWantedList.Add(longTermEntryId & ":" & folderStoreId, c)
+        myFolder = New CFolder
+        myFolder.Name = folderName
+        myFolder.EntryId = longTermEntryId
+        myFolder.StoreId = folderStoreId
+        m_subfoldersWantedList.Add(longTermEntryId & ":" & folderStoreId, myFolder)
 
         Exit Sub
 ErrorHandler:
