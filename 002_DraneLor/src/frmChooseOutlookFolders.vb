@@ -741,7 +741,6 @@ ErrorHandler:
         Dim rdoStore As RDOStore
         Dim clearCache As Boolean
         Dim myScreenLine As Integer
-        Dim dr As System.Windows.Forms.DialogResult
 
         ' i is a breadcrumb for the handler message.
         i = 2
@@ -986,8 +985,7 @@ ErrorHandler:
         Timer1.Start()
 
         ' Returns when OK or Cancel hides the form; only OK counts as a choice.
-        dr = ShowDialog()
-        ShowIt = (dr = System.Windows.Forms.DialogResult.OK)
+        ShowIt = (ShowDialog() = System.Windows.Forms.DialogResult.OK)
 
         Exit Function
 ' Any error here saves UseNativeOutlookPickFolders as 1, so later calls use the native picker.
@@ -1761,8 +1759,7 @@ ErrorHandler:
             ' child that was never expanded holds only the placeholder node, which gets checked
             ' too; its real subfolders still come in through the wanted list.
             If Control.ModifierKeys = Keys.Control Then
-                Dim k As Integer = myNode.Nodes.Count - 1
-                For myCount = 0 To k
+                For myCount = 0 To myNode.Nodes.Count - 1
                     childNode = myNode.Nodes(myCount)
                     childNode.Checked = True
                     childNode = Nothing
@@ -1777,8 +1774,7 @@ ErrorHandler:
                 End If
             End If
             If Control.ModifierKeys = Keys.Control Then
-                Dim k As Integer = myNode.Nodes.Count - 1
-                For myCount = 0 To k
+                For myCount = 0 To myNode.Nodes.Count - 1
                     childNode = myNode.Nodes(myCount)
                     childNode.Checked = False
                     childNode = Nothing
@@ -1969,7 +1965,6 @@ ErrorHandler:
         Dim c As Integer
         Dim myRdoFolder As Redemption.RDOFolder
         Dim myDesFolder As CFolder
-        Dim j As Integer
 
         myDesFolder = New CFolder
         myDesFolder.Name = rootFolder.Name
@@ -1980,9 +1975,8 @@ ErrorHandler:
         End If
         myDesFolder = Nothing
 
-        j = rootFolder.Folders.Count
         ' The RDO Folders collection is 1-based.
-        For c = 1 To j
+        For c = 1 To rootFolder.Folders.Count
             myRdoFolder = rootFolder.Folders.Item(c)
             myDesFolder = New CFolder
             myDesFolder.Name = myRdoFolder.Name
@@ -2085,13 +2079,11 @@ ErrorHandler:
 
         Dim pathParts() As String
         Dim partCount As Integer
-        Dim mypPath As String
         Dim myNode As System.Windows.Forms.TreeNode = Nothing
         Dim myNextNode As System.Windows.Forms.TreeNode
         Dim myPathToTry As String = ""
 
-        mypPath = givenPath.Substring(2)
-        pathParts = Split(mypPath, "\")
+        pathParts = Split(givenPath.Substring(2), "\")
         For partCount = pathParts.GetLowerBound(0) To pathParts.GetUpperBound(0)
             If myPathToTry = "" Then
                 myPathToTry = pathParts(partCount)
