@@ -732,7 +732,7 @@ ErrorHandler:
         Dim myCount As Integer
         Dim expanded As Boolean
         Dim myNum As Integer
-        Dim i As Integer
+        Dim myLineNumber As Integer
         Dim folderEntryId As String
         Dim folderStoreId As String
         Dim myRdoFolder As RDOFolder2
@@ -742,8 +742,8 @@ ErrorHandler:
         Dim clearCache As Boolean
         Dim myScreenLine As Integer
 
-        ' i is a breadcrumb for the handler message.
-        i = 2
+        ' myLineNumber is a breadcrumb for the handler message.
+        myLineNumber = 2
         m_initializing = True
         myNode = Nothing
         m_pickedSelectedFolder = False
@@ -755,10 +755,10 @@ ErrorHandler:
         ' also travel through FoldersChosen.
         ShowIt = True
 
-        i = 4
+        myLineNumber = 4
         YSUtil_LoadLanguageStrings(m_langStrings, m_engineSection)
 
-        i = 6
+        myLineNumber = 6
         ' The native path raises FoldersChosen here because no OK or Cancel button of this form is
         ' involved. myNum is reused later as a store counter.
         myNum = GetSetting(YSUtil_GetAppTitle(), m_engineSection, "UseNativeOutlookPickFolders", 0)
@@ -768,7 +768,7 @@ ErrorHandler:
             Exit Function
         End If
 
-        i = 8
+        myLineNumber = 8
 
         If m_singleFolderOnly Then
             lblMain.Text = m_mainLabel
@@ -809,16 +809,16 @@ ErrorHandler:
         myScreenLine = GetSetting(GetAppTitle(), m_engineSection, "ChooseOutlookFoldersWidth", 0)
         If myScreenLine <> 0 Then Me.Width = myScreenLine
 
-        i = 10
+        myLineNumber = 10
         m_rdoSession = CreateObject("SSOutlook.SSRDOSession")
         m_rdoSession.MAPIOBJECT = m_nameSpace.MAPIOBJECT
 
-        i = 12
+        myLineNumber = 12
         ' Images load once per form. LoadImageList has no handler, so a missing image file lands
         ' in this method's handler, which switches later calls to the native picker.
         If Not m_imageListLoaded Then LoadImageList()
 
-        i = 14
+        myLineNumber = 14
         ' Must be set before GetFolderNames adds any placeholders.
         m_expandingSubfoldersText = YSUtil_GetHelpForControl(m_langStrings, 247)
         Me.Text = YSUtil_GetHelpForControl(m_langStrings, 218)
@@ -828,7 +828,7 @@ ErrorHandler:
         lblCheckInstructions2.Text = YSUtil_GetHelpForControl(m_langStrings, 226)
 
         'Set up the default stuff for inbox, etc
-        i = 16
+        myLineNumber = 16
         ' Cached for the life of the form; an empty name means not yet fetched. The store ID is
         ' the store's EntryID, which GetFolderNames matches against each node's Tag.
         If m_defaultInboxName = "" Then
@@ -850,7 +850,7 @@ ErrorHandler:
         m_ensureVisibleCalled = False
 
         'If the flag to clear the Outlook folder cache is true, then clear it
-        i = 18
+        myLineNumber = 18
         ' The flag is reset before use, so one request flushes the tree once. Clearing the nodes
         ' forces a full reload, because stores load only into an empty tree.
         clearCache = GetSetting(YSUtil_GetAppTitle(), m_engineSection, "FlushOutlookFolderCache", CStr(False))
@@ -860,28 +860,28 @@ ErrorHandler:
             m_defaultInboxNode = Nothing
         End If
 
-        i = 20
+        myLineNumber = 20
         If TreeView1.ImageList Is Nothing Then TreeView1.ImageList = ImageList1 'Use the same image list for all treeviews
 
-        i = 22
+        myLineNumber = 22
         TreeView1.BeginUpdate()
         'Retrieve an array of folders from Email Copilot
-        i = 24
+        myLineNumber = 24
         ' Must run before loading, because GetFolderNames checks each new node against these
         ' paths. It enumerates m_folderList, so folderList must be set before ShowIt; a missing
         ' list ends in its error message.
         CreateFolderListFullPaths()
         ' A tree left from an earlier show is reused with its nodes and check marks.
         If TreeView1.Nodes.Count = 0 Then
-            i = 26
+            myLineNumber = 26
             WriteToLog("Loading folder list...", MsgBoxStyle.OkOnly, "ShowIt")
             rdoStores = m_rdoSession.Stores
             folderCount = rdoStores.Count
             For myNum = 1 To folderCount
-                i = 28
+                myLineNumber = 28
                 rdoStore = rdoStores.Item(myNum)
                 If rdoStore IsNot Nothing Then
-                    i = 30
+                    myLineNumber = 30
                     LoadFolderNames(rdoStore)
                 End If
                 rdoStore = Nothing
@@ -890,17 +890,17 @@ ErrorHandler:
             rdoStores = Nothing
         End If
 
-        i = 32
+        myLineNumber = 32
         TreeView1.EndUpdate()
 
         'Set the subfolder to the inbox
-        i = 34
+        myLineNumber = 34
         ' m_ensureVisibleCalled was reset above and is set only while loading, so on a reused tree
         ' this block always runs.
         If Not m_ensureVisibleCalled Then
             If m_folderList IsNot Nothing Then
                 If m_folderList.Count > 0 Then
-                    i = 36
+                    myLineNumber = 36
                     For Each kvp As KeyValuePair(Of String, CFolder) In m_folderList
                         folderEntryId = kvp.Value.EntryId
                         folderStoreId = kvp.Value.StoreId
@@ -924,7 +924,7 @@ ErrorHandler:
                                 End If
                             End If
                             If myInitialFolder IsNot Nothing Then
-                                i = 38
+                                myLineNumber = 38
                                 ' ExpandToFolder drops the first two characters, so the path must
                                 ' keep its leading "\\".
                                 ExpandToFolder(myInitialFolder.FolderPath)
@@ -939,7 +939,7 @@ ErrorHandler:
         End If
 
         'see if last chosen folder has been set; if so, set it to selected
-        i = 40
+        myLineNumber = 40
         ' Either path form works, because FindNodeAtPath strips a leading "\\".
         If m_lastFolderChosen <> "" Then
             WriteToLog("Last folder chosen: " & m_lastFolderChosen, MsgBoxStyle.OkCancel, "ShowIt")
@@ -953,19 +953,19 @@ ErrorHandler:
         End If
 
         'if no subfolders already chosen, default to Inbox
-        i = 42
+        myLineNumber = 42
         ' With nothing preselected, the default Inbox is shown bold. Its selection waits for
         ' Timer1_Tick.
         If m_folderList Is Nothing OrElse m_folderList.Count = 0 Then
             If m_defaultInboxNode Is Nothing Then
-                i = 44
+                myLineNumber = 44
                 m_defaultInboxNode = FindNodeAtPath(m_defaultInboxFullPath)
             End If
             WriteToLog("Inbox full path: " & m_defaultInboxFullPath, MsgBoxStyle.OkOnly, "ShowIt")
             If m_defaultInboxNode IsNot Nothing Then
-                i = 46
+                myLineNumber = 46
                 m_defaultInboxNode.EnsureVisible()
-                i = 48
+                myLineNumber = 48
                 m_defaultInboxNode.NodeFont = New System.Drawing.Font(TreeView1.Font, FontStyle.Bold)
                 m_SelectedNode = m_defaultInboxNode
                 WriteToLog("Ensuring Inbox Visible", MsgBoxStyle.OkOnly, "ShowIt")
@@ -975,7 +975,7 @@ ErrorHandler:
             WriteToLog("m_folderList IsNot Nothing: Count=" & CStr(m_folderList.Count), MsgBoxStyle.OkOnly, "ShowIt")
         End If
 
-        i = 50
+        myLineNumber = 50
         m_folderIndex = 0
         TreeView1.Sorted = True
 
@@ -993,7 +993,7 @@ ErrorHandler:
 ErrorHandler:
         ShowIt = False
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
-        YSUtil_MsgBox("Error occurred at line " & i & ".  Reason: " & Err.Description, , "frmChooseOutlookFolders.ChooseOutlookFolders")
+        YSUtil_MsgBox("Error occurred at line " & myLineNumber & ".  Reason: " & Err.Description, , "frmChooseOutlookFolders.ChooseOutlookFolders")
         YSUtil_MsgBox("More Information => Switching to using native Outlook folders", , "frmChooseOutlookFolders.ChooseOutlookFolders")
         SaveSetting(YSUtil_GetAppTitle(), m_engineSection, "UseNativeOutlookPickFolders", CStr(1))
         m_initializing = False
