@@ -459,14 +459,14 @@ ErrorHandler:
 
         On Error GoTo ErrorHandler
 
-        Dim myC1Graphics As Graphics 'Type for GDI+ graphics
+        Dim myGraphics As Graphics 'Type for GDI+ graphics
         Dim myFormWindow As IntPtr 'Handle to own window
         Dim myPixelsPerInchX As Single 'Pixels per inch X
         Dim myPixels As Integer
 
-        myC1Graphics = Me.CreateGraphics 'Create graphics GDI+ layer
-        myPixels = CInt(Twips * myC1Graphics.DpiX / 1440) ' 1440 twips per inch
-        myC1Graphics.Dispose() 'Dispose Graphics as recommended
+        myGraphics = Me.CreateGraphics 'Create graphics GDI+ layer
+        myPixels = CInt(Twips * myGraphics.DpiX / 1440) ' 1440 twips per inch
+        myGraphics.Dispose() 'Dispose Graphics as recommended
 
         TwipsToPixelsX = myPixels
 
@@ -615,8 +615,8 @@ ErrorHandler:
 
         On Error GoTo ErrorHandler
 
-        Dim c As CFolder
-        Dim myParentEntryId As String
+        Dim parentFolder As CFolder
+        Dim newFolderEntryId As String
         Dim myOutlookFolder As RDOFolder
         Dim myNewOutlookFolder As RDOFolder
         Dim myNewFolder As frmNewOutlookFolder
@@ -645,14 +645,14 @@ ErrorHandler:
         ' load.
         m_node.Expand()
 
-        c = New CFolder
-        c.Name = m_node.Text
+        parentFolder = New CFolder
+        parentFolder.Name = m_node.Text
         ' The node's Name holds the EntryID and its Tag the StoreID, as GetFolderNames sets them.
-        c.EntryId = m_node.Name
-        c.StoreId = m_node.Tag
+        parentFolder.EntryId = m_node.Name
+        parentFolder.StoreId = m_node.Tag
 
         myLineNumber = 4
-        myOutlookFolder = GetRDOFolder(c.EntryId, c.StoreId, "")
+        myOutlookFolder = GetRDOFolder(parentFolder.EntryId, parentFolder.StoreId, "")
         If Not myOutlookFolder Is Nothing Then
             myNewFolder = New frmNewOutlookFolder
             If myOutlookFolder.DefaultItemType = Redemption.rdoDefaultItemTypes.olAppointmentItem Then
@@ -685,12 +685,12 @@ ErrorHandler:
                     ' breadcrumb 6, and nothing is added to the tree.
                     myNewOutlookFolder = myOutlookFolder.Folders.Add(newFolderName)
 
-                    myParentEntryId = myNewOutlookFolder.EntryID
+                    newFolderEntryId = myNewOutlookFolder.EntryID
 
                     myLineNumber = 8
                     folderImage = GetFolderImage(myNewOutlookFolder)
                     ' The key is the new folder's EntryID, matching how loaded nodes use Name.
-                    newNode = m_node.Nodes.Add(myParentEntryId, myNewOutlookFolder.Name, folderImage)
+                    newNode = m_node.Nodes.Add(newFolderEntryId, myNewOutlookFolder.Name, folderImage)
                     newNode.Tag = myNewOutlookFolder.StoreID
 
                     myLineNumber = 10
@@ -713,7 +713,7 @@ ErrorHandler:
         End If
 
         myOutlookFolder = Nothing
-        c = Nothing
+        parentFolder = Nothing
 
         Exit Sub
 ErrorHandler:
@@ -732,7 +732,7 @@ ErrorHandler:
         Dim myCount As Integer
         Dim expanded As Boolean
         Dim myNum As Integer
-        Dim i As Integer
+        Dim myLineNumber As Integer
         Dim folderEntryId As String
         Dim folderStoreId As String
         Dim myRdoFolder As RDOFolder2
@@ -741,10 +741,9 @@ ErrorHandler:
         Dim rdoStore As RDOStore
         Dim clearCache As Boolean
         Dim myScreenLine As Integer
-        Dim dr As System.Windows.Forms.DialogResult
 
-        ' i is a breadcrumb for the handler message.
-        i = 2
+        ' myLineNumber is a breadcrumb for the handler message.
+        myLineNumber = 2
         m_initializing = True
         myNode = Nothing
         m_pickedSelectedFolder = False
@@ -756,10 +755,10 @@ ErrorHandler:
         ' also travel through FoldersChosen.
         ShowIt = True
 
-        i = 4
+        myLineNumber = 4
         YSUtil_LoadLanguageStrings(m_langStrings, m_engineSection)
 
-        i = 6
+        myLineNumber = 6
         ' The native path raises FoldersChosen here because no OK or Cancel button of this form is
         ' involved. myNum is reused later as a store counter.
         myNum = GetSetting(YSUtil_GetAppTitle(), m_engineSection, "UseNativeOutlookPickFolders", 0)
@@ -769,7 +768,7 @@ ErrorHandler:
             Exit Function
         End If
 
-        i = 8
+        myLineNumber = 8
 
         If m_singleFolderOnly Then
             lblMain.Text = m_mainLabel
@@ -810,16 +809,16 @@ ErrorHandler:
         myScreenLine = GetSetting(GetAppTitle(), m_engineSection, "ChooseOutlookFoldersWidth", 0)
         If myScreenLine <> 0 Then Me.Width = myScreenLine
 
-        i = 10
+        myLineNumber = 10
         m_rdoSession = CreateObject("SSOutlook.SSRDOSession")
         m_rdoSession.MAPIOBJECT = m_nameSpace.MAPIOBJECT
 
-        i = 12
+        myLineNumber = 12
         ' Images load once per form. LoadImageList has no handler, so a missing image file lands
         ' in this method's handler, which switches later calls to the native picker.
         If Not m_imageListLoaded Then LoadImageList()
 
-        i = 14
+        myLineNumber = 14
         ' Must be set before GetFolderNames adds any placeholders.
         m_expandingSubfoldersText = YSUtil_GetHelpForControl(m_langStrings, 247)
         Me.Text = YSUtil_GetHelpForControl(m_langStrings, 218)
@@ -829,7 +828,7 @@ ErrorHandler:
         lblCheckInstructions2.Text = YSUtil_GetHelpForControl(m_langStrings, 226)
 
         'Set up the default stuff for inbox, etc
-        i = 16
+        myLineNumber = 16
         ' Cached for the life of the form; an empty name means not yet fetched. The store ID is
         ' the store's EntryID, which GetFolderNames matches against each node's Tag.
         If m_defaultInboxName = "" Then
@@ -851,7 +850,7 @@ ErrorHandler:
         m_ensureVisibleCalled = False
 
         'If the flag to clear the Outlook folder cache is true, then clear it
-        i = 18
+        myLineNumber = 18
         ' The flag is reset before use, so one request flushes the tree once. Clearing the nodes
         ' forces a full reload, because stores load only into an empty tree.
         clearCache = GetSetting(YSUtil_GetAppTitle(), m_engineSection, "FlushOutlookFolderCache", CStr(False))
@@ -861,28 +860,28 @@ ErrorHandler:
             m_defaultInboxNode = Nothing
         End If
 
-        i = 20
+        myLineNumber = 20
         If TreeView1.ImageList Is Nothing Then TreeView1.ImageList = ImageList1 'Use the same image list for all treeviews
 
-        i = 22
+        myLineNumber = 22
         TreeView1.BeginUpdate()
         'Retrieve an array of folders from Email Copilot
-        i = 24
+        myLineNumber = 24
         ' Must run before loading, because GetFolderNames checks each new node against these
         ' paths. It enumerates m_folderList, so folderList must be set before ShowIt; a missing
         ' list ends in its error message.
         CreateFolderListFullPaths()
         ' A tree left from an earlier show is reused with its nodes and check marks.
         If TreeView1.Nodes.Count = 0 Then
-            i = 26
+            myLineNumber = 26
             WriteToLog("Loading folder list...", MsgBoxStyle.OkOnly, "ShowIt")
             rdoStores = m_rdoSession.Stores
             folderCount = rdoStores.Count
             For myNum = 1 To folderCount
-                i = 28
+                myLineNumber = 28
                 rdoStore = rdoStores.Item(myNum)
                 If rdoStore IsNot Nothing Then
-                    i = 30
+                    myLineNumber = 30
                     LoadFolderNames(rdoStore)
                 End If
                 rdoStore = Nothing
@@ -891,17 +890,17 @@ ErrorHandler:
             rdoStores = Nothing
         End If
 
-        i = 32
+        myLineNumber = 32
         TreeView1.EndUpdate()
 
         'Set the subfolder to the inbox
-        i = 34
+        myLineNumber = 34
         ' m_ensureVisibleCalled was reset above and is set only while loading, so on a reused tree
         ' this block always runs.
         If Not m_ensureVisibleCalled Then
             If m_folderList IsNot Nothing Then
                 If m_folderList.Count > 0 Then
-                    i = 36
+                    myLineNumber = 36
                     For Each kvp As KeyValuePair(Of String, CFolder) In m_folderList
                         folderEntryId = kvp.Value.EntryId
                         folderStoreId = kvp.Value.StoreId
@@ -925,7 +924,7 @@ ErrorHandler:
                                 End If
                             End If
                             If myInitialFolder IsNot Nothing Then
-                                i = 38
+                                myLineNumber = 38
                                 ' ExpandToFolder drops the first two characters, so the path must
                                 ' keep its leading "\\".
                                 ExpandToFolder(myInitialFolder.FolderPath)
@@ -940,7 +939,7 @@ ErrorHandler:
         End If
 
         'see if last chosen folder has been set; if so, set it to selected
-        i = 40
+        myLineNumber = 40
         ' Either path form works, because FindNodeAtPath strips a leading "\\".
         If m_lastFolderChosen <> "" Then
             WriteToLog("Last folder chosen: " & m_lastFolderChosen, MsgBoxStyle.OkCancel, "ShowIt")
@@ -954,19 +953,19 @@ ErrorHandler:
         End If
 
         'if no subfolders already chosen, default to Inbox
-        i = 42
+        myLineNumber = 42
         ' With nothing preselected, the default Inbox is shown bold. Its selection waits for
         ' Timer1_Tick.
         If m_folderList Is Nothing OrElse m_folderList.Count = 0 Then
             If m_defaultInboxNode Is Nothing Then
-                i = 44
+                myLineNumber = 44
                 m_defaultInboxNode = FindNodeAtPath(m_defaultInboxFullPath)
             End If
             WriteToLog("Inbox full path: " & m_defaultInboxFullPath, MsgBoxStyle.OkOnly, "ShowIt")
             If m_defaultInboxNode IsNot Nothing Then
-                i = 46
+                myLineNumber = 46
                 m_defaultInboxNode.EnsureVisible()
-                i = 48
+                myLineNumber = 48
                 m_defaultInboxNode.NodeFont = New System.Drawing.Font(TreeView1.Font, FontStyle.Bold)
                 m_SelectedNode = m_defaultInboxNode
                 WriteToLog("Ensuring Inbox Visible", MsgBoxStyle.OkOnly, "ShowIt")
@@ -976,7 +975,7 @@ ErrorHandler:
             WriteToLog("m_folderList IsNot Nothing: Count=" & CStr(m_folderList.Count), MsgBoxStyle.OkOnly, "ShowIt")
         End If
 
-        i = 50
+        myLineNumber = 50
         m_folderIndex = 0
         TreeView1.Sorted = True
 
@@ -986,8 +985,7 @@ ErrorHandler:
         Timer1.Start()
 
         ' Returns when OK or Cancel hides the form; only OK counts as a choice.
-        dr = ShowDialog()
-        ShowIt = (dr = System.Windows.Forms.DialogResult.OK)
+        ShowIt = (ShowDialog() = System.Windows.Forms.DialogResult.OK)
 
         Exit Function
 ' Any error here saves UseNativeOutlookPickFolders as 1, so later calls use the native picker.
@@ -995,7 +993,7 @@ ErrorHandler:
 ErrorHandler:
         ShowIt = False
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
-        YSUtil_MsgBox("Error occurred at line " & i & ".  Reason: " & Err.Description, , "frmChooseOutlookFolders.ChooseOutlookFolders")
+        YSUtil_MsgBox("Error occurred at line " & myLineNumber & ".  Reason: " & Err.Description, , "frmChooseOutlookFolders.ChooseOutlookFolders")
         YSUtil_MsgBox("More Information => Switching to using native Outlook folders", , "frmChooseOutlookFolders.ChooseOutlookFolders")
         SaveSetting(YSUtil_GetAppTitle(), m_engineSection, "UseNativeOutlookPickFolders", CStr(1))
         m_initializing = False
@@ -1228,7 +1226,7 @@ ErrorHandler:
         Dim previousName As String
         Dim parentEntryId As String = ""
 
-        Dim myNode2 As System.Windows.Forms.TreeNode = Nothing
+        Dim folderNode As System.Windows.Forms.TreeNode = Nothing
         Dim expandingNode As System.Windows.Forms.TreeNode = Nothing
         Dim myNextNode As System.Windows.Forms.TreeNode
         Dim myLineNumber As Integer = 2
@@ -1236,7 +1234,7 @@ ErrorHandler:
         Dim myRdoFolders As Redemption.RDOFolders
         Dim myMapiTable As Redemption.MAPITable
         Dim myRecords As Object
-        Dim myModuleName As String
+        Dim myLogMessage As String
 
         If parent_Renamed Is Nothing Then
             myLineNumber = 4
@@ -1277,8 +1275,8 @@ ErrorHandler:
         myMapiTable = myRdoFolders.MAPITable
 
         myLineNumber = 12
-        myModuleName = "Fetching folders from MAPI"
-        WriteToLog(myModuleName, MsgBoxStyle.OkOnly, "GetFolderNames")
+        myLogMessage = "Fetching folders from MAPI"
+        WriteToLog(myLogMessage, MsgBoxStyle.OkOnly, "GetFolderNames")
 
         myRecords = Nothing
 
@@ -1318,46 +1316,46 @@ ErrorHandler:
                 If folderName = previousName Then
                     previousName = folderName
                 Else
-                    myNode2 = Nothing
+                    folderNode = Nothing
                     ' myNode is set only when this call created a store node. Children then go
                     ' under it; otherwise they go under parent_Renamed.
                     If (Not myNode Is Nothing) Then
                         ' parentEntryId holds the previous row's ID. A repeated ID is only logged,
                         ' and the node is still added.
                         If folderEntryId = parentEntryId Then
-                            myModuleName = "ENTRYIds ARE NOT UNIQUE"
-                            WriteToLog(myModuleName, MsgBoxStyle.OkOnly, "GetFolderNames")
+                            myLogMessage = "ENTRYIds ARE NOT UNIQUE"
+                            WriteToLog(myLogMessage, MsgBoxStyle.OkOnly, "GetFolderNames")
                         End If
                         parentEntryId = folderEntryId
-                        myNode2 = myNode.Nodes.Add(folderEntryId, folderName, folderImage)
+                        folderNode = myNode.Nodes.Add(folderEntryId, folderName, folderImage)
                         myLineNumber = 22
-                        myNode2.Tag = folderStoreId
+                        folderNode.Tag = folderStoreId
                     Else
                         myLineNumber = 24
                         If folderEntryId = parentEntryId Then
-                            myModuleName = "ENTRYIDS ARE NOT UNIQUE"
-                            WriteToLog(myModuleName, MsgBoxStyle.OkOnly, "GetFolderNames")
+                            myLogMessage = "ENTRYIDS ARE NOT UNIQUE"
+                            WriteToLog(myLogMessage, MsgBoxStyle.OkOnly, "GetFolderNames")
                         End If
                         parentEntryId = folderEntryId
-                        myNode2 = parent_Renamed.Nodes.Add(folderEntryId, folderName, folderImage)
-                        myNode2.Tag = folderStoreId
+                        folderNode = parent_Renamed.Nodes.Add(folderEntryId, folderName, folderImage)
+                        folderNode.Tag = folderStoreId
                     End If
                     ' After initialization, setting Checked here raises BeforeCheck and AfterCheck
                     ' just as a user click does.
-                    If IsNodeInFolderList(myNode2.FullPath) Then
-                        myNode2.Checked = True
+                    If IsNodeInFolderList(folderNode.FullPath) Then
+                        folderNode.Checked = True
                     End If
                     ' The last checked node to be loaded becomes m_SelectedNode, which Timer1_Tick
                     ' selects.
-                    If myNode2.Checked Then
+                    If folderNode.Checked Then
                         m_ensureVisibleCalled = True
-                        myNode2.EnsureVisible()
-                        m_SelectedNode = myNode2
+                        folderNode.EnsureVisible()
+                        m_SelectedNode = folderNode
                     End If
 
                     myLineNumber = 18
                     If hasSubfolders Then
-                        myChildNode = myNode2.Nodes.Add("", m_expandingSubfoldersText, "TopLevelFolders")
+                        myChildNode = folderNode.Nodes.Add("", m_expandingSubfoldersText, "TopLevelFolders")
                     End If
 
                     'Check for default folders
@@ -1365,14 +1363,14 @@ ErrorHandler:
                         ' CompareEntryIDs matches different forms of the same ID; the store ID
                         ' must match exactly.
                         If m_rdoSession.CompareEntryIDs(folderEntryId, m_defaultInboxEntryId) And folderStoreId = m_defaultInboxStoreId Then
-                            m_defaultInboxNode = myNode2
+                            m_defaultInboxNode = folderNode
                         End If
                     End If
                 End If
                 previousName = folderName
                 myLineNumber = 20
                 myRecords.MoveNext()
-                myNode2 = Nothing
+                folderNode = Nothing
                 myChildNode = Nothing
             Next
 
@@ -1733,8 +1731,8 @@ ErrorHandler:
 
         Dim myNode As System.Windows.Forms.TreeNode
         Dim myCount As Integer
-        Dim myNode2 As System.Windows.Forms.TreeNode
-        Static numsThrough As Integer
+        Dim childNode As System.Windows.Forms.TreeNode
+        Static nestingDepth As Integer
 
         myNode = eventArgs.Node
 
@@ -1746,10 +1744,10 @@ ErrorHandler:
         ' during loading.
         If m_initializing Then Exit Sub
 
-        numsThrough = 1 + numsThrough
+        nestingDepth = 1 + nestingDepth
 
         If myNode.Checked Then
-            If numsThrough = 1 Then
+            If nestingDepth = 1 Then
                 WriteToLog("Modifiers: " & Control.ModifierKeys.ToString() & "; (Control = " & CStr(Keys.Control) & ")", MsgBoxStyle.OkOnly, "ChooseOutlookFolders5.AfterCheck")
                 If Control.ModifierKeys = Keys.Control Then
                     AddToSubfoldersWantedList(myNode.Text, myNode.Name, CStr(myNode.Tag))
@@ -1761,15 +1759,14 @@ ErrorHandler:
             ' child that was never expanded holds only the placeholder node, which gets checked
             ' too; its real subfolders still come in through the wanted list.
             If Control.ModifierKeys = Keys.Control Then
-                Dim k As Integer = myNode.Nodes.Count - 1
-                For myCount = 0 To k
-                    myNode2 = myNode.Nodes(myCount)
-                    myNode2.Checked = True
-                    myNode2 = Nothing
+                For myCount = 0 To myNode.Nodes.Count - 1
+                    childNode = myNode.Nodes(myCount)
+                    childNode.Checked = True
+                    childNode = Nothing
                 Next
             End If
         Else
-            If numsThrough = 1 Then
+            If nestingDepth = 1 Then
                 If Control.ModifierKeys = Keys.Control Then
                     RemoveFromSubfoldersWantedList(myNode.Text, myNode.Name, CStr(myNode.Tag))
                 Else
@@ -1777,21 +1774,20 @@ ErrorHandler:
                 End If
             End If
             If Control.ModifierKeys = Keys.Control Then
-                Dim k As Integer = myNode.Nodes.Count - 1
-                For myCount = 0 To k
-                    myNode2 = myNode.Nodes(myCount)
-                    myNode2.Checked = False
-                    myNode2 = Nothing
+                For myCount = 0 To myNode.Nodes.Count - 1
+                    childNode = myNode.Nodes(myCount)
+                    childNode.Checked = False
+                    childNode = Nothing
                 Next
             End If
         End If
 
-        numsThrough = -1 + numsThrough
+        nestingDepth = -1 + nestingDepth
 
         Exit Sub
 ErrorHandler:
         YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, , "ChooseOutlookFolders5.NodeCheck")
-        numsThrough = -1 + numsThrough
+        nestingDepth = -1 + nestingDepth
         Exit Sub
     End Sub
 
@@ -1832,7 +1828,7 @@ ErrorHandler:
         ' are keyed by the long-term ID. m_folderList must exist.
         On Error GoTo ErrorHandler
 
-        Dim c As CFolder
+        Dim myFolder As CFolder
         Dim longTermEntryId As String
 
         If folderEntryId.StartsWith("0") Then
@@ -1846,11 +1842,11 @@ ErrorHandler:
             Exit Sub
         End If
 
-        c = New CFolder
-        c.Name = folderName
-        c.EntryId = longTermEntryId
-        c.StoreId = folderStoreId
-        m_folderList.Add(longTermEntryId & ":" & folderStoreId, c)
+        myFolder = New CFolder
+        myFolder.Name = folderName
+        myFolder.EntryId = longTermEntryId
+        myFolder.StoreId = folderStoreId
+        m_folderList.Add(longTermEntryId & ":" & folderStoreId, myFolder)
 
         Exit Sub
 ErrorHandler:
@@ -1882,7 +1878,7 @@ ErrorHandler:
         ' multi-folder mode.
         On Error GoTo ErrorHandler
 
-        Dim c As CFolder
+        Dim myFolder As CFolder
         Dim longTermEntryId As String
 
         If folderEntryId.StartsWith("0") Then
@@ -1894,11 +1890,11 @@ ErrorHandler:
         If m_subfoldersWantedList.ContainsKey(folderEntryId & ":" & folderStoreId) Or _
            m_subfoldersWantedList.ContainsKey(longTermEntryId & ":" & folderStoreId) Then Exit Sub
 
-        c = New CFolder
-        c.Name = folderName
-        c.EntryId = longTermEntryId
-        c.StoreId = folderStoreId
-        m_subfoldersWantedList.Add(longTermEntryId & ":" & folderStoreId, c)
+        myFolder = New CFolder
+        myFolder.Name = folderName
+        myFolder.EntryId = longTermEntryId
+        myFolder.StoreId = folderStoreId
+        m_subfoldersWantedList.Add(longTermEntryId & ":" & folderStoreId, myFolder)
 
         Exit Sub
 ErrorHandler:
@@ -1969,7 +1965,6 @@ ErrorHandler:
         Dim c As Integer
         Dim myRdoFolder As Redemption.RDOFolder
         Dim myDesFolder As CFolder
-        Dim j As Integer
 
         myDesFolder = New CFolder
         myDesFolder.Name = rootFolder.Name
@@ -1980,9 +1975,8 @@ ErrorHandler:
         End If
         myDesFolder = Nothing
 
-        j = rootFolder.Folders.Count
         ' The RDO Folders collection is 1-based.
-        For c = 1 To j
+        For c = 1 To rootFolder.Folders.Count
             myRdoFolder = rootFolder.Folders.Item(c)
             myDesFolder = New CFolder
             myDesFolder.Name = myRdoFolder.Name
@@ -2012,12 +2006,12 @@ ErrorHandler:
     Private Function FindRecursive(ByVal givenPath As String, ByVal theNode As System.Windows.Forms.TreeNode) As System.Windows.Forms.TreeNode
 
         Dim searchFinished As Boolean
-        Dim sNode As System.Windows.Forms.TreeNode
+        Dim foundNode As System.Windows.Forms.TreeNode
         Dim thisNode As System.Windows.Forms.TreeNode
 
         If theNode.FullPath = givenPath Then
             searchFinished = True
-            sNode = theNode
+            foundNode = theNode
         Else
             If theNode.GetNodeCount(False) = 1 Then
                 If theNode.FirstNode.Text = m_expandingSubfoldersText Then
@@ -2030,21 +2024,21 @@ ErrorHandler:
             End If
             For Each thisNode In theNode.Nodes
                 If thisNode.FullPath = givenPath Then
-                    sNode = thisNode
+                    foundNode = thisNode
                     searchFinished = True
                     Exit For
                 Else
-                    sNode = FindRecursive(givenPath, thisNode)
-                    If sNode IsNot Nothing Then
+                    foundNode = FindRecursive(givenPath, thisNode)
+                    If foundNode IsNot Nothing Then
                         searchFinished = True
                         Exit For
                     End If
                 End If
             Next
-            If searchFinished = False Then sNode = Nothing
+            If searchFinished = False Then foundNode = Nothing
         End If
 
-        Return sNode
+        Return foundNode
 
     End Function
 
@@ -2055,24 +2049,24 @@ ErrorHandler:
 
         On Error GoTo ErrorHandler
 
-        Dim sNode As System.Windows.Forms.TreeNode
+        Dim foundNode As System.Windows.Forms.TreeNode
         Dim myNode As System.Windows.Forms.TreeNode
         Dim myPath As String
 
-        sNode = Nothing
+        foundNode = Nothing
         If givenPath.StartsWith("\\") Then
             myPath = givenPath.Substring(2)
         Else
             myPath = givenPath
         End If
         For Each myNode In TreeView1.Nodes
-            sNode = FindRecursive(myPath, myNode)
-            If sNode IsNot Nothing Then Return sNode
+            foundNode = FindRecursive(myPath, myNode)
+            If foundNode IsNot Nothing Then Return foundNode
         Next
-        Return sNode
+        Return foundNode
 ErrorHandler:
         YSUtil_MsgBox("Error occurred searching for '" & givenPath & "' .  Reason: " & Err.Description, , "FindNodeAtPath")
-        Return sNode
+        Return foundNode
     End Function
 
     ''' <summary>
@@ -2085,13 +2079,11 @@ ErrorHandler:
 
         Dim pathParts() As String
         Dim partCount As Integer
-        Dim mypPath As String
         Dim myNode As System.Windows.Forms.TreeNode = Nothing
         Dim myNextNode As System.Windows.Forms.TreeNode
         Dim myPathToTry As String = ""
 
-        mypPath = givenPath.Substring(2)
-        pathParts = Split(mypPath, "\")
+        pathParts = Split(givenPath.Substring(2), "\")
         For partCount = pathParts.GetLowerBound(0) To pathParts.GetUpperBound(0)
             If myPathToTry = "" Then
                 myPathToTry = pathParts(partCount)
