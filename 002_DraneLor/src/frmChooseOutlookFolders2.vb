@@ -56,18 +56,18 @@ Friend Class frmChooseOutlookFolders2
         ' Determine the horizontal resolution of this Window
         On Error GoTo L0
 
-        Dim lInchDivision As Integer
+        Dim pixels As Integer
         Dim myGraphics As Graphics
 
-        lInchDivision = 0
+        pixels = 0
 
         myGraphics = CreateGraphics()
         ' 1440 twips make one inch. For example, 350 twips at 96 DPI gives 350 * 96 / 1440 = 23.3,
         ' rounded to 23 pixels.
-        lInchDivision = CInt(Twips * myGraphics.DpiX / 1440.0!)
+        pixels = CInt(Twips * myGraphics.DpiX / 1440.0!)
         myGraphics.Dispose()
 
-        Return lInchDivision
+        Return pixels
 L0:
         Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok,
                        m_section & ".TwipsToPixelsX")
@@ -163,7 +163,7 @@ L0:
         Dim theFolder As CFolder
         Dim folderPath As String
         Dim myOutlookFolder As Outlook.MAPIFolder
-        Dim restoreFlushOutlookFolderCache As Boolean
+        Dim flushFolderCache As Boolean
         Dim inboxNode As TreeNode
         Dim clickedNode As TreeNode
         Dim subfoldersChecked As Boolean
@@ -188,9 +188,9 @@ L0:
             ' The flush setting acts once: it is read, then reset to False, so the tree is rebuilt
             ' only on the next showing. Otherwise the nodes loaded earlier are reused, since OK
             ' and Cancel only hide the form.
-            restoreFlushOutlookFolderCache = GetSetting(GetAppTitle(), m_section, "FlushOutlookFolderCache", "False")
+            flushFolderCache = GetSetting(GetAppTitle(), m_section, "FlushOutlookFolderCache", "False")
             SaveSetting(GetAppTitle(), m_section, "FlushOutlookFolderCache", CStr(False))
-            If restoreFlushOutlookFolderCache Then TreeView1.Nodes.Clear()
+            If flushFolderCache Then TreeView1.Nodes.Clear()
 
             TreeView1.ImageList = ImageList1
             ' m_masterLevel of 2 loads the stores and their top-level folders only.
@@ -312,38 +312,38 @@ L0:
     ''' <returns>CHECKBOX NODE</returns>
     Private Function WalkTheNodes(outlookFolderPath As String) As TreeNode
         ' find the TreeView node corresponding to the outlook folder path
-        Dim chosenRootNode As TreeNode = Nothing
+        Dim foundNode As TreeNode = Nothing
 
-        Dim ws() As String
+        Dim pathParts() As String
         ' FolderPath starts with "\\", so "\\Mailbox\Inbox\Sub" splits into "", "", "Mailbox",
         ' "Inbox", "Sub". Index 2 is the store's root name, matched against the top-level nodes.
         ' The rest is matched by name in FetchNode.
-        ws = outlookFolderPath.Split("\"c)
+        pathParts = outlookFolderPath.Split("\"c)
 
-        Dim clickedNode As TreeNode
-        Dim wsIndex As Integer = 2
+        Dim rootNode As TreeNode
+        Dim partIndex As Integer = 2
         Dim existingNode As Boolean = False
         For i As Integer = 0 To TreeView1.Nodes.Count - 1
-            clickedNode = TreeView1.Nodes(i)
-            If clickedNode.Text <> ws(wsIndex) Then
-                clickedNode = Nothing
+            rootNode = TreeView1.Nodes(i)
+            If rootNode.Text <> pathParts(partIndex) Then
+                rootNode = Nothing
                 Continue For
             End If
-            If wsIndex = UBound(ws) Then
-                chosenRootNode = clickedNode
+            If partIndex = UBound(pathParts) Then
+                foundNode = rootNode
                 existingNode = True
                 Exit For
             Else
-                chosenRootNode = FetchNode(ws, wsIndex + 1, clickedNode)
-                If chosenRootNode IsNot Nothing Then
+                foundNode = FetchNode(pathParts, partIndex + 1, rootNode)
+                If foundNode IsNot Nothing Then
                     existingNode = True
                     Exit For
                 End If
-                wsIndex += 1
+                partIndex += 1
             End If
-            clickedNode = Nothing
+            rootNode = Nothing
         Next
-        Return chosenRootNode
+        Return foundNode
     End Function
     ''' <param name="olFolders">outlook folder</param>
     ''' <param name="parent_Renamed">checkbox tree node</param>
@@ -545,33 +545,33 @@ L0:
     End Sub
     Private Sub TreeView1_AfterExpand(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.TreeViewEventArgs) Handles TreeView1.AfterExpand
         Dim Node As System.Windows.Forms.TreeNode = eventArgs.Node
-        Static expanded As Boolean = False
-        Dim clickedNode As TreeNode
+        Static sorting As Boolean = False
+        Dim childNode As TreeNode
         On Error GoTo L0
 
 
         ' The static flag is true only while Sort runs, so any expand event raised during sorting
         ' does nothing.
-        If Not expanded Then
+        If Not sorting Then
             ' Loads the grandchildren of the expanded node, up to two levels below it, so its
             ' children show an expand marker when they have subfolders of their own.
             m_masterLevel = CInt(ExtractLevel(CStr(Node.Tag))) + 2
             Dim OutlookFolder As Outlook.MAPIFolder = CType(m_nameSpace, Outlook._NameSpace).GetFolderFromID(Node.Name)
             If OutlookFolder.Folders.Count > 0 Then
-                clickedNode = Node.FirstNode
+                childNode = Node.FirstNode
                 ' Child nodes are paired with Outlook subfolders by display name, not by position.
                 ' The loop stops adding once the nodes run out, which can happen because folders
                 ' without an EntryID were never added as nodes.
                 For i As Integer = 1 To OutlookFolder.Folders.Count
-                    If clickedNode IsNot Nothing Then
-                        Dim outlookFolder2 As Outlook.Folders = OutlookFolder.Folders(clickedNode.Text).Folders()
-                        GetFolderNames(outlookFolder2, clickedNode)
-                        clickedNode = clickedNode.NextNode
+                    If childNode IsNot Nothing Then
+                        Dim childSubfolders As Outlook.Folders = OutlookFolder.Folders(childNode.Text).Folders()
+                        GetFolderNames(childSubfolders, childNode)
+                        childNode = childNode.NextNode
                     End If
                 Next
-                expanded = True
+                sorting = True
                 TreeView1.Sort()
-                expanded = False
+                sorting = False
             End If
             OutlookFolder = Nothing
         End If
@@ -592,19 +592,19 @@ L0:
     ''' </summary>
     Private Sub TreeView1_AfterCheck(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.TreeViewEventArgs) Handles TreeView1.AfterCheck
         Dim nde As System.Windows.Forms.TreeNode = eventArgs.Node
-        Static singleCheck As Integer
+        Static checkDepth As Integer
         Dim i As Integer
         Dim subNode As TreeNode
         On Error GoTo L0
 
-        singleCheck = singleCheck + 1
+        checkDepth = checkDepth + 1
         If nde.Checked Then
 
             'DESCRIPTION: Adds a subfolder to to treeviews's subfolders list collection.
 
 
             ' also need to add parent folders to main list
-            If singleCheck = 1 Then
+            If checkDepth = 1 Then
                 ' Only Ctrl on its own counts: the box goes to the subfolders-wanted list, which
                 ' is expanded into the full subtree after OK. A plain tick goes to the folder list
                 ' by itself.
@@ -629,7 +629,7 @@ L0:
         Else
             ' DESCRIPTION:  Remove a subfolder from treeviews's subfolders list collection.
 
-            If singleCheck = 1 Then
+            If checkDepth = 1 Then
                 If Control.ModifierKeys = Keys.Control Then
                     RemoveFromSubfoldersWantedList(nde.Text, nde.Name, ExtractStoreId(nde.Tag))
                 Else
@@ -647,12 +647,12 @@ L0:
                 Next i
             End If
         End If
-        singleCheck = singleCheck - 1
+        checkDepth = checkDepth - 1
         Exit Sub
 L0:
         Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxStyle.OkOnly,
                        "ChooseOutlookFolders.NodeCheck")
-        singleCheck = singleCheck - 1
+        checkDepth = checkDepth - 1
         Err.Clear()
     End Sub
     Private Sub AddToFolderList(ByVal folderName As String,
@@ -840,8 +840,8 @@ L0:
         subNode = startingFromNode.FirstNode
         Dim matchFound As Boolean = False
         While Not (subNode Is Nothing)
-            If subNode.Text = lookForFolderNames(lookForFolderNamesIndex) Then  ' <=> ws(wsIndex)
-                If UBound(lookForFolderNames) = lookForFolderNamesIndex Then    ' Then wsIndex = UBound(ws)
+            If subNode.Text = lookForFolderNames(lookForFolderNamesIndex) Then  ' <=> pathParts(partIndex)
+                If UBound(lookForFolderNames) = lookForFolderNamesIndex Then    ' Then partIndex = UBound(pathParts)
                     ' we've found the node
                     matchFound = True
                     FetchNode = subNode
@@ -851,7 +851,7 @@ L0:
                     If subNode.GetNodeCount(False) = 0 Then
                         Dim nodeEntryId As String
                         Dim nodeStoreId As String
-                        Dim nodeLevel As Integer
+                        Dim savedMasterLevel As Integer
                         nodeEntryId = subNode.Name
                         nodeStoreId = ExtractStoreId(CStr(subNode.Tag))
                         myOutlookFolder = GetOutlookFolder(nodeEntryId, nodeStoreId)
@@ -861,10 +861,10 @@ L0:
                                 ' node at level 2 the limit becomes 3, so its children are added
                                 ' at level 3 and their children are not. The old limit is restored
                                 ' afterwards.
-                                nodeLevel = m_masterLevel         ' save masterLevel so that we can restore it
+                                savedMasterLevel = m_masterLevel  ' save masterLevel so that we can restore it
                                 m_masterLevel = ExtractLevel(CStr(subNode.Tag)) + 1
                                 GetFolderNames(myOutlookFolder.Folders, subNode)
-                                m_masterLevel = nodeLevel         ' restore masterLevel
+                                m_masterLevel = savedMasterLevel  ' restore masterLevel
                             End If
                         End If
                         myOutlookFolder = Nothing
