@@ -386,7 +386,7 @@ L0:
         ' consider the process "enumerating outlook folders"
         For i = 1 To olFolders.Count
             errorLine = 8
-            OutlookFolder = CType(olFolders.Item(i), Outlook.MAPIFolder)
+            OutlookFolder = olFolders.Item(i)
             If Not (OutlookFolder Is Nothing) Then
                 'Let's see whether even trying to read the EntryID triggers an error if
                 'we are offline (EntryID is stored in the OST file)
@@ -510,7 +510,7 @@ L0:
             nodes = Nothing
             nodes = TreeView1.Nodes.Find(folderEntryId, True)
             If nodes.Length > 0 Then
-                foundNode = CType(nodes(0), TreeNode)
+                foundNode = nodes(0)
                 If foundNode IsNot Nothing Then
                     NodeExists = True
                     foundNode = Nothing
@@ -767,7 +767,6 @@ L0:
         On Error GoTo L0
         Dim childOutlookFolder As Outlook.MAPIFolder
         Dim childFolders As Outlook.Folders
-        Dim j As Integer
         Dim i As Integer
 
         Dim theFolder As New CFolder
@@ -778,8 +777,7 @@ L0:
         theFolder = Nothing
 
         childFolders = rootFolder.Folders
-        j = childFolders.Count
-        For i = 1 To j
+        For i = 1 To childFolders.Count
             childOutlookFolder = childFolders.Item(i)
 
 
