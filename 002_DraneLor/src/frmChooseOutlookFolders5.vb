@@ -541,15 +541,15 @@ PROC_ERR:
     ''' </summary>
     Private Function TwipsToPixelsX(Twips As Integer) As Integer
         On Error GoTo PROC_ERR
-        Dim nTwips As Integer = 0
+        Dim pixels As Integer = 0
         ' The DPI comes from this form's own device context.
         Dim localGraphics As Graphics = CreateGraphics()
 
-        nTwips = Twips * localGraphics.DpiX / 1440
+        pixels = Twips * localGraphics.DpiX / 1440
 
         localGraphics.Dispose()
 
-        Return nTwips
+        Return pixels
 PROC_ERR:
 
         YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, m_section & ".TwipsToPixelsX")
@@ -603,7 +603,7 @@ PROC_ERR:
         Dim I As Integer
         Dim myNode As System.Windows.Forms.TreeNode
 
-        Dim fExpanded As Boolean
+        Dim fCollapsed As Boolean
 
         theNode.Checked = False
 
@@ -613,15 +613,15 @@ PROC_ERR:
 
         For I = 1 To theNode.Nodes.Count
             myNode = theNode.Nodes.Item(I - 1)
-            fExpanded = False
+            fCollapsed = False
 
             If myNode.IsExpanded = False Then
-                fExpanded = True
+                fCollapsed = True
             End If
 
             UncheckNodeAndChildren(myNode)
 
-            If fExpanded Then
+            If fCollapsed Then
                  myNode.Collapse()
             End If
 
@@ -1212,7 +1212,7 @@ PROC_ERR:
         Dim myMRU As String
         Dim myNode As System.Windows.Forms.TreeNode
         Dim compareResult As Integer
-        Dim mySection As String
+        Dim appTitle As String
         Dim mruFolderName As String
         Dim mruEntryID As String
         Dim mruStoreId As String
@@ -1294,10 +1294,10 @@ PROC_ERR:
                             compareResult = 0
                             ' The search ends at the first empty slot. A hit leaves the order
                             ' unchanged; the entry is not moved to the top.
-                            mySection = CYSUtil.YSUtil_GetAppTitle()
+                            appTitle = CYSUtil.YSUtil_GetAppTitle()
                             'Try to find the path in the list
                             For I = 1 To 15
-                                mruFolderName = GetSetting(mySection, m_section, "MRUFolder" & _
+                                mruFolderName = GetSetting(appTitle, m_section, "MRUFolder" & _
                                                         I, "")
                                 If mruFolderName = "" Then
                                     Exit For
@@ -1320,26 +1320,26 @@ PROC_ERR:
 
                                 'The reason why it is 14 instead of 15 is because the 15th key doesn't get set to anything.
                                 For I = 14 To 1 Step -1
-                                    mruFolderName = GetSetting(mySection, m_section, "MRUFolder" & _
+                                    mruFolderName = GetSetting(appTitle, m_section, "MRUFolder" & _
                                                                I, "")
-                                    mruEntryID = GetSetting(mySection, m_section, "MRUEntryId" & _
+                                    mruEntryID = GetSetting(appTitle, m_section, "MRUEntryId" & _
                                                         I, "")
-                                    mruStoreId = GetSetting(mySection, m_section, "MRUStoreId" & _
+                                    mruStoreId = GetSetting(appTitle, m_section, "MRUStoreId" & _
                                                         I, "")
-                                    SaveSetting(mySection, m_section, "MRUFolder" & _
+                                    SaveSetting(appTitle, m_section, "MRUFolder" & _
                                                           (I + 1), mruFolderName)
-                                    SaveSetting(mySection, m_section, "MRUEntryId" & _
+                                    SaveSetting(appTitle, m_section, "MRUEntryId" & _
                                                           (I + 1), mruEntryID)
-                                    SaveSetting(mySection, m_section, "MRUStoreId" & _
+                                    SaveSetting(appTitle, m_section, "MRUStoreId" & _
                                                           (I + 1), mruStoreId)
                                 Next I
 
                                 ' Uses the IDs just refreshed from the folder, not the tree
                                 ' node's.
                                 myCFolder = m_folderList.Item(1)
-                                SaveSetting(mySection, m_section, "MRUFolder1", myMRU)
-                                SaveSetting(mySection, m_section, "MRUEntryId1", myCFolder.EntryId)
-                                SaveSetting(mySection, m_section, "MRUStoreId1", myCFolder.StoreId)
+                                SaveSetting(appTitle, m_section, "MRUFolder1", myMRU)
+                                SaveSetting(appTitle, m_section, "MRUEntryId1", myCFolder.EntryId)
+                                SaveSetting(appTitle, m_section, "MRUStoreId1", myCFolder.StoreId)
 
                                 myCFolder = Nothing
                             End If
@@ -1408,15 +1408,15 @@ PROC_ERR:
         Dim myRDOFolders As RDOFolders
         Dim myMAPITable As MAPITable
         Dim oRows As Object
-        Dim newOutlookFolderadd As String = ""
-        Dim folderFullpath As String
+        Dim lastAddedEntryId As String = ""
+        Dim folderFullName As String
         Dim folderEntryId As String
         Dim folderStoreId As String
         Dim folderDisplayName As String
         Dim folderDefaultItemType As String
         Dim hasSubfolders As String
         Dim folderImageStr As String
-        Dim myTmp As String
+        Dim previousFullName As String
         Dim myNode As System.Windows.Forms.TreeNode
         Dim I As Integer
 
@@ -1512,64 +1512,64 @@ PROC_ERR:
 
             WriteToLog("Adding " & oRows.RecordCount & " folders to the treeview", vbOKOnly, "GetFolderNames")
 
-            myTmp = ""
+            previousFullName = ""
 
             'Add all of the folders as children of this node (which I suppose are non inbox folders)
             For I = 1 To oRows.RecordCount
                 cLine = 16
                 ' Appending "" turns a Null field into an empty string instead of raising an
                 ' error.
-                folderFullpath = oRows.Fields("FullName").Value & ""
+                folderFullName = oRows.Fields("FullName").Value & ""
                 folderEntryId = oRows.Fields("EntryID").Value & ""
                 folderStoreId = oRows.Fields("StoreId").Value & ""
                 folderDefaultItemType = oRows.Fields("DefaultItemType").Value & ""
 
-                folderImageStr = GetContainerFolderImage(folderFullpath, folderDefaultItemType)
+                folderImageStr = GetContainerFolderImage(folderFullName, folderDefaultItemType)
 
                 hasSubfolders = oRows.Fields("HasSubfolders").Value & ""
 
-                Dim isSubFolder As Boolean = False
+                Dim hasChildFolders As Boolean = False
 
                 ' A Boolean value concatenated with "" reads "True" or "False", hence the string
                 ' comparison.
                 If hasSubfolders = "True" Then
-                    isSubFolder = True
+                    hasChildFolders = True
                 End If
 
                 cLine = 18
 
                 ' Only a row whose FullName equals the previous row's is skipped. This works only
                 ' because the ORDER BY keeps such rows together.
-                If folderFullpath = myTmp Then
+                If folderFullName = previousFullName Then
                     ' ignore duplicate folder
-                    myTmp = folderFullpath
+                    previousFullName = folderFullName
                 Else
                     myNewRDOFolder = Nothing
 
                     'Add the folder to the tree
                     If rootNode IsNot Nothing Then
-                        WriteToLog("Now Adding " & folderFullpath & " to " & myRDOFolder.FolderPath, MsgBoxStyle.OkOnly, "GetFolderNames")
+                        WriteToLog("Now Adding " & folderFullName & " to " & myRDOFolder.FolderPath, MsgBoxStyle.OkOnly, "GetFolderNames")
 
-                        If folderEntryId = newOutlookFolderadd Then
+                        If folderEntryId = lastAddedEntryId Then
                             WriteToLog("ENTRYIds ARE NOT UNIQUE", MsgBoxStyle.OkOnly, "GetFolderNames")
                         End If
 
-                        newOutlookFolderadd = folderEntryId
-                        newNode = rootNode.Nodes.Add(folderEntryId, folderFullpath, folderImageStr)
+                        lastAddedEntryId = folderEntryId
+                        newNode = rootNode.Nodes.Add(folderEntryId, folderFullName, folderImageStr)
                         cLine = 22
                         newNode.Tag = folderStoreId
                     Else
                         cLine = 24
 
-                        WriteToLog("Adding " & folderFullpath & " to " & myRDOFolder.FolderPath, MsgBoxStyle.OkOnly, "GetFolderNames")
+                        WriteToLog("Adding " & folderFullName & " to " & myRDOFolder.FolderPath, MsgBoxStyle.OkOnly, "GetFolderNames")
 
-                        If folderEntryId = newOutlookFolderadd Then
+                        If folderEntryId = lastAddedEntryId Then
                             WriteToLog("ENTRYIDS ARE NOT UNIQUE", MsgBoxStyle.OkOnly, "GetFolderNames")
                         End If
 
-                        newOutlookFolderadd = folderEntryId
+                        lastAddedEntryId = folderEntryId
 
-                        newNode = parent_Renamed.Nodes.Add(folderEntryId, folderFullpath, folderImageStr)
+                        newNode = parent_Renamed.Nodes.Add(folderEntryId, folderFullName, folderImageStr)
                         newNode.Tag = folderStoreId
                     End If
 
@@ -1586,7 +1586,7 @@ PROC_ERR:
 
                     cLine = 18
 
-                    If isSubFolder Then
+                    If hasChildFolders Then
                         myNode = newNode.Nodes.Add("", m_expandingSubfoldersText, "TopLevelFolders")
                     End If
 
@@ -1600,7 +1600,7 @@ PROC_ERR:
                     End If
                 End If
 
-                myTmp = folderFullpath 'So i can compare it next time to the previous one
+                previousFullName = folderFullName 'So i can compare it next time to the previous one
                 cLine = 20
 
                 oRows.MoveNext()
@@ -1728,12 +1728,12 @@ PROC_ERR:
         'The thought was ot delete the child, and then add all of the Folders,
         ' which is basically the same way the folder shows up in Outlook
 
-        Dim myNewRDOFolder As Redemption.RDOFolder
-        Dim myNewNode As System.Windows.Forms.TreeNode
+        Dim expandedFolder As Redemption.RDOFolder
+        Dim expandedNode As System.Windows.Forms.TreeNode
         Dim isChangingToExpandAll As Boolean
         Dim cLine As Integer
 
-        myNewNode = eventArgs.Node
+        expandedNode = eventArgs.Node
 
         On Error GoTo PROC_ERR
 
@@ -1742,14 +1742,14 @@ PROC_ERR:
 
         ' A node whose only child carries the placeholder text has not yet been read from MAPI.
         ' Any other node is already loaded, and expanding it only logs.
-        If myNewNode.GetNodeCount(False) = 1 Then
+        If expandedNode.GetNodeCount(False) = 1 Then
             'There is one subfolder
-            If myNewNode.FirstNode.Text = m_expandingSubfoldersText Then
+            If expandedNode.FirstNode.Text = m_expandingSubfoldersText Then
                 isChangingToExpandAll = True
             End If
         End If
 
-        WriteToLog("Inspecting " & myNewNode.FullPath & " with " & myNewNode.GetNodeCount(False) & " child subfolder(s); ExpandWanted: " & isChangingToExpandAll, vbOKOnly, "ChooseOutlookFolders.Expand")
+        WriteToLog("Inspecting " & expandedNode.FullPath & " with " & expandedNode.GetNodeCount(False) & " child subfolder(s); ExpandWanted: " & isChangingToExpandAll, vbOKOnly, "ChooseOutlookFolders.Expand")
 
         If isChangingToExpandAll Then
             cLine = 4
@@ -1760,32 +1760,32 @@ PROC_ERR:
             TreeView1.BeginUpdate()
 
             ' Remove the placeholder child
-            myNewNode.FirstNode.Remove()
+            expandedNode.FirstNode.Remove()
 
-            WriteToLog("Full folder text: \\" & myNewNode.FullPath, vbOKOnly, "ChooseOutlookFolders.Expand")
+            WriteToLog("Full folder text: \\" & expandedNode.FullPath, vbOKOnly, "ChooseOutlookFolders.Expand")
             cLine = 6
             ' GetRDOFolder tries the node's full path first.
-            myNewRDOFolder = Me.GetRDOFolder(myNewNode.Name, myNewNode.Tag, myNewNode.FullPath)
+            expandedFolder = Me.GetRDOFolder(expandedNode.Name, expandedNode.Tag, expandedNode.FullPath)
 
-            If myNewRDOFolder Is Nothing Then
+            If expandedFolder Is Nothing Then
                 WriteToLog("Error occurred: Could not find folder", vbOKOnly, "ChooseOutlookFolders.Expand")
             Else
-                WriteToLog("Expanding " & myNewRDOFolder.Name, vbOKOnly, "ChooseOutlookFolders.Expand")
+                WriteToLog("Expanding " & expandedFolder.Name, vbOKOnly, "ChooseOutlookFolders.Expand")
             End If
 
-            GetFolderNames(myNewRDOFolder, , myNewNode, False)
-            myNewRDOFolder = Nothing
+            GetFolderNames(expandedFolder, , expandedNode, False)
+            expandedFolder = Nothing
 
             WriteToLog("Modifiers: " & System.Windows.Forms.Control.ModifierKeys.ToString() & "; (Control = " & Keys.Control & ")", vbOKOnly, "ChooseOutlookFolders.Expand")
 
             ' Ctrl-expand uses ExpandAll, which raises AfterExpand for every descendant and loads
             ' each level below from MAPI.
             If Control.ModifierKeys = Keys.Control Then
-                myNewNode.ExpandAll()
+                expandedNode.ExpandAll()
             End If
 
             m_node = Nothing
-            m_node = myNewNode
+            m_node = expandedNode
 
             TreeView1.EndUpdate()
 
@@ -2032,12 +2032,12 @@ PROC_ERR:
         ' before this call returns. Only the outermost call (value 1) edits the folder lists;
         ' nested calls only pass the checkbox state down. Example: Ctrl-checking A with loaded
         ' children B and C puts only A in m_subfoldersWantedList, and B and C run at depth 2.
-        Static checkingNode As Integer
-        checkingNode += 1
+        Static checkDepth As Integer
+        checkDepth += 1
 
         If nodeChecked.Checked = True Then
             'means the node got checked
-            If checkingNode = 1 Then
+            If checkDepth = 1 Then
                 ' Only the first node triggers the check change.
                 ' All subsequent nodes get the new value automatically.
                 WriteToLog("Modifiers: " & System.Windows.Forms.Control.ModifierKeys.ToString() & "; (Control = " & Keys.Control & ")", vbOKOnly, "ChooseOutlookFolders5.AfterCheck")
@@ -2064,7 +2064,7 @@ PROC_ERR:
                 Next I
             End If
         Else
-            If checkingNode = 1 Then
+            If checkDepth = 1 Then
                 If Control.ModifierKeys = Keys.Control Then
                     RemoveFromSubfoldersWantedList(nodeChecked.Text, nodeChecked.Name, nodeChecked.Tag)
                 Else
@@ -2082,14 +2082,14 @@ PROC_ERR:
             End If
         End If
 
-        checkingNode -= 1
+        checkDepth -= 1
 
         Exit Sub
 
 PROC_ERR:
         YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, , _
             "ChooseOutlookFolders5.NodeCheck")
-        checkingNode -= 1
+        checkDepth -= 1
 
         Exit Sub
     End Sub
@@ -2129,20 +2129,20 @@ PROC_ERR:
         On Error GoTo PROC_ERR
 
         Dim myCFolder As CFolder
-        Dim shortTermEntryId As String
+        Dim longTermEntryId As String
 
         ' Holds the value returned by GetLongTermEntryId, or the given ID when that starts with
         ' "0".
         If folderEntryId.StartsWith("0") Then
-            shortTermEntryId = folderEntryId
+            longTermEntryId = folderEntryId
         Else
-            shortTermEntryId = GetLongTermEntryId(folderEntryId, folderStoreId)
+            longTermEntryId = GetLongTermEntryId(folderEntryId, folderStoreId)
         End If
 
         ' Collection.Add throws on a duplicate key, so both the given key and the adjusted key are
         ' checked. Key format: "entryId:storeId".
         If m_folderList.Contains(folderEntryId & ":" & folderStoreId) _
-            Or m_folderList.Contains(shortTermEntryId & ":" & folderStoreId) _
+            Or m_folderList.Contains(longTermEntryId & ":" & folderStoreId) _
         Then
             'the folder is already in the folder list
             Exit Sub
@@ -2150,9 +2150,9 @@ PROC_ERR:
 
         myCFolder = New CFolder
         myCFolder.Name = folderName
-        myCFolder.EntryId = shortTermEntryId
+        myCFolder.EntryId = longTermEntryId
         myCFolder.StoreId = folderStoreId
-        m_folderList.Add(Item:=myCFolder, key:=shortTermEntryId & ":" & folderStoreId)
+        m_folderList.Add(Item:=myCFolder, key:=longTermEntryId & ":" & folderStoreId)
 
         Exit Sub
 
@@ -2186,16 +2186,16 @@ PROC_ERR:
         On Error GoTo PROC_ERR
 
         Dim myCFolder As CFolder
-        Dim shortTermEntryId As String
+        Dim longTermEntryId As String
 
         If folderEntryId.StartsWith("0") Then
-            shortTermEntryId = folderEntryId
+            longTermEntryId = folderEntryId
         Else
-            shortTermEntryId = GetLongTermEntryId(folderEntryId, folderStoreId)
+            longTermEntryId = GetLongTermEntryId(folderEntryId, folderStoreId)
         End If
 
         If m_subfoldersWantedList.Contains(folderEntryId & ":" & folderStoreId) _
-            Or m_subfoldersWantedList.Contains(shortTermEntryId & ":" & folderStoreId) _
+            Or m_subfoldersWantedList.Contains(longTermEntryId & ":" & folderStoreId) _
         Then
             'the folder is already in the folder list
             Exit Sub
@@ -2203,10 +2203,10 @@ PROC_ERR:
 
         myCFolder = New CFolder
         myCFolder.Name = folderName
-        myCFolder.EntryId = shortTermEntryId
+        myCFolder.EntryId = longTermEntryId
         myCFolder.StoreId = folderStoreId
         m_subfoldersWantedList.Add(Item:=myCFolder, _
-            key:=shortTermEntryId & ":" & folderStoreId)
+            key:=longTermEntryId & ":" & folderStoreId)
 
         Exit Sub
 
@@ -2404,7 +2404,7 @@ PROC_ERR:
         Dim j As Integer
         Dim trimmedPath As System.String
         Dim nextpath As String
-        Dim rootParent As System.Windows.Forms.TreeNode
+        Dim parentNode As System.Windows.Forms.TreeNode
         Dim currentFolderNode As System.Windows.Forms.TreeNode
 
         'Chop off the leading backslashes
@@ -2425,10 +2425,10 @@ PROC_ERR:
             If currentFolderNode Is Nothing Then
                 currentFolderNode = FindNodeAtPath(nextpath)
             Else
-                rootParent = currentFolderNode
+                parentNode = currentFolderNode
                 currentFolderNode = Nothing
 
-                currentFolderNode = FindRecursive(nextpath, rootParent)
+                currentFolderNode = FindRecursive(nextpath, parentNode)
 
                 If Not (currentFolderNode Is Nothing) Then
                     currentFolderNode.ExpandAll()
