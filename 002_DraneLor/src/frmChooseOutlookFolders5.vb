@@ -693,7 +693,7 @@ PROC_ERR:
         m_node = Nothing
         ' m_node is also set by AfterExpand and ShowIt, and cmdNewFolder_Click uses it as the
         ' parent.
-        m_node = CType(e.Node, TreeNode)
+        m_node = e.Node
     End Sub
 
     Private Sub cmdNewFolder_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdNewFolder.Click
@@ -831,8 +831,6 @@ PROC_ERR:
         Dim myNode As System.Windows.Forms.TreeNode
         Dim I As Integer
         Dim fExpanded As Boolean
-        Dim folderEntryId As String
-        Dim folderStoreId As String
         Dim configValue As Integer
 
         Dim cLine As Integer
@@ -1029,11 +1027,9 @@ PROC_ERR:
                 If m_folderList.Count > 0 Then
                     cLine = 36
                     myCFolder = m_folderList.Item(1)
-                    folderEntryId = myCFolder.EntryId
-                    folderStoreId = myCFolder.StoreId
 
                     'Try to get the item from the parent's child collection
-                    myRDOFolder = GetRDOFolder(folderEntryId, folderStoreId)
+                    myRDOFolder = GetRDOFolder(myCFolder.EntryId, myCFolder.StoreId)
                     Dim olFolder As RDOFolder2
                     Dim strfolderPath As String
 
