@@ -254,12 +254,12 @@ errHandler:
     End Sub
     Private Function TwipsToPixelsX(ByVal Twips As Integer) As Integer
         On Error GoTo errHandler
-        Dim hPic As Integer = 0
+        Dim pixels As Integer = 0
         Dim g As Graphics = Me.CreateGraphics()
         ' For example, 1440 twips at 96 DPI gives 96 px, and 720 twips gives 48 px.
-        hPic = CInt(Twips * g.DpiX / 1440) 'logical inch = 1440 twips
+        pixels = CInt(Twips * g.DpiX / 1440) 'logical inch = 1440 twips
         g.Dispose()
-        Return hPic
+        Return pixels
 errHandler:
         YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, m_section & ".TwipsToPixelsX")
         YSUtil_MsgBox("Twips: " & Twips, MsgBoxResult.Ok, m_section & ".TwipsToPixelsX")
