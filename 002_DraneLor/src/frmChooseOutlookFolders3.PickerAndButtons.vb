@@ -289,8 +289,7 @@ errHandler:
             If rdoFolder Is Nothing Then
                 'This should be legitimate. A user might delete an MRU entry post
                 'adjustment to the MRU list.
-                Dim errText As String = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 216)
-                MsgBox(errText, vbOKOnly, m_friendlyName)
+                MsgBox(CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 216), vbOKOnly, m_friendlyName)
                 YSUtil_MsgBox("Error occurred.  Could not retrieve folder from MRU List: '" & eligibleFolder.Name & "'", MsgBoxResult.Ok, m_section & ".cmdSelectedFolderOK")
                 rdoFolder = Nothing
                 rdoSession = Nothing
