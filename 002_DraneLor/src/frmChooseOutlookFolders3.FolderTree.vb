@@ -11,7 +11,7 @@ Partial Public Class frmChooseOutlookFolders3
 
         Dim myRDOParentFolder As Redemption.RDOFolder
         Dim myRDONewFolder As Redemption.RDOFolder
-        Dim myNewFolder As frmNewOutlookFolder
+        Dim newFolderForm As frmNewOutlookFolder
 
         Dim entryID As String
         Dim imageName As String
@@ -20,23 +20,23 @@ Partial Public Class frmChooseOutlookFolders3
         Dim newFolderName As String
         Dim iLine As Integer = 2
         Dim result As System.Windows.Forms.DialogResult
-        Dim str As String
-        Dim str2 As String
+        Dim messageText As String
+        Dim messageTitle As String
         Dim msg As String
 
         ' A new folder needs a tree node that was recorded earlier and is still the selected node.
         ' Otherwise a message is shown and nothing is created.
         If m_node Is Nothing Then
-            str = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 228)
-            str2 = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 229)
-            MsgBox(str, , str2)
+            messageText = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 228)
+            messageTitle = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 229)
+            MsgBox(messageText, , messageTitle)
             Exit Sub
         End If
 
         If Not m_node.IsSelected Then
-            str = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 230)
-            str2 = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 229)
-            MsgBox(str, , str2)
+            messageText = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 230)
+            messageTitle = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 229)
+            MsgBox(messageText, , messageTitle)
             Exit Sub
         End If
 
@@ -58,32 +58,32 @@ Partial Public Class frmChooseOutlookFolders3
 
         If Not myRDOParentFolder Is Nothing Then
             'get user input
-            myNewFolder = New frmNewOutlookFolder
+            newFolderForm = New frmNewOutlookFolder
             If myRDOParentFolder.DefaultItemType = 1 Then
-                myNewFolder.FolderTypeName = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 231)
+                newFolderForm.FolderTypeName = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 231)
             ElseIf myRDOParentFolder.DefaultItemType = 2 Then
-                myNewFolder.FolderTypeName = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 232)
+                newFolderForm.FolderTypeName = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 232)
             ElseIf myRDOParentFolder.DefaultItemType = 4 Then
-                myNewFolder.FolderTypeName = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 233)
+                newFolderForm.FolderTypeName = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 233)
             ElseIf myRDOParentFolder.DefaultItemType = 0 Then
-                myNewFolder.FolderTypeName = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 234)
+                newFolderForm.FolderTypeName = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 234)
             ElseIf myRDOParentFolder.DefaultItemType = 5 Then
-                myNewFolder.FolderTypeName = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 235)
+                newFolderForm.FolderTypeName = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 235)
             ElseIf myRDOParentFolder.DefaultItemType = 6 Then
-                myNewFolder.FolderTypeName = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 236)
+                newFolderForm.FolderTypeName = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 236)
             ElseIf myRDOParentFolder.DefaultItemType = 3 Then
-                myNewFolder.FolderTypeName = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 237)
+                newFolderForm.FolderTypeName = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 237)
             Else
-                myNewFolder.FolderTypeName = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 234)
+                newFolderForm.FolderTypeName = CYSUtil.YSUtil_GetHelpForControl(m_langStrings, 234)
             End If
-            myNewFolder.LangStrings = m_langStrings
-            myNewFolder.FolderParentName = myRDOParentFolder.Name
+            newFolderForm.LangStrings = m_langStrings
+            newFolderForm.FolderParentName = myRDOParentFolder.Name
 
-            result = myNewFolder.ShowDialog()
+            result = newFolderForm.ShowDialog()
 
             If result = System.Windows.Forms.DialogResult.OK Then
                 'okay, try to add the new folder
-                newFolderName = myNewFolder.NewOutlookFolderName
+                newFolderName = newFolderForm.NewOutlookFolderName
 
                 msg = "New Folder Name to add: " & newFolderName
                 WriteToLog(msg, MsgBoxStyle.OkOnly, "NewFolder")
@@ -115,8 +115,8 @@ Partial Public Class frmChooseOutlookFolders3
                     myRDONewFolder = Nothing
 
                     iLine = 12
-                    str = "New folder created"
-                    WriteToLog(str, MsgBoxStyle.OkOnly, "NewFolder")
+                    messageText = "New folder created"
+                    WriteToLog(messageText, MsgBoxStyle.OkOnly, "NewFolder")
                 End If
 
 
@@ -267,16 +267,16 @@ vbErrorHandler:
                 m_folderList.Add(myFolder.EntryId & ":" & myFolder.StoreId, myFolder)
 
                 iLine = 388
-                Dim subFolder As CFolder = New CFolder
-                subFolder.Name = folderFullPath
-                subFolder.EntryId = myFolder.EntryId
-                subFolder.StoreId = myFolder.StoreId
+                Dim recentFolder As CFolder = New CFolder
+                recentFolder.Name = folderFullPath
+                recentFolder.EntryId = myFolder.EntryId
+                recentFolder.StoreId = myFolder.StoreId
 
                 Dim folders As CFolders = New CFolders
                 ' The chosen folder goes to the front of the saved recent-folders list. The list
                 ' is loaded first so that earlier entries are kept when it is saved.
                 folders.Load("")
-                folders.AddToFront(subFolder)
+                folders.AddToFront(recentFolder)
                 msg = "Adding " & folderFullPath & " to cache list"
                 WriteToLog(msg, MsgBoxStyle.OkOnly, "ChooseOutlookFolder3")
                 folders.Save("")
