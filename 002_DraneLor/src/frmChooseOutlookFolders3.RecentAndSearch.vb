@@ -616,12 +616,12 @@ ErrHandler:
         '----------------------------------------------------------------------------------------------------
         On Error GoTo ErrHandler
         Dim i As Integer
-        ' con records how far the load got. The error message reports it as the "line", so keep
+        ' iLine records how far the load got. The error message reports it as the "line", so keep
         ' the values distinct when adding steps.
-        Dim con As Integer
-        Dim wk As String
+        Dim iLine As Integer
+        Dim folderPath As String
 
-        con = 2
+        iLine = 2
 
         ' The previous recordset is closed before it is replaced, so a reload does not leave it
         ' open.
@@ -630,7 +630,7 @@ ErrHandler:
         End If
 
         m_recordset = Nothing
-        con = 4
+        iLine = 4
 
         ' When the file is missing, m_recordset stays Nothing, the listbox keeps its old items,
         ' and the function still returns True.
@@ -644,7 +644,7 @@ ErrHandler:
                 ' MSPersist opens a recordset that was saved as XML. It is static and read-only,
                 ' so the list can be filtered and counted but is never written back.
                 .Open(CYSUtil.YSUtil_GetAppDataFolder(False) & "\MyFolderList.xml", "Provider=MSPersist;", ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockReadOnly, -1)
-                con = 6
+                iLine = 6
                 ' Moving to the end and back leaves the cursor on the first record for the loop
                 ' below, which walks RecordCount rows with MoveNext. An empty list has no record
                 ' to move to.
@@ -652,25 +652,25 @@ ErrHandler:
                     .MoveLast()
                     .MoveFirst()
                 End If
-                con = 8
+                iLine = 8
 
                 'Fill the listbox with the data from the recordset:
                 lstSearchResults.Items.Clear()
 
                 For i = 1 To .RecordCount
-                    con = 10
+                    iLine = 10
                     'Correct single quote problem:
-                    wk = "" & .Fields("FolderPath").Value
+                    folderPath = "" & .Fields("FolderPath").Value
                     ' Stored paths carry a single quote as the literal text Chr$(39) and an
                     ' ampersand as &amp;. Both are turned back here for display. For example, a
                     ' stored Tom&amp;Jerry shows as Tom&Jerry.
-                    wk = Replace(wk, "Chr$(" & 39 & ")", "'")
+                    folderPath = Replace(folderPath, "Chr$(" & 39 & ")", "'")
                     'To handle Froogle (140)
-                    wk = Replace(wk, "&amp;", "&")
+                    folderPath = Replace(folderPath, "&amp;", "&")
 
-                    con = 12
-                    lstSearchResults.Items.Add(wk)
-                    con = 14
+                    iLine = 12
+                    lstSearchResults.Items.Add(folderPath)
+                    iLine = 14
                     .MoveNext()
                 Next
             End With
@@ -682,10 +682,10 @@ ErrHandler:
 
         Exit Function
 ErrHandler:
-        YSUtil_MsgBox("Error occurred at line " & con & ".  Reason: " & Err.Description, MsgBoxResult.Ok, m_section & ".LoadFolderList")
+        YSUtil_MsgBox("Error occurred at line " & iLine & ".  Reason: " & Err.Description, MsgBoxResult.Ok, m_section & ".LoadFolderList")
         ' A recordset whose Open failed was never opened. It is dropped, as closing it would fail
         ' the next load.
-        If con = 4 Then m_recordset = Nothing
+        If iLine = 4 Then m_recordset = Nothing
         Exit Function
     End Function
 

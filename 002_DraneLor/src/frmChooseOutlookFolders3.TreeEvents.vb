@@ -9,7 +9,7 @@ Partial Public Class frmChooseOutlookFolders3
 #End Region
 
     Private Sub TreeView1_AfterExpand(eventSender As Object, eventArgs As System.Windows.Forms.TreeViewEventArgs) Handles TreeView1.AfterExpand
-        Dim counter As Integer
+        Dim iLine As Integer
         Dim myNode As TreeNode
         Dim rdoFolder As RDO.RDOFolder
         Dim expandWanted As Boolean
@@ -19,8 +19,8 @@ Partial Public Class frmChooseOutlookFolders3
         'Create the child nodes
         On Error GoTo ErrHandler
 
-        ' counter marks how far the handler got and is reported in the error message.
-        counter = 2
+        ' iLine marks how far the handler got and is reported in the error message.
+        iLine = 2
         expandWanted = False
         ' Unloaded children are represented by a single placeholder node whose text is
         ' m_expandingSubfoldersText. Only a node holding exactly that one child is loaded here, so
@@ -33,13 +33,13 @@ Partial Public Class frmChooseOutlookFolders3
         End If
         WriteToLog("Inspecting " & myNode.FullPath & " with " & myNode.GetNodeCount(False) & " child subfolder(s); ExpandWanted: " & expandWanted, MsgBoxStyle.OkOnly, "ChooseOutlookFolders.Expand")
         If expandWanted Then
-            counter = 4
+            iLine = 4
             Cursor.Current = Cursors.WaitCursor
 
             TreeView1.BeginUpdate()
             myNode.FirstNode.Remove()
             WriteToLog("Full folder text: \\" & myNode.FullPath, MsgBoxStyle.OkOnly, "ChooseOutlookFolders.Expand")
-            counter = 6
+            iLine = 6
             rdoFolder = GetRDOFolder(myNode.Name, myNode.Tag, myNode.FullPath)
             If rdoFolder Is Nothing Then
                 WriteToLog("Error occurred: Could not find folder", MsgBoxStyle.OkOnly, "ChooseOutlookFolders.Expand")
@@ -67,7 +67,7 @@ Partial Public Class frmChooseOutlookFolders3
 ErrHandler:
         Cursor.Current = Cursors.Default
         TreeView1.EndUpdate()
-        Call YSUtil_MsgBox("Error occurred at line " & counter & ".  Reason: " & Err.Description, MsgBoxStyle.OkOnly, "ChooseOutlookFolders.Expand")
+        Call YSUtil_MsgBox("Error occurred at line " & iLine & ".  Reason: " & Err.Description, MsgBoxStyle.OkOnly, "ChooseOutlookFolders.Expand")
         Err.Clear()
     End Sub
 
@@ -547,7 +547,7 @@ ErrHandler:
     Private Function ExpandToFolder(givenPath As String) As Boolean
         Dim srcNode As TreeNode
         Dim folderNames() As String
-        Dim folderName As String
+        Dim strippedPath As String
         Dim i As Integer
         Dim fullPath As String
 
@@ -556,9 +556,9 @@ ErrHandler:
 
         ' givenPath must have at least two characters, the leading "\\" dropped here; this method
         ' has no error handler.
-        folderName = givenPath.Substring(2)
+        strippedPath = givenPath.Substring(2)
         'Split it up
-        folderNames = Split(folderName, "\")
+        folderNames = Split(strippedPath, "\")
         ' Builds the path one level at a time: "\\Mailbox\Inbox\Projects" gives "Mailbox", then
         ' "Mailbox\Inbox", then "Mailbox\Inbox\Projects". The first level is found in the whole
         ' tree, and each further level is searched only below the previous match. A miss makes the
