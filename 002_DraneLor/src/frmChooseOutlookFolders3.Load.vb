@@ -63,7 +63,7 @@ Partial Public Class frmChooseOutlookFolders3
         On Error GoTo ErrorHandler
         Dim rdoFolder As RDOFolder
         Dim folder As CFolder
-        Dim defaultInbox As TreeNode
+        Dim lastChosenNode As TreeNode
         Dim flushOutlookFolderCache As Boolean
         Dim entryId As String
         Dim storeId As String
@@ -72,7 +72,7 @@ Partial Public Class frmChooseOutlookFolders3
         Dim folderMRU As CFolder
         Dim lngRights As Integer
         Dim lngHistory As Integer
-        Dim lngTop As Integer
+        Dim savedBound As Integer
         Dim defaultFolder As Redemption.RDOFolder2
         Dim defaultContactsFolder As Redemption.RDOFolder2
 
@@ -94,7 +94,7 @@ Partial Public Class frmChooseOutlookFolders3
         ' here.
         m_initializing = True
 
-        defaultInbox = Nothing
+        lastChosenNode = Nothing
 
         m_pickedSelectedFolder = False
         m_cancelled = False
@@ -310,22 +310,22 @@ Partial Public Class frmChooseOutlookFolders3
 
         ' Only nonzero saved values are applied. A stored 0, or no stored value, keeps the
         ' designer position or size.
-        lngTop = GetSetting(GetAppTitle(), m_engineSection, "ChooseOutlookFoldersTop", 0)
+        savedBound = GetSetting(GetAppTitle(), m_engineSection, "ChooseOutlookFoldersTop", 0)
 
-        If (lngTop <> 0) Then
-            Me.Top = lngTop
+        If (savedBound <> 0) Then
+            Me.Top = savedBound
         End If
-        lngTop = GetSetting(GetAppTitle(), m_engineSection, "ChooseOutlookFoldersLeft", 0)
-        If (lngTop <> 0) Then
-            Me.Left = lngTop
+        savedBound = GetSetting(GetAppTitle(), m_engineSection, "ChooseOutlookFoldersLeft", 0)
+        If (savedBound <> 0) Then
+            Me.Left = savedBound
         End If
-        lngTop = GetSetting(GetAppTitle(), m_engineSection, "ChooseOutlookFoldersHeight", 0)
-        If (lngTop <> 0) Then
-            Me.Height = lngTop
+        savedBound = GetSetting(GetAppTitle(), m_engineSection, "ChooseOutlookFoldersHeight", 0)
+        If (savedBound <> 0) Then
+            Me.Height = savedBound
         End If
-        lngTop = GetSetting(GetAppTitle(), m_engineSection, "ChooseOutlookFoldersWidth", 0)
-        If (lngTop <> 0) Then
-            Me.Width = lngTop
+        savedBound = GetSetting(GetAppTitle(), m_engineSection, "ChooseOutlookFoldersWidth", 0)
+        If (savedBound <> 0) Then
+            Me.Width = savedBound
         End If
 
         line = 10
@@ -469,13 +469,13 @@ Partial Public Class frmChooseOutlookFolders3
         ' The last chosen folder is only scrolled into view. It is not selected or bolded.
         If (m_lastFolderChosen <> "") Then
             WriteToLog("Last folder chosen: " & m_lastFolderChosen, vbOKCancel, "ShowIt")
-            defaultInbox = FindNodeAtPath(m_lastFolderChosen)
-            If (defaultInbox IsNot Nothing) Then
-                defaultInbox.EnsureVisible()
+            lastChosenNode = FindNodeAtPath(m_lastFolderChosen)
+            If (lastChosenNode IsNot Nothing) Then
+                lastChosenNode.EnsureVisible()
             Else
                 WriteToLog("Warning: node not found", vbOKOnly, "ShowIt")
             End If
-            defaultInbox = Nothing
+            lastChosenNode = Nothing
         End If
 
         line = 42
