@@ -81,6 +81,7 @@ Partial Public Class frmChooseOutlookFolders3
         Dim line As Integer
         Dim selectedFolder As Redemption.RDOFolder2
         Dim folderPath As String
+        Dim appTitle As String
         Dim msg As String
 
         Dim idx As Integer
@@ -286,11 +287,11 @@ Partial Public Class frmChooseOutlookFolders3
 
         line = 9
 
-        folderPath = CYSUtil.YSUtil_GetAppTitle
+        appTitle = CYSUtil.YSUtil_GetAppTitle
 
         ' The same value sets the check box (0 unchecked, 1 checked, 2 indeterminate) and picks
         ' ShowRights or ShowLefts.
-        lngRights = GetSetting(folderPath, m_section, "ShowRightsWanted", 0)
+        lngRights = GetSetting(appTitle, m_section, "ShowRightsWanted", 0)
         Me.chkShowRights.CheckState = lngRights
         If (lngRights <> 0) Then
             ShowRights()
@@ -299,13 +300,13 @@ Partial Public Class frmChooseOutlookFolders3
             ShowLefts()
         End If
 
-        lngHistory = GetSetting(folderPath, m_section, "LoadRefreshWanted", 0)
+        lngHistory = GetSetting(appTitle, m_section, "LoadRefreshWanted", 0)
 
         ' Reloads when no recordset is held yet, or when a refresh was requested. The flag goes
         ' back to 0, so one request gives one reload.
         If (m_recordset Is Nothing) Or (lngHistory <> 0) Then
             LoadFolderList()
-            SaveSetting(folderPath, m_section, "LoadRefreshWanted", 0)
+            SaveSetting(appTitle, m_section, "LoadRefreshWanted", 0)
         End If
 
         ' Only nonzero saved values are applied. A stored 0, or no stored value, keeps the
