@@ -65,8 +65,6 @@ Partial Public Class frmChooseOutlookFolders3
         Dim folder As CFolder
         Dim lastChosenNode As TreeNode
         Dim flushOutlookFolderCache As Boolean
-        Dim entryId As String
-        Dim storeId As String
         Dim tabPage As C1.Win.C1Command.C1DockingTabPage
         Dim foldersMRU As CFolders
         Dim folderMRU As CFolder
@@ -429,10 +427,7 @@ Partial Public Class frmChooseOutlookFolders3
                     ' The first entry of the list, in the order it was filled.
                     folder = m_folderList.Values.First()
 
-                    entryId = folder.EntryId
-                    storeId = folder.StoreId
-
-                    rdoFolder = GetRDOFolder(entryId, storeId)
+                    rdoFolder = GetRDOFolder(folder.EntryId, folder.StoreId)
                     If (rdoFolder IsNot Nothing) Then
                         WriteToLog("FolderKind: " & rdoFolder.FolderKind.ToString(), vbOKOnly, "frmChooseOutlookFolders3.ShowIt")
                         ' A root folder, or a top-level one, falls back to the default Inbox so
