@@ -63,16 +63,14 @@ Partial Public Class frmChooseOutlookFolders3
         On Error GoTo ErrorHandler
         Dim rdoFolder As RDOFolder
         Dim folder As CFolder
-        Dim defaultInbox As TreeNode
+        Dim lastChosenNode As TreeNode
         Dim flushOutlookFolderCache As Boolean
-        Dim entryId As String
-        Dim storeId As String
         Dim tabPage As C1.Win.C1Command.C1DockingTabPage
         Dim foldersMRU As CFolders
         Dim folderMRU As CFolder
         Dim lngRights As Integer
         Dim lngHistory As Integer
-        Dim lngTop As Integer
+        Dim savedBound As Integer
         Dim defaultFolder As Redemption.RDOFolder2
         Dim defaultContactsFolder As Redemption.RDOFolder2
 
@@ -81,6 +79,7 @@ Partial Public Class frmChooseOutlookFolders3
         Dim line As Integer
         Dim selectedFolder As Redemption.RDOFolder2
         Dim folderPath As String
+        Dim appTitle As String
         Dim msg As String
 
         Dim idx As Integer
@@ -94,7 +93,7 @@ Partial Public Class frmChooseOutlookFolders3
         ' here.
         m_initializing = True
 
-        defaultInbox = Nothing
+        lastChosenNode = Nothing
 
         m_pickedSelectedFolder = False
         m_cancelled = False
@@ -286,11 +285,11 @@ Partial Public Class frmChooseOutlookFolders3
 
         line = 9
 
-        folderPath = CYSUtil.YSUtil_GetAppTitle
+        appTitle = CYSUtil.YSUtil_GetAppTitle
 
         ' The same value sets the check box (0 unchecked, 1 checked, 2 indeterminate) and picks
         ' ShowRights or ShowLefts.
-        lngRights = GetSetting(folderPath, m_section, "ShowRightsWanted", 0)
+        lngRights = GetSetting(appTitle, m_section, "ShowRightsWanted", 0)
         Me.chkShowRights.CheckState = lngRights
         If (lngRights <> 0) Then
             ShowRights()
@@ -299,33 +298,33 @@ Partial Public Class frmChooseOutlookFolders3
             ShowLefts()
         End If
 
-        lngHistory = GetSetting(folderPath, m_section, "LoadRefreshWanted", 0)
+        lngHistory = GetSetting(appTitle, m_section, "LoadRefreshWanted", 0)
 
         ' Reloads when no recordset is held yet, or when a refresh was requested. The flag goes
         ' back to 0, so one request gives one reload.
         If (m_recordset Is Nothing) Or (lngHistory <> 0) Then
             LoadFolderList()
-            SaveSetting(folderPath, m_section, "LoadRefreshWanted", 0)
+            SaveSetting(appTitle, m_section, "LoadRefreshWanted", 0)
         End If
 
         ' Only nonzero saved values are applied. A stored 0, or no stored value, keeps the
         ' designer position or size.
-        lngTop = GetSetting(GetAppTitle(), m_engineSection, "ChooseOutlookFoldersTop", 0)
+        savedBound = GetSetting(GetAppTitle(), m_engineSection, "ChooseOutlookFoldersTop", 0)
 
-        If (lngTop <> 0) Then
-            Me.Top = lngTop
+        If (savedBound <> 0) Then
+            Me.Top = savedBound
         End If
-        lngTop = GetSetting(GetAppTitle(), m_engineSection, "ChooseOutlookFoldersLeft", 0)
-        If (lngTop <> 0) Then
-            Me.Left = lngTop
+        savedBound = GetSetting(GetAppTitle(), m_engineSection, "ChooseOutlookFoldersLeft", 0)
+        If (savedBound <> 0) Then
+            Me.Left = savedBound
         End If
-        lngTop = GetSetting(GetAppTitle(), m_engineSection, "ChooseOutlookFoldersHeight", 0)
-        If (lngTop <> 0) Then
-            Me.Height = lngTop
+        savedBound = GetSetting(GetAppTitle(), m_engineSection, "ChooseOutlookFoldersHeight", 0)
+        If (savedBound <> 0) Then
+            Me.Height = savedBound
         End If
-        lngTop = GetSetting(GetAppTitle(), m_engineSection, "ChooseOutlookFoldersWidth", 0)
-        If (lngTop <> 0) Then
-            Me.Width = lngTop
+        savedBound = GetSetting(GetAppTitle(), m_engineSection, "ChooseOutlookFoldersWidth", 0)
+        If (savedBound <> 0) Then
+            Me.Width = savedBound
         End If
 
         line = 10
@@ -428,10 +427,7 @@ Partial Public Class frmChooseOutlookFolders3
                     ' The first entry of the list, in the order it was filled.
                     folder = m_folderList.Values.First()
 
-                    entryId = folder.EntryId
-                    storeId = folder.StoreId
-
-                    rdoFolder = GetRDOFolder(entryId, storeId)
+                    rdoFolder = GetRDOFolder(folder.EntryId, folder.StoreId)
                     If (rdoFolder IsNot Nothing) Then
                         WriteToLog("FolderKind: " & rdoFolder.FolderKind.ToString(), vbOKOnly, "frmChooseOutlookFolders3.ShowIt")
                         ' A root folder, or a top-level one, falls back to the default Inbox so
@@ -469,13 +465,13 @@ Partial Public Class frmChooseOutlookFolders3
         ' The last chosen folder is only scrolled into view. It is not selected or bolded.
         If (m_lastFolderChosen <> "") Then
             WriteToLog("Last folder chosen: " & m_lastFolderChosen, vbOKCancel, "ShowIt")
-            defaultInbox = FindNodeAtPath(m_lastFolderChosen)
-            If (defaultInbox IsNot Nothing) Then
-                defaultInbox.EnsureVisible()
+            lastChosenNode = FindNodeAtPath(m_lastFolderChosen)
+            If (lastChosenNode IsNot Nothing) Then
+                lastChosenNode.EnsureVisible()
             Else
                 WriteToLog("Warning: node not found", vbOKOnly, "ShowIt")
             End If
-            defaultInbox = Nothing
+            lastChosenNode = Nothing
         End If
 
         line = 42
