@@ -164,10 +164,10 @@ ErrHandler:
         On Error GoTo ErrHandler
         Dim i As Integer
         Dim compareValue As Integer
-        Dim s As String
+        Dim selectedPath As String
         Dim folderPath As String
 
-        Dim mruFolder As Redemption.RDOFolder2
+        Dim pickedFolder As Redemption.RDOFolder2
 
         ' Nothing is resolved or recorded when the email is being deleted.
         If Not m_deleted Then
@@ -184,50 +184,50 @@ ErrHandler:
                 ' through MAPIOBJECT instead of logging on again.
                 mySession = CreateObject("SSOutlook.SSRDOSession")
                 mySession.MAPIOBJECT = m_nameSpace.MAPIOBJECT
-                mruFolder = GetRDOFolder(mySession, folder.EntryId, folder.StoreId, "")
+                pickedFolder = GetRDOFolder(mySession, folder.EntryId, folder.StoreId, "")
 
-                If mruFolder Is Nothing Then
+                If pickedFolder Is Nothing Then
                     MsgBox(YSUtil_GetHelpForControl(m_langStrings, 216), , m_friendlyName)
                     YSUtil_MsgBox("Error occurred.  Could not retrieve folder from MRU List: '" & folder.Name & "'", MsgBoxResult.Ok, m_section & ".cmdSelectedFolderOK")
-                    mruFolder = Nothing
+                    pickedFolder = Nothing
                     mySession = Nothing
                     folder = Nothing
                     Exit Sub
                 End If
 
-                mruFolder = Nothing
+                pickedFolder = Nothing
                 mySession = Nothing
 
             Else
                 If Not m_cancelled Then
 
 
-                    s = lstSearchResults.SelectedItem
-                    ' With no item selected in the search list, s is empty and the folder list
+                    selectedPath = lstSearchResults.SelectedItem
+                    ' With no item selected in the search list, selectedPath is empty and the folder list
                     ' stays as it was.
-                    If s <> "" Then
+                    If selectedPath <> "" Then
                         Dim mySession As Redemption.RDOSession
                         mySession = CreateObject("SSOutlook.SSRDOSession")
                         mySession.MAPIOBJECT = m_nameSpace.MAPIOBJECT
 
-                        mruFolder = mySession.GetFolderFromPath(s)
-                        If Not mruFolder Is Nothing Then
+                        pickedFolder = mySession.GetFolderFromPath(selectedPath)
+                        If Not pickedFolder Is Nothing Then
                             ' A search pick replaces whatever was checked with exactly this one
                             ' folder.
                             m_folderList = Nothing
                             m_folderList = New Collection
                             Dim folder As New CFolder()
-                            folder.Name = mruFolder.Name
-                            folderPath = mruFolder.FolderPath
+                            folder.Name = pickedFolder.Name
+                            folderPath = pickedFolder.FolderPath
                             WriteToLog("myRDOFolder.FolderPath: " & folderPath, MsgBoxStyle.OkOnly, "cmdSelectedFolder_Click")
                             ' Only folderPath gets the leading "\\". The path that is logged,
-                            ' compared and saved always starts with it, while mruFolder.FolderPath
+                            ' compared and saved always starts with it, while pickedFolder.FolderPath
                             ' is left as returned.
-                            If VB.Left(mruFolder.FolderPath, 2) <> "\\" Then
-                                folderPath = "\\" & mruFolder.FolderPath
+                            If VB.Left(pickedFolder.FolderPath, 2) <> "\\" Then
+                                folderPath = "\\" & pickedFolder.FolderPath
                             End If
-                            folder.EntryId = mruFolder.EntryID
-                            folder.StoreId = mruFolder.StoreID
+                            folder.EntryId = pickedFolder.EntryID
+                            folder.StoreId = pickedFolder.StoreID
 
                             m_folderList.Add(folder)
                             folder = Nothing
@@ -238,19 +238,19 @@ ErrHandler:
                             m_pickedSelectedFolder = True
                         Else
                             MsgBox("Folder not found or permission not granted.  Please select another folder or choose Cancel and manually file this email.", , m_friendlyName)
-                            YSUtil_MsgBox("Error occurred.  Could not retrieve folder from path '" & s & "'", MsgBoxResult.Ok, m_section & ".cmdSelectedFolderOK")
-                            mruFolder = Nothing
+                            YSUtil_MsgBox("Error occurred.  Could not retrieve folder from path '" & selectedPath & "'", MsgBoxResult.Ok, m_section & ".cmdSelectedFolderOK")
+                            pickedFolder = Nothing
                             mySession = Nothing
                             Exit Sub
                         End If
-                        mruFolder = Nothing
+                        pickedFolder = Nothing
                         mySession = Nothing
                         If m_pickedSelectedFolder Then
 
                             Dim index As Integer
 
-                            Dim tmpStr As String
-                            Dim basename As String
+                            Dim mruFolderPath As String
+                            Dim mruEntryId As String
                             Dim foldername As String
                             Dim mru As CFolder
                             Dim appTitle As String
@@ -277,11 +277,11 @@ ErrHandler:
                                 ' afterwards slots 2..15 hold A..N and slot 1 is free for the new
                                 ' folder.
                                 For index = 14 To 1 Step -1
-                                    tmpStr = GetSetting(appTitle, m_section, "MRUFolder" & index, "")
-                                    basename = GetSetting(appTitle, m_section, "MRUEntryId" & index, "")
+                                    mruFolderPath = GetSetting(appTitle, m_section, "MRUFolder" & index, "")
+                                    mruEntryId = GetSetting(appTitle, m_section, "MRUEntryId" & index, "")
                                     foldername = GetSetting(appTitle, m_section, "MRUStoreId" & index, "")
-                                    SaveSetting(appTitle, m_section, "MRUFolder" & (index + 1), tmpStr)
-                                    SaveSetting(appTitle, m_section, "MRUEntryId" & (index + 1), basename)
+                                    SaveSetting(appTitle, m_section, "MRUFolder" & (index + 1), mruFolderPath)
+                                    SaveSetting(appTitle, m_section, "MRUEntryId" & (index + 1), mruEntryId)
                                     SaveSetting(appTitle, m_section, "MRUStoreId" & (index + 1), foldername)
                                 Next
 
