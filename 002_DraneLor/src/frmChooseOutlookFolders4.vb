@@ -99,17 +99,15 @@ Partial Public Class frmChooseOutlookFolders4
             ' AddToFolderList into a new collection, and every item must be a CFolder.
             m_folderList = Nothing
             m_folderList = New Collection
-            Dim coll As Collection = value
             Dim j As Integer
             Dim tmpFolder As CFolder
-            With coll
+            With value
                 For j = 1 To .Count
                     tmpFolder = .Item(j)
                     AddToFolderList(tmpFolder.Name, tmpFolder.EntryId, tmpFolder.StoreId)
                 Next j
             End With
             value = Nothing
-            coll = Nothing
 
         End Set
 
