@@ -332,7 +332,7 @@ ShowIt_Error:
 
         Dim rdoMyFolder As Redemption.RDOFolder
         Dim strLine As Integer
-        Dim currentInboxNodeFound As Boolean
+        Dim isDefaultStore As Boolean
         strLine = 2
         rdoMyFolder = Nothing
 
@@ -344,9 +344,9 @@ ShowIt_Error:
             strLine = 6
             ' The store's Default flag is passed down, so the current-inbox marking can apply only
             ' within the default store.
-            currentInboxNodeFound = myRDOStore.Default
+            isDefaultStore = myRDOStore.Default
             strLine = 8
-            GetFolderNames(rdoMyFolder, myRDOStore.Name, Nothing, currentInboxNodeFound)
+            GetFolderNames(rdoMyFolder, myRDOStore.Name, Nothing, isDefaultStore)
             strLine = 10
             rdoMyFolder = Nothing
         End If
