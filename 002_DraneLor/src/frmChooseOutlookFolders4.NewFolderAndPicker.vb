@@ -153,23 +153,23 @@ ProcError:
         Dim iFolders As Integer
         Dim sEntry As String
         Dim wrkString As String
-        Dim sFolder As Outlook.MAPIFolder
+        Dim pickedFolder As Outlook.MAPIFolder
         Dim i As Integer
 
         ' Single-selection mode uses Outlook's own picker. A Nothing result means the user
         ' cancelled.
         If (m_singleFolderOnly = True) Then
-            sFolder = m_nameSpace.PickFolder()
-            If (sFolder IsNot Nothing) Then
+            pickedFolder = m_nameSpace.PickFolder()
+            If (pickedFolder IsNot Nothing) Then
 
                 ' The old list is replaced only after a folder was chosen.
                 m_folderList = Nothing
                 m_folderList = New Collection
 
                 folder = New CFolder
-                folder.Name = sFolder.Name
-                folder.EntryId = sFolder.EntryID
-                folder.StoreId = sFolder.StoreID
+                folder.Name = pickedFolder.Name
+                folder.EntryId = pickedFolder.EntryID
+                folder.StoreId = pickedFolder.StoreID
                 m_folderList.Add(folder)
                 folder = Nothing
                 NativePickFolder = True
