@@ -11,7 +11,7 @@ Partial Public Class frmChooseOutlookFolders4
                                          Optional ByRef storeName As String = "", Optional ByRef parent_Renamed As TreeNode = Nothing, Optional expandIt As Boolean = False)
         On Error GoTo ErrorHandler
         Dim rootNode As TreeNode = Nothing
-        Dim folder As TreeNode = Nothing
+        Dim folderNode As TreeNode = Nothing
         Dim parentNode As TreeNode
         Dim tempNode As TreeNode
         Dim myFolder As Redemption.RDOFolder
@@ -23,7 +23,7 @@ Partial Public Class frmChooseOutlookFolders4
         Dim storeId As String
         Dim folderType As String
         Dim hasSubfoldersText As String
-        Dim lastNodeAdded As String = ""
+        Dim lastEntryIdAdded As String = ""
         Dim hasSubfolders As Boolean
         Dim imageKey As String
         Dim previousNode As TreeNode = Nothing
@@ -92,7 +92,7 @@ Partial Public Class frmChooseOutlookFolders4
         If Not allFolders Is Nothing Then
             lineNumber = 14
             WriteToLog("Adding " & allFolders.RecordCount & " folders to the treeview", vbOKOnly, "GetFolderNames")
-            Dim folderThatWeResumeFrom As String = ""
+            Dim previousFolderName As String = ""
             ' Each pass reads the current row and ends with MoveNext. An error inside the loop
             ' jumps to ErrorHandler, which ends the sub, so the rows after it are not added.
             For row As Integer = 1 To allFolders.RecordCount
@@ -115,48 +115,48 @@ Partial Public Class frmChooseOutlookFolders4
                 lineNumber = 18
                 ' A row whose FullName equals the previous row's is not added, so same-named
                 ' folders that sort next to each other appear only once.
-                If folderName = folderThatWeResumeFrom Then
+                If folderName = previousFolderName Then
                     'We've already added this one
-                    folderThatWeResumeFrom = folderName    'keep this folder name as a remembered folder name for the next one
+                    previousFolderName = folderName    'keep this folder name as a remembered folder name for the next one
                 Else
                     myFolder = Nothing
                     If Not (rootNode Is Nothing) Then
                         'Using R.GetFolderNames start on this folder
                         WriteToLog("Now Adding " & folderName & " to " & myBaseRDOParentFolder2.FolderPath, vbOKOnly, "GetFolderNames")
                         ' look before we leap
-                        If entryID = lastNodeAdded Then
+                        If entryID = lastEntryIdAdded Then
                             WriteToLog("ENTRYIds ARE NOT UNIQUE", vbOKOnly, "GetFolderNames")
                         End If
-                        lastNodeAdded = entryID
+                        lastEntryIdAdded = entryID
                         ' Node key is the EntryID, Text is the folder name and Tag is the StoreID.
                         ' TreeView1_AfterCheck reads them back as Name, Text and Tag.
-                        folder = rootNode.Nodes.Add(entryID, folderName, imageKey)
+                        folderNode = rootNode.Nodes.Add(entryID, folderName, imageKey)
                         lineNumber = 22
-                        folder.Tag = storeId
+                        folderNode.Tag = storeId
                     Else
                         'Using R.GetFolderNames start on this folder
                         lineNumber = 24
                         WriteToLog("Adding " & folderName & " to " & myBaseRDOParentFolder2.FolderPath, vbOKOnly, "GetFolderNames")
                         ' look before we leap
-                        If entryID = lastNodeAdded Then
+                        If entryID = lastEntryIdAdded Then
                             WriteToLog("ENTRYIDS ARE NOT UNIQUE", vbOKOnly, "GetFolderNames")
                         End If
-                        lastNodeAdded = entryID
-                        folder = parent_Renamed.Nodes.Add(entryID, folderName, imageKey)
-                        folder.Tag = storeId
+                        lastEntryIdAdded = entryID
+                        folderNode = parent_Renamed.Nodes.Add(entryID, folderName, imageKey)
+                        folderNode.Tag = storeId
                     End If
                     'Check the node if it is supposed to be checked
-                    folder.Checked = IsNodeInFolderList(folder.FullPath)
-                    If folder.Checked Then
+                    folderNode.Checked = IsNodeInFolderList(folderNode.FullPath)
+                    If folderNode.Checked Then
                         m_ensureVisibleCalled = True
-                        folder.EnsureVisible()
+                        folderNode.EnsureVisible()
                     End If
                     lineNumber = 18
                     'Add a dummy node if this node has subfolders (in which case gets included in the "+" sign)
                     If hasSubfolders Then
                         ' The placeholder's text is what TreeView1_AfterExpand and FindRecursive
                         ' look for to tell an unloaded branch.
-                        tempNode = folder.Nodes.Add("", m_expandingSubfoldersText, "TopLevelFolders")
+                        tempNode = folderNode.Nodes.Add("", m_expandingSubfoldersText, "TopLevelFolders")
                     End If
 
                     'See if this is the user's default inbox - if so, then make it the root node
@@ -165,19 +165,19 @@ Partial Public Class frmChooseOutlookFolders4
                         ' different entry ID strings. Store IDs are compared as plain text. Only
                         ' the first match is kept.
                         If session.CompareEntryIDs(entryID, m_defaultInboxEntryId) And storeId = m_defaultInboxStoreId Then
-                            m_defaultInboxNode = folder
+                            m_defaultInboxNode = folderNode
                         End If
                     End If
 
                 End If
 
                 'Keep track of last folder name, in case we need to resume in the case of an error within the loop
-                folderThatWeResumeFrom = folderName
+                previousFolderName = folderName
 
                 lineNumber = 20
                 allFolders.MoveNext()
 
-                folder = Nothing
+                folderNode = Nothing
                 tempNode = Nothing
             Next row
             WriteToLog("Finished adding " & allFolders.RecordCount & " folders to the treeview", vbOKOnly, "GetFolderNames")
@@ -222,15 +222,15 @@ ErrorHandler:
         ' With no folder list given (ShowIt then shows the Inbox in bold), no folder is ticked.
         If m_folderList Is Nothing Then Return True
         Dim X As Integer
-        Dim m_folderRDO2 As Redemption.RDOFolder2
-        Dim m_folderRDO As Redemption.RDOFolder
+        Dim rdoFolder2 As Redemption.RDOFolder2
+        Dim rdoFolder As Redemption.RDOFolder
         Dim folder As CFolder
         'Create a list of FullPaths from the m_folderList collection (generated when user clicked Properties button)
         For X = 1 To m_folderList.Count
             folder = m_folderList(X)
-            m_folderRDO = GetRDOFolder(myRDOSession, folder.EntryId, folder.StoreId, "")
-            m_folderRDO2 = CType(m_folderRDO, Redemption.RDOFolder2)
-            If Not m_folderRDO2 Is Nothing Then m_folderListFullPaths.Add(m_folderRDO2.FolderPath)
+            rdoFolder = GetRDOFolder(myRDOSession, folder.EntryId, folder.StoreId, "")
+            rdoFolder2 = CType(rdoFolder, Redemption.RDOFolder2)
+            If Not rdoFolder2 Is Nothing Then m_folderListFullPaths.Add(rdoFolder2.FolderPath)
         Next
         Return True
 
@@ -516,21 +516,21 @@ ErrorHandler:
         AddToFolderList(rootFolder.Name, rootFolder.EntryID, rootFolder.StoreID)
         Dim X As Integer
         Dim nFolderCount As Integer
-        Dim folderFolder As Redemption.RDOFolder
+        Dim subfolder As Redemption.RDOFolder
         Dim childFolder As CFolder
 
         nFolderCount = rootFolder.Folders.Count
         For X = 1 To nFolderCount
-            folderFolder = rootFolder.Folders.Item(X)
-            AddToFolderList(folderFolder.Name, folderFolder.EntryID, folderFolder.StoreID)
-            If Not folderFolder.Folders Is Nothing Then
-                If folderFolder.Folders.Count > 0 Then
-                    EnumerateAllChildrenIntoList(folderFolder)
+            subfolder = rootFolder.Folders.Item(X)
+            AddToFolderList(subfolder.Name, subfolder.EntryID, subfolder.StoreID)
+            If Not subfolder.Folders Is Nothing Then
+                If subfolder.Folders.Count > 0 Then
+                    EnumerateAllChildrenIntoList(subfolder)
                 End If
             End If
 
             childFolder = Nothing
-            folderFolder = Nothing
+            subfolder = Nothing
         Next
 
 ' An error ends the walk where it stands, and whatever was added until then stays in the list.
@@ -554,12 +554,12 @@ ErrorHandler:
                 End If
             End If
 
-            For Each tempNode As TreeNode In theNode.Nodes
-                If tempNode.FullPath = givenPath Then
-                    treeNodeFound = tempNode
+            For Each childNode As TreeNode In theNode.Nodes
+                If childNode.FullPath = givenPath Then
+                    treeNodeFound = childNode
                     Exit For
                 Else
-                    treeNodeFound = FindRecursive(givenPath, tempNode)
+                    treeNodeFound = FindRecursive(givenPath, childNode)
                     If Not treeNodeFound Is Nothing Then Exit For
                 End If
             Next
@@ -571,17 +571,17 @@ ErrorHandler:
         On Error GoTo ErrorHandler
         'NOTE:  This relies on the fact that we have already expanded all the folders that we want to search
         'through, to find the folder(s) with the custom name.
-        Dim strStartNode As String
+        Dim nodePath As String
 
         ' TreeNode.FullPath has no leading "\\", so it is removed to compare against RDO-style
         ' paths. Returns Nothing when no node matches.
         If givenPath.StartsWith("\\") Then
-            strStartNode = givenPath.Substring(2)
+            nodePath = givenPath.Substring(2)
         Else
-            strStartNode = givenPath
+            nodePath = givenPath
         End If
         For Each theNode As TreeNode In TreeView1.Nodes
-            FindNodeAtPath = FindRecursive(strStartNode, theNode)
+            FindNodeAtPath = FindRecursive(nodePath, theNode)
             If Not FindNodeAtPath Is Nothing Then
                 Exit Function
             End If
