@@ -597,7 +597,6 @@ ErrorHandler:
         'through, to find the folder(s) with the custom name.
         Dim partialPath As String
         Dim theFolders() As String
-        Dim currentFolder As String
         Dim X As Integer
         Dim matchingNode As TreeNode = Nothing
         Dim currentMatchingNode As TreeNode
@@ -605,8 +604,7 @@ ErrorHandler:
         partialPath = ""
         ' givenPath must start with "\\". Example: "\\Mailbox\Inbox\Projects" is looked up as
         ' "Mailbox", then "Mailbox\Inbox", then "Mailbox\Inbox\Projects".
-        currentFolder = givenPath.Substring(2)
-        theFolders = Split(currentFolder, "\")
+        theFolders = Split(givenPath.Substring(2), "\")
         For X = theFolders.GetLowerBound(0) To theFolders.GetUpperBound(0)
             If partialPath = "" Then
                 partialPath = theFolders(X)
