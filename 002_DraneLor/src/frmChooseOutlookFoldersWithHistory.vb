@@ -476,10 +476,10 @@ ErrHandler:
                 If m_pickedSelectedFolder Then
                     YSAppTitle = CYSUtil.YSUtil_GetAppTitle()
                     For index = 1 To 20
-                        Dim myString As String = GetSetting(YSAppTitle, Globals_Renamed.m_section, "MRUFolder" & CStr(index), "")
-                        If myString = "" Then Exit For
-                        WriteToLog("Comparing " & myFullFolderPath & " and " & myString, , "ChooseOutlookFolder")
-                        foundCount = CYSUtil.YSUtil_Compare(myFullFolderPath, myString)
+                        Dim mruFolderPath As String = GetSetting(YSAppTitle, Globals_Renamed.m_section, "MRUFolder" & CStr(index), "")
+                        If mruFolderPath = "" Then Exit For
+                        WriteToLog("Comparing " & myFullFolderPath & " and " & mruFolderPath, , "ChooseOutlookFolder")
+                        foundCount = CYSUtil.YSUtil_Compare(myFullFolderPath, mruFolderPath)
                         If foundCount Then
                             WriteToLog("Found it in the list", , "ChooseOutlookFolder")
                             Exit For
@@ -491,12 +491,12 @@ ErrHandler:
                         ' overwritten. Example: with 1=X and 2=Y, adding Z leaves 1=Z, 2=X, 3=Y.
                         ' Slot 20 moves into slot 21, which the 1..20 scans never read.
                         For index = 20 To 1 Step -1
-                            Dim myString1 As String = GetSetting(YSAppTitle, Globals_Renamed.m_section, "MRUFolder" & CStr(index), "")
-                            Dim myString2 As String = GetSetting(YSAppTitle, Globals_Renamed.m_section, "MRUEntryId" & CStr(index), "")
-                            Dim myString3 As String = GetSetting(YSAppTitle, Globals_Renamed.m_section, "MRUStoreId" & CStr(index), "")
-                            SaveSetting(YSAppTitle, Globals_Renamed.m_section, "MRUFolder" & CStr(index + 1), myString1)
-                            SaveSetting(YSAppTitle, Globals_Renamed.m_section, "MRUEntryId" & CStr(index + 1), myString2)
-                            SaveSetting(YSAppTitle, Globals_Renamed.m_section, "MRUStoreId" & CStr(index + 1), myString3)
+                            Dim mruFolderPath As String = GetSetting(YSAppTitle, Globals_Renamed.m_section, "MRUFolder" & CStr(index), "")
+                            Dim mruEntryId As String = GetSetting(YSAppTitle, Globals_Renamed.m_section, "MRUEntryId" & CStr(index), "")
+                            Dim mruStoreId As String = GetSetting(YSAppTitle, Globals_Renamed.m_section, "MRUStoreId" & CStr(index), "")
+                            SaveSetting(YSAppTitle, Globals_Renamed.m_section, "MRUFolder" & CStr(index + 1), mruFolderPath)
+                            SaveSetting(YSAppTitle, Globals_Renamed.m_section, "MRUEntryId" & CStr(index + 1), mruEntryId)
+                            SaveSetting(YSAppTitle, Globals_Renamed.m_section, "MRUStoreId" & CStr(index + 1), mruStoreId)
                         Next
                         myFolder = m_folderList.Values.First()
                         SaveSetting(YSAppTitle, Globals_Renamed.m_section, "MRUFolder1", myFullFolderPath)
@@ -738,7 +738,7 @@ ErrHandler:
         Dim itemCount As Integer
         Dim index As Integer
         Dim storeName As String
-        Dim checkStoreFolders As Boolean
+        Dim flushFolderCache As Boolean
         Dim line As Integer = 2
         m_initializing = True
         Dim myNode As System.Windows.Forms.TreeNode = Nothing
@@ -828,9 +828,9 @@ ErrHandler:
         line = 18
         ' The flush flag is read and reset right away, so one request clears the tree on only the
         ' next showing.
-        checkStoreFolders = GetSetting(CYSUtil.YSUtil_GetAppTitle(), m_engineSection, "FlushOutlookFolderCache", False)
+        flushFolderCache = GetSetting(CYSUtil.YSUtil_GetAppTitle(), m_engineSection, "FlushOutlookFolderCache", False)
         SaveSetting(CYSUtil.YSUtil_GetAppTitle(), m_engineSection, "FlushOutlookFolderCache", False)
-        If checkStoreFolders Then
+        If flushFolderCache Then
             ' The store loop below runs only when the tree is empty, so clearing it forces a full
             ' reload.
             TreeView1.Nodes.Clear()
@@ -1006,10 +1006,10 @@ ErrHandler:
         myRDOFolder = myRDOStore.IPMRootFolder
         If myRDOFolder Is Nothing = False Then
             currentLine = 6
-            Dim checkStoreFolders As Boolean = myRDOStore.Default
+            Dim isDefaultStore As Boolean = myRDOStore.Default
             'Check to see if we want to Check the Store level folders
             currentLine = 8
-            GetFolderNames(myRDOFolder, myRDOStore.Name, , checkStoreFolders)
+            GetFolderNames(myRDOFolder, myRDOStore.Name, , isDefaultStore)
             currentLine = 10
             myRDOFolder = Nothing
         End If
@@ -1033,9 +1033,9 @@ ErrHandler:
         Dim myFolder As CFolder
         Dim index As Integer
         Dim foundCount As Integer
-        Dim myTempString As String
-        Dim myTempString2 As String
-        Dim myTempString3 As String
+        Dim mruFolderPath As String
+        Dim mruEntryId As String
+        Dim mruStoreId As String
         Dim myTempString4 As String
         Dim myFullFolderPath As String = ""
         Dim myTreeNode As System.Windows.Forms.TreeNode = Nothing
@@ -1095,10 +1095,10 @@ ErrHandler:
                                 ' The scan stops at the first empty slot, so the MRU list is
                                 ' treated as filled contiguously from slot 1. A nonzero result
                                 ' from YSUtil_Compare counts as a match.
-                                myTempString = GetSetting(YSAppTitle, Globals_Renamed.m_section, "MRUFolder" & CStr(index), "")
-                                If myTempString = "" Then Exit For
-                                WriteToLog("Comparing " & myFullFolderPath & " and " & myTempString, , "ChooseOutlookFolder4")
-                                foundCount = CYSUtil.YSUtil_Compare(myFullFolderPath, myTempString)
+                                mruFolderPath = GetSetting(YSAppTitle, Globals_Renamed.m_section, "MRUFolder" & CStr(index), "")
+                                If mruFolderPath = "" Then Exit For
+                                WriteToLog("Comparing " & myFullFolderPath & " and " & mruFolderPath, , "ChooseOutlookFolder4")
+                                foundCount = CYSUtil.YSUtil_Compare(myFullFolderPath, mruFolderPath)
                                 If foundCount Then
                                     WriteToLog("Found it in the list", , "ChooseOutlookFolder")
                                     Exit For
@@ -1112,12 +1112,12 @@ ErrHandler:
                                 ' old slot 20 ends up in slot 21, outside the 1..20 range that is
                                 ' read.
                                 For index = 20 To 1 Step -1
-                                    myTempString = GetSetting(YSAppTitle, Globals_Renamed.m_section, "MRUFolder" & CStr(index), "")
-                                    myTempString2 = GetSetting(YSAppTitle, Globals_Renamed.m_section, "MRUEntryId" & CStr(index), "")
-                                    myTempString3 = GetSetting(YSAppTitle, Globals_Renamed.m_section, "MRUStoreId" & CStr(index), "")
-                                    SaveSetting(YSAppTitle, Globals_Renamed.m_section, "MRUFolder" & CStr(index + 1), myTempString)
-                                    SaveSetting(YSAppTitle, Globals_Renamed.m_section, "MRUEntryId" & CStr(index + 1), myTempString2)
-                                    SaveSetting(YSAppTitle, Globals_Renamed.m_section, "MRUStoreId" & CStr(index + 1), myTempString3)
+                                    mruFolderPath = GetSetting(YSAppTitle, Globals_Renamed.m_section, "MRUFolder" & CStr(index), "")
+                                    mruEntryId = GetSetting(YSAppTitle, Globals_Renamed.m_section, "MRUEntryId" & CStr(index), "")
+                                    mruStoreId = GetSetting(YSAppTitle, Globals_Renamed.m_section, "MRUStoreId" & CStr(index), "")
+                                    SaveSetting(YSAppTitle, Globals_Renamed.m_section, "MRUFolder" & CStr(index + 1), mruFolderPath)
+                                    SaveSetting(YSAppTitle, Globals_Renamed.m_section, "MRUEntryId" & CStr(index + 1), mruEntryId)
+                                    SaveSetting(YSAppTitle, Globals_Renamed.m_section, "MRUStoreId" & CStr(index + 1), mruStoreId)
                                 Next
                                 myFolder = m_folderList.Item(myFolder.EntryId & ":" & myFolder.StoreId)
                                 SaveSetting(YSAppTitle, Globals_Renamed.m_section, "MRUFolder1", myFullFolderPath)
@@ -1177,16 +1177,16 @@ ErrHandler:
         'This simply lists the first level of sub folders, only if a node has been clicked for expansion
         On Error GoTo ErrHandler
         Dim index As Integer
-        Dim childNode As System.Windows.Forms.TreeNode = Nothing
+        Dim storeNode As System.Windows.Forms.TreeNode = Nothing
         Dim firstNode As System.Windows.Forms.TreeNode
-        Dim myThisNode As System.Windows.Forms.TreeNode
+        Dim placeholderNode As System.Windows.Forms.TreeNode
         Dim itemCount As Integer
         Dim tempFolders As Redemption.RDOFolders
         Dim myTable As Redemption.MAPITable
         Dim sqlTable As Object
         Dim myValue As String
         Dim myStoreName As String
-        Dim myFullName As String
+        Dim myEntryId As String
         Dim myStoreId As String
         Dim lastEntryID As String = ""
         Dim lastFullName As String
@@ -1215,10 +1215,10 @@ ErrHandler:
                 myStoreName = myRDOFolder.Name
             End If
             myImageKey = "PersonalFolders"
-            childNode = TreeView1.Nodes.Add(myValue, myStoreName, myImageKey)
-            childNode.Tag = myRDOFolder.StoreID
+            storeNode = TreeView1.Nodes.Add(myValue, myStoreName, myImageKey)
+            storeNode.Tag = myRDOFolder.StoreID
             If expandIt = False Then
-                myThisNode = childNode.Nodes.Add("", m_expandingSubfoldersText, "TopLevelFolders")
+                placeholderNode = storeNode.Nodes.Add("", m_expandingSubfoldersText, "TopLevelFolders")
                 Exit Sub
             End If
         Else
@@ -1248,7 +1248,7 @@ ErrHandler:
             For index = 1 To itemCount
                 currentLine = 16
                 myValue = sqlTable.Fields("FullName").Value & ""
-                myFullName = sqlTable.Fields("EntryID").Value & ""
+                myEntryId = sqlTable.Fields("EntryID").Value & ""
                 myStoreId = sqlTable.Fields("StoreId").Value & ""
                 defaultItemType = sqlTable.Fields("DefaultItemType").Value & ""
                 myImageKey = GetContainerFolderImage(myValue, defaultItemType)
@@ -1265,23 +1265,23 @@ ErrHandler:
                     lastFullName = myValue
                 Else
                     myChildRDOFolder = Nothing
-                    If childNode Is Nothing = False Then
+                    If storeNode Is Nothing = False Then
                         WriteToLog("Now Adding " & myValue & " to " & myRDOFolder.FolderPath, , "GetFolderNames")
-                        If myFullName = lastEntryID Then
+                        If myEntryId = lastEntryID Then
                             WriteToLog("ENTRYIds ARE NOT UNIQUE", , "GetFolderNames")
                         End If
-                        lastEntryID = myFullName
-                        myTempNode = childNode.Nodes.Add(myFullName, myValue, myImageKey)
+                        lastEntryID = myEntryId
+                        myTempNode = storeNode.Nodes.Add(myEntryId, myValue, myImageKey)
                         currentLine = 22
                         myTempNode.Tag = myStoreId
                     Else
                         currentLine = 24
                         WriteToLog("Adding " & myValue & " to " & myRDOFolder.FolderPath, , "GetFolderNames")
-                        If myFullName = lastEntryID Then
+                        If myEntryId = lastEntryID Then
                             WriteToLog("ENTRYIDS ARE NOT UNIQUE", , "GetFolderNames")
                         End If
-                        lastEntryID = myFullName
-                        myTempNode = parent_Renamed.Nodes.Add(myFullName, myValue, myImageKey)
+                        lastEntryID = myEntryId
+                        myTempNode = parent_Renamed.Nodes.Add(myEntryId, myValue, myImageKey)
                         myTempNode.Tag = myStoreId
                     End If
                     ' The pre-check comes from m_folderListFullPaths, so CreateFolderListFullPaths
@@ -1297,11 +1297,11 @@ ErrHandler:
                     ' A child whose text is m_expandingSubfoldersText marks a node whose real
                     ' children are not loaded yet. AfterExpand and FindRecursive recognise it only
                     ' by that text, and only when it is the sole child.
-                    If bFolderHasSubfolders Then myThisNode = myTempNode.Nodes.Add("", m_expandingSubfoldersText, "TopLevelFolders")
+                    If bFolderHasSubfolders Then placeholderNode = myTempNode.Nodes.Add("", m_expandingSubfoldersText, "TopLevelFolders")
                     If m_defaultInboxNode Is Nothing Then
                         ' The Inbox node is the one whose entry ID matches by CompareEntryIDs and
                         ' whose store ID matches as an exact string.
-                        If m_rdoSession.CompareEntryIDs(myFullName, m_defaultInboxEntryId) And myStoreId = m_defaultInboxStoreId Then
+                        If m_rdoSession.CompareEntryIDs(myEntryId, m_defaultInboxEntryId) And myStoreId = m_defaultInboxStoreId Then
                             m_defaultInboxNode = myTempNode
                         End If
                     End If
@@ -1310,7 +1310,7 @@ ErrHandler:
                 currentLine = 20
                 sqlTable.MoveNext()
                 myTempNode = Nothing
-                myThisNode = Nothing
+                placeholderNode = Nothing
             Next
             WriteToLog("Finished adding " & sqlTable.RecordCount & " folders to the treeview", , "GetFolderNames")
             If myTempNode Is Nothing = False Then
@@ -1320,7 +1320,7 @@ ErrHandler:
         myTempNode = Nothing
         myRDOFolder = Nothing
         sqlTable = Nothing
-        childNode = Nothing
+        storeNode = Nothing
         myTable = Nothing
         tempFolders = Nothing
         Exit Sub
@@ -1338,10 +1338,10 @@ ErrHandler:
     Private Function IsNodeInFolderList(ByVal nodeFullPath As String) As Boolean
         On Error GoTo ErrHandler
         IsNodeInFolderList = False
-        Dim nodeFullPath2 As String = "\\" & nodeFullPath
+        Dim nodeFolderPath As String = "\\" & nodeFullPath
         Dim fullPath As String
         For Each fullPath In m_folderListFullPaths.Values
-            If fullPath = nodeFullPath2 Then
+            If fullPath = nodeFolderPath Then
                 Return True
             End If
         Next
@@ -2087,24 +2087,24 @@ ErrHandler:
     Public Sub UpdateCheckBoxList(ByVal FolderName As String)
         Dim i As Integer
         Dim bFound As Boolean = False
-        Dim test As String
+        Dim historyEntry As String
         Dim miniClientName As String
         Const quo As String = """"
 
         Try
             Dim parts() As String = FolderName.Split("\")
             miniClientName = parts(parts.Length - 1).Trim()
-            test = miniClientName & " " & quo & FolderName & quo
+            historyEntry = miniClientName & " " & quo & FolderName & quo
 
             'Make sure this item isn't already in history
             For i = 0 To CLBRecentlyUsed.Items.Count - 1
-                If CLBRecentlyUsed.Items(i).ToString = test Then
+                If CLBRecentlyUsed.Items(i).ToString = historyEntry Then
                     bFound = True
                 End If
             Next
 
             'Add it if not there
-            If Not bFound Then CLBRecentlyUsed.Items.Add(test, True)
+            If Not bFound Then CLBRecentlyUsed.Items.Add(historyEntry, True)
         Catch ex As Exception
             Globals_Renamed.YSUtil_MsgBox("Error occurred.  Reason: " & ex.Message, , Globals_Renamed.m_section & ".UpDateCheckBoxList")
         End Try
@@ -2140,24 +2140,24 @@ ErrHandler:
     ''' </summary>
     Public Sub LoadCheckBoxList()
         Dim i As Integer
-        Dim ii As Integer
+        Dim slot As Integer
         Dim found As Boolean = False
-        Dim TestString As String
+        Dim historyEntry As String
 
         Try
             Dim YSAppTitle As String = CYSUtil.YSUtil_GetAppTitle()
-            For ii = 0 To 19
+            For slot = 0 To 19
                 found = False
-                TestString = GetSetting(YSAppTitle, Globals_Renamed.m_section, "FolderHistory" & ii, "")
-                If TestString.Length <> 0 Then
+                historyEntry = GetSetting(YSAppTitle, Globals_Renamed.m_section, "FolderHistory" & slot, "")
+                If historyEntry.Length <> 0 Then
                     For i = 0 To CLBRecentlyUsed.Items.Count - 1
-                        If CLBRecentlyUsed.Items(i).ToString = TestString Then
+                        If CLBRecentlyUsed.Items(i).ToString = historyEntry Then
                             found = True
                         End If
                     Next
                 End If
                 If Not found Then
-                    If TestString.Length <> 0 Then CLBRecentlyUsed.Items.Add(TestString, False)
+                    If historyEntry.Length <> 0 Then CLBRecentlyUsed.Items.Add(historyEntry, False)
                 End If
             Next
         Catch ex As Exception
@@ -2208,10 +2208,10 @@ ErrHandler:
                 Next item
             End With
 
-            Dim test As String
+            Dim historyEntry As String
             For i = 0 To CLBRecentlyUsed.Items.Count - 1
-                test = CLBRecentlyUsed.Items(i).ToString()
-                SaveSetting(YSAppTitle, Globals_Renamed.m_section, "FolderHistory" & i, test)
+                historyEntry = CLBRecentlyUsed.Items(i).ToString()
+                SaveSetting(YSAppTitle, Globals_Renamed.m_section, "FolderHistory" & i, historyEntry)
             Next
 
         Catch ex As Exception
@@ -2262,10 +2262,10 @@ ErrHandler:
         Const quo As String = """"
         Dim parts() As String
         parts = clientname.Split(quo)
-        Dim folderName As String = parts(1)
+        Dim folderPath As String = parts(1)
         Try
-            folderName.Replace(quo, "")
-            node = FindNodeAtPath(folderName)
+            folderPath.Replace(quo, "")
+            node = FindNodeAtPath(folderPath)
 
             If e.NewValue = CheckState.Checked Then
                 If Not node Is Nothing Then
