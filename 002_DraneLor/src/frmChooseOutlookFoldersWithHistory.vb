@@ -808,8 +808,7 @@ ErrHandler:
             cmdClear.Visible = True
         End If
         line = 9
-        Dim yourAppTitle As String = CYSUtil.YSUtil_GetAppTitle()
-        WriteToLog("Loading MRU List from " & yourAppTitle & ", " & Globals_Renamed.m_section, , "frmChooseFolders4.ShowIt")
+        WriteToLog("Loading MRU List from " & CYSUtil.YSUtil_GetAppTitle() & ", " & Globals_Renamed.m_section, , "frmChooseFolders4.ShowIt")
         line = 10
         m_rdoSession = CreateObject("SSOutlook.SSRDOSession")
         m_rdoSession.MAPIOBJECT = m_nameSpace.MAPIOBJECT
@@ -1692,8 +1691,7 @@ ErrHandler:
         myFolder.Name = folderName
         myFolder.EntryId = entryId
         myFolder.StoreId = folderStoreId
-        Dim myKey As String = myFolder.EntryId & ":" & myFolder.StoreId
-        m_folderList.Add(myKey, myFolder)
+        m_folderList.Add(myFolder.EntryId & ":" & myFolder.StoreId, myFolder)
         UpdateCheckInCheckBoxList(myFolder.EntryId, myFolder.StoreId, True)
         Exit Sub
 ErrHandler:
@@ -1736,8 +1734,7 @@ ErrHandler:
         myFolder.Name = folderName
         myFolder.EntryId = entryId
         myFolder.StoreId = folderStoreId
-        Dim myKey As String = myFolder.EntryId & ":" & myFolder.StoreId
-        m_subfoldersWantedList.Add(myKey, myFolder)
+        m_subfoldersWantedList.Add(myFolder.EntryId & ":" & myFolder.StoreId, myFolder)
         Exit Sub
 ErrHandler:
         Globals_Renamed.YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, , "SharedFolders.AddToSubfoldersWantedList")
