@@ -108,6 +108,25 @@ Namespace C1.Win.C1Themes
     Public Class C1Theme
         Public Property Name As String
         Public Property FileName As String
+        Public ReadOnly Property Children As New C1ThemeItems
+    End Class
+
+    ' A theme's property items by path ("Form/BackColor"); each value is undefined until set.
+    Public Class C1ThemeItems
+        Private m_items As New Dictionary(Of String, C1ThemeItem)(StringComparer.OrdinalIgnoreCase)
+
+        Public Function GetItemByPath(ByVal path As String) As C1ThemeItem
+            If Not m_items.ContainsKey(path) Then m_items(path) = New C1ThemeItem
+            Return m_items(path)
+        End Function
+    End Class
+
+    Public Class C1ThemeItem
+        Private m_value As Object
+
+        Public Sub MakeEmpty()
+            m_value = Nothing
+        End Sub
     End Class
 
     Public Class C1ThemeController

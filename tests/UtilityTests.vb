@@ -246,6 +246,7 @@ Public Class UtilityTests
             Directory.Delete(themes, True)
         End Try
         Assert.Equal({"SuiteTestBlue"}, C1.Win.C1Themes.C1ThemeController.GetThemes())
+        Assert.True(CYSUtil.ResetProperty("SuiteTestBlue", "Form/BackColor"))
         Ui.Run(Sub()
                    Using form As New Form With {.Size = New Drawing.Size(300, 200)}
                        CYSUtil.YSUtil_SetTheme(form)
